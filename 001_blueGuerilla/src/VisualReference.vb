@@ -1,0 +1,133 @@
+Option Compare Text
+Imports System.ComponentModel
+
+Partial Public Class VisualReference
+
+    ''' <summary>
+    ''' Set Type before InitialCall and Value; the default 0 matches neither member, so Value reads
+    ''' 0 and ignores writes.
+    ''' </summary>
+    Enum Format
+        TagReference = 1
+        StringReference = 2
+    End Enum
+
+    Public Event NewReference(ByVal sender As Object, ByVal e As System.EventArgs)
+
+    Sub New()
+        MyBase.New()
+        'This call is required by the Win Form Designer.
+        InitializeComponent()
+    End Sub
+
+    Private m_Format As Format
+    Property Type() As Format
+        Get
+            Return m_format
+        End Get
+        Set(ByVal Value As Format)
+            m_format = Value
+        End Set
+    End Property
+
+    'This property provides  access to the value.
+    Private stuff As Functions.Functions.HaloMapStruct 'We have to know these things for error testing.
+    Property Value() As Integer
+        Get
+            Select Case m_format
+                Case Format.TagReference
+                    ' An unknown class and filename pair reads as -1; a match gives the tag's
+                    ' Identifier, not its index.
+                    Return IIf(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text) = -1, -1, stuff.Tags(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text)).Identifier)
+                Case Format.StringReference
+                    ' An unknown string reads as 0, unlike -1 for tags.
+                    Return IIf(stuff.FindString(cmbReference.Text) = -1, 0, stuff.FindString(cmbReference.Text))
+            End Select
+        End Get
+        Set(ByVal Value As Integer)
+            Select Case m_format
+                Case Format.TagReference
+                    Try
+                        ' With no class given to InitialCall, the class comes from the tag found
+                        ' by ID.
+                        If type_txt1 = "" Then
+                            cmbAux.Text = stuff.Tags(stuff.LocateByID(Value)).TagType
+                        Else
+                            cmbAux.Text = type_txt1
+                        End If
+                        cmbReference.Text = stuff.Tags(stuff.LocateByID(Value)).Filename
+                    Catch
+                        'This is of "no class" and has no tagtype.
+                        cmbAux.Text = ""
+                        cmbReference.Text = ""
+                    End Try
+                    'If the combobox is empty then go load it with everything of that tag class.
+                    If cmbReference.Items.Count = 0 Then
+                        ' Filled once, with the class in cmbAux at the first write; a later class
+                        ' change keeps the old entries.
+                        For i = 0 To stuff.TagCount - 1
+                            If stuff.Tags(i).TagType = cmbAux.Text Then
+                                cmbReference.Items.Add(stuff.Tags(i).Filename)
+                            End If
+                        Next
+                    End If
+                Case Format.StringReference
+                    ' Value is an index into Scripts; the side box shows the string's length.
+                    cmbReference.Text = stuff.Scripts(Value)
+                    cmbAux.Text = stuff.Scripts(Value).Length
+            End Select
+        End Set
+    End Property
+
+    Dim type_txt1 As String
+    ''' <summary>
+    ''' Call after Type is set, since the list setup branches on it.
+    ''' </summary>
+    Sub InitialCall(ByVal Name As String, ByRef iMap As Functions.Functions.HaloMapStruct, ByVal Description As String, _
+                    Optional ByVal [Class] As String = "")
+        'We do need to make the map global to this control to perform lookups and
+        'stuff.
+        stuff = iMap
+        type_txt1 = [Class]
+        lblName.Text = Name
+        oToolTip.SetToolTip(lblName, IIf(Description = "", "No Description Available.", Description))
+        Select Case m_format
+            Case Format.StringReference
+                cmbReference.Sorted = False 'Can't sort strings!
+                For i = 0 To stuff.ScriptRefCount - 1
+                    ' Empty entries are skipped, so a list position need not equal the Scripts
+                    ' index.
+                    If stuff.Scripts(i) <> "" Then
+                        cmbReference.Items.Add(stuff.Scripts(i))
+                    End If
+                Next
+            Case Format.TagReference
+                cmbReference.Sorted = True
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Also runs when Value is written; unknown text turns red and raises nothing.
+    ''' </summary>
+    Private Sub RefChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbReference.TextChanged
+        'Check for errors again
+        Select Case m_format
+            Case Format.StringReference
+                If stuff.IsStringInIndex(cmbReference.Text) Then
+                    cmbReference.ForeColor = Color.Black
+                    cmbAux.Text = cmbReference.Text.Length.ToString
+                    RaiseEvent NewReference(Me, e)
+                Else
+                    cmbReference.ForeColor = Color.Red
+                End If
+            Case Format.TagReference
+                If stuff.IsTagName(cmbReference.Text, cmbAux.Text) Then
+                    cmbReference.ForeColor = Color.Black
+                    RaiseEvent NewReference(Me, e)
+                Else
+                    cmbReference.ForeColor = Color.Red
+                End If
+        End Select
+    End Sub
+
+End Class

@@ -1,0 +1,163 @@
+Public Class HexViewerForm
+
+    ''' <summary>
+    ''' Holds every reading of one selection. Fields that a width does not set keep 0 or Nothing.
+    ''' </summary>
+    Public Structure ValueInfo
+        Dim TagIndex As Integer 'An index to a tag
+        Dim ByteValue As Byte 'One byte
+        Dim HexText As String 'A string version of the hex value
+        Dim IntValue As Integer 'A signed integer
+        Dim ShortValue As Short 'A short
+        Dim CharText As String 'letters
+        Dim MetaPosition As Integer 'Possibly an offset
+        Dim FloatValue As Single 'A float
+        Dim ScriptName As String 'The script associated with the value
+    End Structure
+
+    Public _tagIndex As Integer
+    Private _map As Functions.Functions.HaloMapStruct
+    Private _owner As MainForm
+
+    Public Sub New(ByVal hhElement As Integer, ByRef Mapfile As Functions.Functions.HaloMapStruct, ByRef J As MainForm)
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        'Add any initialization after the InitializeComponent() call
+        _tagIndex = hhElement
+        _map = Mapfile
+        _owner = J
+
+    End Sub
+
+    Private Sub HexViewerForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Opening with only a FileMode asks for read-write access, so the map file must exist and
+        ' be writable.
+        Dim reader As New System.IO.BinaryReader(New System.IO.FileStream(_map.MapFile, IO.FileMode.Open))
+
+        Me.HexBox.Text = ""
+
+        'Load it
+        reader.BaseStream.Seek(_map.Tags(_tagIndex).MetaOffset, IO.SeekOrigin.Begin)
+        ' Each pass reads one 32-bit word, so a 64-byte tag gives 16 words. The bound is MetaSize
+        ' / 4 converted to Integer.
+        For i As Integer = 1 To _map.Tags(_tagIndex).MetaSize / 4
+            ' ReadInt32 is little-endian, so bytes 01 02 03 04 on disk show as "04030201". PadHex
+            ' makes short values 8 digits wide.
+            Dim hexstring As String = PadHex(Hex(reader.ReadInt32), 8)
+
+            Me.HexBox.Text &= hexstring
+            ' Four words go on each line, and the other words are followed by a space.
+            If i Mod 4 = 0 Then
+                Me.HexBox.Text &= vbCrLf
+            Else
+                Me.HexBox.Text &= " "
+            End If
+        Next
+
+        reader.Close()
+        reader = Nothing
+    End Sub
+
+    Private Sub InterpretItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles InterpretItem.Click
+        Dim bf As String = Me.HexBox.SelectedText
+        Dim hex As New ValueInfo
+
+        ' The number of hex digits picks the width. A selection that includes a space or line
+        ' break has a different length.
+        Select Case bf.Length
+            Case 2
+                hex.HexText = bf
+                hex.ByteValue = CByte(CInt("&h" & bf))
+                hex.CharText = ChrW(CInt("&h" & bf))
+            Case 4
+                hex.HexText = bf
+                hex.ShortValue = CShort("&h" & bf)
+
+                hex.CharText = ChrW(CInt("&h" & bf.Substring(0, 2))) & _
+                         ChrW(CInt("&h" & bf.Substring(2, 2)))
+
+                Try
+                    ' A negative or out-of-range short falls to the Catch.
+                    hex.ScriptName = _map.Scripts(hex.ShortValue)
+                Catch : hex.ScriptName = "Unavailable."
+                End Try
+            Case 8
+                hex.HexText = bf
+                hex.IntValue = CInt("&h" & bf)
+                hex.FloatValue = CLibrary.AdiHelpers.HexToFloat(bf)
+                hex.CharText = ChrW(CInt("&h" & bf.Substring(0, 2))) & _
+                             ChrW(CInt("&h" & bf.Substring(2, 2))) & _
+                             ChrW(CInt("&h" & bf.Substring(4, 2))) & _
+                             ChrW(CInt("&h" & bf.Substring(6, 2)))
+                If _owner.HasTagId(CInt("&h" & bf)) Then
+                    hex.TagIndex = CInt(_owner.FindTagIndexById(CInt("&h" & bf)))
+                End If
+
+                If _owner.IsInMapMagicRange(CInt("&h" & bf)) Then
+                    ' This is the target's place inside this tag. For example, 0x40001000 - magic
+                    ' 0x40000000 - MetaOffset 0x800 = 0x800.
+                    hex.MetaPosition = CInt("&h" & bf) - _map.MapMagic - _map.Tags(_tagIndex).MetaOffset
+                End If
+
+                ' A BSP match overwrites the map-magic result. If the BSP lookup fails, the
+                ' earlier value is kept.
+                Try
+                    If _owner.IsInMapRangeAt(CInt("&h" & bf), _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic) Then
+                        hex.MetaPosition = CInt("&h" & bf) - _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic - _map.Tags(_tagIndex).MetaOffset
+                    End If
+                Catch
+
+                End Try
+            Case Else
+                ' An empty selection also ends up here.
+                MsgBox("Please select 2, 4, or 8 characters. (1, 2, or 4 bytes.)", MsgBoxStyle.Exclamation, "Damn You")
+                Return
+        End Select
+
+        Dim frm As New HexPropertiesForm(_tagIndex, _map, _owner)
+
+        'Push
+        frm.HexValue = bf
+        frm.AsciiTextBox.Text = hex.CharText
+        frm.ByteTextBox.Text = CStr(hex.ByteValue)
+        frm.FloatTextBox.Text = CStr(hex.FloatValue)
+        frm.HexTextBox.Text = hex.HexText
+        frm.IntegerTextBox.Text = CStr(hex.IntValue)
+        frm.PointerTextBox.Text = CStr(hex.MetaPosition)
+        frm.ShortTextBox.Text = CStr(hex.ShortValue)
+        frm.ScriptComboBox.Text = hex.ScriptName
+        frm.TagComboBox.Text = _map.Tags(hex.TagIndex).Filename
+        frm.Show()
+
+        Me.HexBox.SelectedText = frm.HexValue
+        frm = Nothing
+    End Sub
+
+    Private Sub HighlightItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HighlightItem.Click
+
+    End Sub
+
+    Private Sub ValueInfoItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ValueInfoItem.Click
+        Dim orig As String = Me.HexBox.Text
+        orig = Replace(orig, " ", "")
+        orig = Replace(orig, vbCrLf, "")
+        ' Spaces and line breaks are stripped first, so this counts hex digits, which is twice the
+        ' byte offset. It finds only the first match. A selection holding a space finds none, and
+        ' Hex(-1) shows FFFFFFFF.
+        MsgBox("Offset: 0x" & Hex(orig.IndexOf(Me.HexBox.SelectedText)), MsgBoxStyle.Information, "Information!")
+    End Sub
+
+    ''' <summary>
+    ''' Left-pads with zeros, so "1F" becomes "0000001F". Longer strings come back unchanged.
+    ''' </summary>
+    Public Shared Function PadHex(ByVal kbs As String, Optional ByVal Padding As Integer = 8) As String
+        For i As Integer = 1 To Padding - (kbs.Length)
+            kbs = "0" & kbs
+        Next
+        PadHex = kbs
+    End Function
+
+End Class

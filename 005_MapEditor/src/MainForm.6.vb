@@ -1,0 +1,399 @@
+Imports System.IO
+
+Partial Public Class MainForm
+    Inherits System.Windows.Forms.Form
+
+#Region " Variables and Arrays "
+#End Region
+
+#Region " Events "
+    Private Sub OnCompileClick(ByVal sender As Object, ByVal e As EventArgs)
+        With CType(GetOpenDialog(), FileDialog)
+            .Title = "Select the high-level file to compile."
+            .Filter = "Binary Metadata|*.meta|All Files|*.*"
+            .FileName = "*.meta"
+            If .ShowDialog = DialogResult.OK Then
+                ' A compile is refused until the string table has been shifted.
+                If IsStringTableShifted() = True Then
+                    Dim ShorthandFilename As String = .FileName
+                    Dim compileStart As DateTime = Date.Now
+                    BuildMap(ShorthandFilename)
+                    ' The map is reloaded after the build so the tree shows the compiled result.
+                    LoadMap(Map.MapFile, True)
+                    MsgBox("Start Time: " & compileStart.ToString & vbCrLf & "Finish Time: " & Date.Now.ToString, MsgBoxStyle.Information, "Ya-Hoo!")
+                Else
+                    MsgBox("Shift the string table before attempting a compile. >_<", MsgBoxStyle.Exclamation, "You stupid moron...")
+                End If
+            End If
+        End With
+    End Sub
+
+    Private Sub OnShowSettingsClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim about As New AboutForm
+        about.ShowDialog()
+        about = Nothing
+    End Sub
+
+    Private Sub OnEditTagClick(ByVal sender As Object, ByVal e As EventArgs) 'Tag Editor
+        ' Tag types containing "<fx>" are looked up with "_fx_" instead, because '<' and '>'
+        ' cannot appear in Windows file names.
+        If System.IO.File.Exists(Application.StartupPath & "\Tag Templates\" & Replace(Map.Tags(SelectedTagIndex).TagType, "<fx>", "_fx_") & ".xml") Then
+            Dim F As New TagEditor
+            F.SelectedTagIndex = SelectedTagIndex
+            F.Map = Map
+            F.Show()
+        Else
+            MsgBox("No template exists for a tag of this type.", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Moron...")
+        End If
+    End Sub
+
+    Private Sub OnToggleSortedClick(ByVal sender As Object, ByVal e As EventArgs) 'Alphabetize Items
+        GetSortMenuItem().Checked = Not GetSortMenuItem().Checked
+        GetTagTree().Sorted = Not GetTagTree().Sorted
+        If Map.MapFile <> "" Then LoadMap(Map.MapFile, False)
+    End Sub
+
+    Private Sub OnEnableLabelEditClick(ByVal sender As Object, ByVal e As EventArgs) 'Item Renaming
+        GetDisableRenameMenuItem().Checked = False
+        GetEnableRenameMenuItem().Checked = True
+        GetTagTree().LabelEdit = True
+        If Map.MapFile <> "" Then LoadMap(Map.MapFile, False)
+    End Sub
+
+    Private Sub OnDisableLabelEditClick(ByVal sender As Object, ByVal e As EventArgs) 'Disable Renaming
+        GetEnableRenameMenuItem().Checked = False
+        GetDisableRenameMenuItem().Checked = True
+        GetTagTree().LabelEdit = False
+        If Map.MapFile <> "" Then LoadMap(Map.MapFile, False)
+    End Sub
+
+    Private Sub OnSetDefaultEditorClick(ByVal sender As Object, ByVal e As EventArgs)
+        Select Case MsgBox("Are you sure you want to set ADI as your default map editor?", MsgBoxStyle.YesNo, "ADI")
+            ' 6 is the value MsgBox returns for Yes.
+            Case Is = 6
+                'Lets get this party started!
+                Dim RegistryStuff As Microsoft.Win32.RegistryKey
+                ' This creates an "ADI" file type with an open command and an icon, then points
+                ' the ".map" extension at it.
+                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI")
+                RegistryStuff.SetValue("", "Halo Map File")
+                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\shell\open\command")
+                RegistryStuff.SetValue("", Application.ExecutablePath & " %1")
+                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\DefaultIcon")
+                RegistryStuff.SetValue("", Application.ExecutablePath & ",0")
+                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".map")
+                RegistryStuff.SetValue("", "ADI")
+                RegistryStuff.Close()
+        End Select
+    End Sub
+
+    Private Sub OnOpenMapInfoClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Check As New MapInfoForm(Map)
+        Check.Show()
+        Check = Nothing
+    End Sub
+
+    Private Sub OnReloadClick(ByVal sender As Object, ByVal e As EventArgs)
+        PadMapWithZeros()
+    End Sub
+
+    Private Sub OnOpenXapienClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim StupidString As Object = Me.Text
+        ' The title is saved and restored around the modal Xapien dialog while this form is
+        ' hidden.
+        Me.Text = "Boogasdga"
+        Me.Hide()
+
+        Dim CRITICAL_HIT As New Xapien.Xapien
+        CRITICAL_HIT.MapStruct = Map
+        CRITICAL_HIT.ShowDialog()
+        CRITICAL_HIT = Nothing
+
+        Me.Show()
+        Me.Text = StupidString
+    End Sub
+
+    Private Sub OnLoadMapClick(ByVal sender As Object, ByVal e As EventArgs)
+        With CType(GetOpenDialog(), FileDialog)
+            .Filter = "Binary Metadata|*.meta"
+            If .ShowDialog = DialogResult.OK Then
+                InjectModels(.FileName)
+            End If
+        End With
+    End Sub
+
+    Private Sub OnFindLocationClick(ByVal sender As Object, ByVal e As EventArgs)
+        ' The input is read as hex, so "800" means 0x800; text that is not hex makes CInt throw.
+        Dim SomethingStupid As Integer = CInt("&H" & InputBox("Where is the location (in hex) to decypher?", "Location Finder", "800"))
+        Dim j As Integer
+        For j = 0 To Map.TagCount - 1
+            ' The range is half-open, and every tag whose meta contains the location gets its own
+            ' message.
+            If SomethingStupid >= Map.Tags(j).MetaOffset And SomethingStupid < Map.Tags(j).MetaOffset + Map.Tags(j).MetaSize Then
+                MsgBox("Tag: " & Map.Tags(j).TagType & " -- " & Map.Tags(j).Filename & vbCrLf & "Offset: " & "0x" & Hex(SomethingStupid - Map.Tags(j).MetaOffset), vbOKOnly Or MsgBoxStyle.Information, "Location Data")
+            End If
+        Next j
+    End Sub
+#End Region
+
+#Region " Functions And Subs "
+    ''' <summary>
+    ''' Writes the tag's raw meta words to outputPath, and a "Kind|byteOffset|..." description of
+    ''' its pointers to outputPath + ".data".
+    ''' </summary>
+    Public Sub ExportTagData(ByVal tagIndex As Integer, ByVal outputPath As String, ByVal reader As BinaryReader, Optional ByVal includeFilename As Boolean = False)
+        Dim MetaValues() As String
+        Dim Filename As String = outputPath
+        ' MetaSize is in bytes and is read as 4-byte words, so a MetaSize of 0x40 gives 16 values.
+        ReadStringArray(Map.Tags(tagIndex).MetaOffset, Map.Tags(tagIndex).MetaSize / 4, MetaValues, reader)
+        Dim BinWriter As New BinaryWriter(New FileStream(Filename, FileMode.Create))
+        Dim k As Integer
+        For k = 0 To MetaValues.Length - 1
+            BinWriter.Write(CInt(MetaValues(k)))
+        Next k
+        BinWriter.Close()
+        BinWriter = Nothing
+        '---Write data file...
+        Dim Writer As New StreamWriter(Filename + ".data")
+        Writer.AutoFlush = True
+        Writer.WriteLine("Filename|" & Map.Tags(tagIndex).Filename)
+        ' A type of four 0xFF characters is written as "null".
+        Writer.WriteLine("TagType|" & IIf(Map.Tags(tagIndex).TagType = Chr(255) & Chr(255) & Chr(255) & Chr(255), "null", Map.Tags(tagIndex).TagType))
+        Dim MapIndex As Integer
+        Dim SomeLong As Long
+        Dim j As Integer
+        Dim TheNumber As Long
+        For j = 0 To MetaValues.Length - 1
+            MapIndex = MetaValues(j)
+            ' Zero, -1 and this fixed value are never classified as reflexives, tag references or
+            ' string references.
+            If MapIndex = 0 Or MapIndex = -1 Or MapIndex = -1162167622 Then Continue For
+            ' A pointer minus the map magic gives a file offset, so a value of 0x1800 with a magic
+            ' of 0x800 gives 0x1000.
+            TheNumber = MapIndex - Map.MapMagic
+            If IsInMapMagicRange(MapIndex) = True Then 'Reflexive!
+                If Map.Tags(tagIndex).TagType <> "sbsp" Then
+                    ' Only pointers into this tag's own meta are kept, and they are stored
+                    ' relative to the tag's start. The upper bound is inclusive.
+                    If TheNumber >= Map.Tags(tagIndex).MetaOffset And TheNumber <= Map.Tags(tagIndex).MetaOffset + Map.Tags(tagIndex).MetaSize Then
+                        ' The fourth field is the word just before the pointer.
+                        Writer.WriteLine("Reflexive|" & (j * 4).ToString & "|" & (TheNumber - Map.Tags(tagIndex).MetaOffset).ToString & "|" & CInt(MetaValues(j - 1)).ToString)
+                    End If
+                End If
+            ElseIf HasTagIdentifier(MetaValues(j)) = True Then 'Tag reference
+                Dim L As Integer = CType(IIf(j >= 1, MetaValues(j - 1), 0), Integer)
+                SomeLong = CLng(MetaValues(j))
+                If includeFilename = True Then
+                    ' With includeFilename set, the export path is added as a fifth field.
+                    Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).TagType & "|" & Filename)
+                Else
+                    Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).TagType)
+                End If
+            Else 'Doesn't exist, so it's a string reference
+                ' Length is taken from bits 8-11 of the first IntSplit half, so a half of 0x0A00
+                ' gives 10. InjectMetadata writes it back the same way with "<< 8".
+                Dim Length As Integer = (CLibrary.AdiHelpers.IntSplit(CInt(MetaValues(j)), 1) And &HF00) >> 8
+                Dim Location As Integer = CLibrary.AdiHelpers.IntSplit(CInt(MetaValues(j)), 2)
+                If IsValidScriptRef(Location, Length) = True Then
+                    Writer.WriteLine("StringReference|" & (j * 4).ToString & "|" & Map.Scripts(Location) & "|" & Length.ToString)
+                End If 'Not guaranteed to be among the strings, thug.
+            End If 'Bsp reference
+            ' This check runs after the classification above for every word, so one word can
+            ' produce two lines.
+            If Map.Tags(tagIndex).TagType = "sbsp" Then
+                If IsInMapRangeAt(MapIndex, Map.Bsp(FindBspIndexByTag(tagIndex)).Magic) Then
+                    Writer.WriteLine("BspReflexive|" & (j * 4).ToString & "|" & (MapIndex - Map.Bsp(FindBspIndexByTag(tagIndex)).Magic).ToString & "|" & CInt(MetaValues(j - 1)))
+                End If
+            End If
+        Next j
+        Writer.Close()
+        Writer = Nothing
+        MetaValues = Nothing
+        If Map.Tags(tagIndex).TagType = "sbsp" Then
+            ' The output path must contain a backslash, because the folder is everything before
+            ' the last one.
+            If Not Directory.Exists(Filename.Substring(0, Filename.LastIndexOf("\"))) Then
+                Directory.CreateDirectory(Filename.Substring(0, Filename.LastIndexOf("\")))
+            End If
+            ExportBspMeshes(Filename.Substring(0, Filename.LastIndexOf("\")))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The first two lines of the data file are the Filename and TagType headers. Every later line
+    ''' is applied until an empty line or the end of the file.
+    ''' </summary>
+    Public Sub InjectMetadata(ByVal tagIndex As Integer, ByVal dataFile As String, ByRef stream As FileStream, Optional ByVal nullMissingRefs As Boolean = False, Optional ByVal showReport As Boolean = False)
+        Dim Reader As New StreamReader(dataFile)
+        Dim Writer As New BinaryWriter(stream)
+        Dim Information As New BoundsInts
+        Dim M() As String = Split(Reader.ReadLine, "|")
+        Dim L() As String = Split(Reader.ReadLine, "|")
+        Dim TheReflexive() As String = Split(Reader.ReadLine, "|")
+        ' A "Magic" line can change MapMagic for the lines that follow it, so the original value
+        ' is kept here and restored after the loop.
+        Dim JustASimpleVariable As Long = Map.MapMagic
+        Do While (Not TheReflexive(0) = "")
+            ' Every line except "Magic" must carry an integer byte offset in field 1, because the
+            ' write position is set before the kind is known.
+            If Not TheReflexive(0) = "Magic" Then Writer.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + CInt(TheReflexive(1)), SeekOrigin.Begin)
+            Select Case TheReflexive(0)
+                Case Is = "Magic"
+                    If L(1) = "sbsp" Then
+                        ' The new magic is the given value minus the tag's meta offset. For
+                        ' example, 0x5000 with a MetaOffset of 0x1000 gives 0x4000.
+                        Map.MapMagic = CType(CLng(TheReflexive(1)) - Map.Tags(tagIndex).MetaOffset, Long)
+                        'Now we need to change the Bsp magic for that tag.
+                        MsgBox("Don't forget to change the Bsp magic for this tag! It should now be " & TheReflexive(1) & ".", MsgBoxStyle.Information, "Bsp Magic")
+                    End If
+                Case Is = "Reflexive"
+                    ' Each MinX, MinY or MinZ field counts the lines seen, and each MaxX, MaxY or
+                    ' MaxZ field counts the lines written successfully. The report compares each
+                    ' pair.
+                    Information.MinY += 1
+                    Writer.Write(CType(Map.MapMagic + Map.Tags(tagIndex).MetaOffset + CInt(TheReflexive(2)), Integer))
+                    Information.MaxY += 1
+                Case Is = "Structure"
+                    Information.MinY += 1
+                    ' A "Structure" pointer is written 4 bytes past the recorded offset.
+                    Writer.BaseStream.Seek(4, SeekOrigin.Current)
+                    Writer.Write(CType(Map.MapMagic + Map.Tags(tagIndex).MetaOffset + CInt(TheReflexive(2)), Integer))
+                    Information.MaxY += 1
+                Case Is = "BspReflexive"
+                    ' Nothing is written and MaxY is not raised, so any "BspReflexive" line makes
+                    ' the report show an inconsistency.
+                    Information.MinY += 1
+                Case Is = "StringReference"
+                    Information.MinZ += 1
+                    Dim StringLibraryLocation As Integer = -1
+                    Try
+                        Dim i As Integer
+                        ' The loop does not stop at the first match, so the last matching script
+                        ' index wins.
+                        For i = 0 To Map.ScriptRefCount
+                            If Map.Scripts(i) = TheReflexive(2) Then StringLibraryLocation = i
+                        Next
+                        If Not StringLibraryLocation = -1 Then
+                            Writer.Write(CShort(StringLibraryLocation))
+                            ' The length goes in the high byte of the second short. For example, a
+                            ' length of 10 is written as 0x0A00.
+                            Writer.Write(CType(CShort(TheReflexive(3)) << 8, Short))
+                            Information.MaxZ += 1
+                        Else
+                            ' When no string matches, the reference is pointed at script 1 with
+                            ' that script's length, and it is not counted as fixed.
+                            Writer.Write(CShort(1))
+                            Writer.Write(CShort(Map.Scripts(1).Length) << 8)
+                        End If
+                    Catch
+                        MsgBox("Couldn't fix a string reference, not sure why. These guys are little bastards for sure...", MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly, "Eckseptshon!")
+                    End Try
+                Case Is = "TagReference"
+                    Information.MinX += 1
+                    Try
+                        'Lets fix this
+                        Writer.Write(CInt(Map.Tags(FindTagIndex(TheReflexive(3), TheReflexive(2))).Identifier))
+                        Information.MaxX += 1
+                    Catch
+                        If TheReflexive(3) = "bitm" Or TheReflexive(3) = "snd!" Or TheReflexive(3) = "mode" Or TheReflexive(3) = "PMOD" Or nullMissingRefs = True Then
+                            ' These four bytes read back as the integer -1.
+                            Writer.Write(CType(255, Byte))
+                            Writer.Write(CType(255, Byte))
+                            Writer.Write(CType(255, Byte))
+                            Writer.Write(CType(255, Byte))
+                        Else
+                            Writer.Write(CInt(GetIdentifierByTagType(TheReflexive(3))))
+                        End If
+                    End Try
+                Case Else
+                    MsgBox("There was a weird string in your metadata structure file: " & TheReflexive(0) & vbCrLf & "Skipping line...", MsgBoxStyle.Exclamation, "Inject Metadata")
+            End Select
+            TheReflexive = Split(Reader.ReadLine, "|")
+        Loop
+        Map.MapMagic = JustASimpleVariable
+        ' Closing the BinaryWriter also closes the stream passed in, so the caller cannot use it
+        ' afterwards.
+        Writer.Close()
+        Reader.Close()
+        Writer = Nothing
+        Reader = Nothing
+        If showReport = True Then
+            Dim Something As String = "Total Reflexives: " & Information.MinY.ToString & vbCrLf
+            Something &= "Reflexives Fixed: " & Information.MaxY.ToString & vbCrLf
+            Something &= "Total Tag References: " & Information.MinX.ToString & vbCrLf
+            Something &= "Tag References Fixed: " & Information.MaxX.ToString & vbCrLf
+            Something &= "Total String References: " & Information.MinZ.ToString & vbCrLf
+            Something &= "String References Fixed: " & Information.MaxZ.ToString & vbCrLf & vbCrLf
+            If Not (Information.MinY = Information.MaxY) Or Not (Information.MinZ = Information.MaxZ) Or Not (Information.MinX = Information.MaxX) Then
+                Something &= "Not all inconsistancies could be fixed. Review the data and fix the problem manually."
+                MsgBox(Something, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Inconsistancy Report")
+            Else
+                Something &= "Operation completed successfully."
+                MsgBox(Something, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "Inconsistancy Report")
+            End If
+        End If
+        Information = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Pulls the meta of every tag that a reflexive points into onto the end of values, and writes
+    ''' the new offsets to dataWriter.
+    ''' </summary>
+    Public Sub ScanReflexives(ByVal tagIndex As Integer, ByRef values As String(), ByRef reader As BinaryReader, ByRef writer As BinaryWriter, ByRef dataWriter As StreamWriter, ByRef tagInfos() As Functions.Functions.TagInfoStruct, ByRef reflexives() As Functions.Functions.Reflexive)
+        Dim j As Integer
+        ' The bound is checked inside the loop because values grows while it is scanned, so
+        ' appended meta is scanned as well.
+        For j = 0 To Integer.MaxValue - 1
+            If j >= values.Length Then Exit For
+            If IsInMapMagicRange(values(j)) = True Then
+                Dim WhatSHouldBeOffset As Integer = CInt(values(j)) - Map.MapMagic
+                Dim k As Integer
+                ' A pointer is only followed when the word before it is at most 8192.
+                If CInt(values(j - 1)) <= 8192 Then
+                    For k = 0 To Map.TagCount - 1
+                        ' The target must lie strictly after a tag's start and before its end, and
+                        ' only the first matching tag is used.
+                        If WhatSHouldBeOffset - Map.Tags(k).MetaOffset < Map.Tags(k).MetaSize And WhatSHouldBeOffset - Map.Tags(k).MetaOffset > 0 Then
+                            ReDim Preserve reflexives(reflexives.Length)
+                            reflexives(reflexives.Length - 1).Location = j * 4
+                            Dim doneCheck As Boolean = True
+                            Dim n As Integer
+                            For n = 0 To tagInfos.Length - 1
+                                If tagInfos(n).Filename = Map.Tags(k).Filename And tagInfos(n).TagType = Map.Tags(k).TagType Then
+                                    ' A tag that was already appended is reused: its new offset
+                                    ' plus the pointer's distance from the tag's original start.
+                                    dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & tagInfos(n).MetaOffset + (WhatSHouldBeOffset - Map.Tags(CInt(tagInfos(n).BuildID)).MetaOffset))
+                                    doneCheck = False
+                                    Exit For
+                                End If
+                            Next n
+                            If doneCheck = False Then
+                                Exit For
+                            Else
+                                ' Otherwise the tag goes at the current end of values. For
+                                ' example, 50 words puts it at byte offset 200.
+                                dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & CStr(values.Length * 4))
+                                ReDim Preserve tagInfos(tagInfos.Length)
+                                tagInfos(tagInfos.Length - 1).MetaOffset = values.Length * 4
+                                tagInfos(tagInfos.Length - 1).MetaSize = Map.Tags(k).MetaSize
+                                tagInfos(tagInfos.Length - 1).Filename = Map.Tags(k).Filename
+                                tagInfos(tagInfos.Length - 1).TagType = Map.Tags(k).TagType
+                                tagInfos(tagInfos.Length - 1).BuildID = k
+                                Dim SomethingIsrael As Integer = CInt(Map.Tags(k).MetaSize)
+                                Dim m() As String
+                                ReadStringArray(WhatSHouldBeOffset, SomethingIsrael / 4, m, reader)
+                                values = ConcatStringArrays(values, m)
+                                m = Nothing
+                                m = Nothing
+                                'A new reflexive has been created so you don't really need to déjà vu!
+                                Exit For 'Doot! >_<
+                            End If
+                        End If
+                    Next k
+                End If
+            End If
+        Next j
+    End Sub
+#End Region
+
+End Class

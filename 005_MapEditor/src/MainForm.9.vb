@@ -1,0 +1,584 @@
+Imports System.IO
+
+Partial Public Class MainForm
+    Inherits Form
+
+    Public Sub LoadBitmaps(ByVal tagIndex As Integer, Optional ByVal refreshTree As Boolean = True)
+        Dim fs As New FileStream(Map.MapFile, FileMode.Open)
+        Dim mapReader As New BinaryReader(fs)
+        Dim mapnumbitmaps As Integer
+        Dim mapnumsubmaps As Integer
+        Dim ms As BinaryReader = Nothing
+        Dim mp As BinaryReader = Nothing
+        Dim me2 As BinaryReader = Nothing
+        Dim mapstring As String
+        Dim mapstring2 As String
+        Dim submapcount As Integer
+        Dim sectioncount As Integer
+        Dim maplocation As UInt32
+        Dim mapinternalcount As Integer
+
+        Sounds = New BspCollection
+        Sounds = Nothing
+        Sounds.Count = tagIndex
+        ' The bitmap reflexive's count and pointer sit 68 bytes into the tag's meta, and each
+        ' bitmap entry is 116 bytes long.
+        Sounds.Header.Location = 68 + Map.Tags(tagIndex).MetaOffset
+        Sounds.Header.Size = 116
+
+        mapReader.BaseStream.Seek(Sounds.Header.Location, SeekOrigin.Begin)
+        Sounds.Header.Count = mapReader.ReadInt32()
+        ' The pointer is stored as a memory address, so MapMagic is subtracted to turn it into a
+        ' file offset.
+        Sounds.Header.Offset = mapReader.ReadInt32() - Map.MapMagic
+
+        ' Long arithmetic keeps the range check from overflowing. For example, 10 entries at
+        ' offset 1000 need 1000 + 116 * 10 = 2160 bytes of file.
+        If Sounds.Header.Count < 0 OrElse Sounds.Header.Offset < 0 OrElse _
+           CLng(Sounds.Header.Offset) + CLng(Sounds.Header.Size) * CLng(Sounds.Header.Count) > fs.Length Then
+            mapReader.Close() : fs.Close()
+            Throw New EndOfStreamException
+        End If
+
+        ' ReDim takes an upper bound, so the array has Count + 1 slots, and only slots 0 to Count
+        ' - 1 are filled below.
+        ReDim Sounds.Entries(Sounds.Header.Count)
+        For mapnumbitmaps = 0 To Sounds.Header.Count - 1
+            mapReader.BaseStream.Seek(Sounds.Header.Offset + Sounds.Header.Size * mapnumbitmaps, SeekOrigin.Begin)
+            Sounds.Entries(mapnumbitmaps).Name = New String(mapReader.ReadChars(4))
+            Sounds.Entries(mapnumbitmaps).PartCount = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).LodCount = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).ShaderCount = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).MarkerCount = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).Width = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).Height = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).Depth = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).Layers = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).Frames = mapReader.ReadInt16()
+            Sounds.Entries(mapnumbitmaps).Rate = mapReader.ReadInt16()
+            ' The name and ten shorts take 24 bytes, and skipping 4 more puts the reader at byte
+            ' 28 of the entry, where the chunk offset list starts. ImportMapFolder and SaveMap use
+            ' the same +28.
+            mapReader.BaseStream.Seek(4, SeekOrigin.Current)
+
+            mapinternalcount = 0
+            maplocation = 0
+            ' The offset list has no count. It ends at the first 0xFFFFFFFF value.
+            Do Until maplocation = &HFFFFFFFFL
+                maplocation = mapReader.ReadUInt32
+                If maplocation = &HFFFFFFFFL Then Exit Do
+                mapinternalcount += 1
+
+                ' The arrays grow to an upper bound of mapinternalcount, so they always hold one
+                ' slot past the last chunk read.
+                ReDim Preserve Sounds.Entries(mapnumbitmaps).Offsets(mapinternalcount)
+                ReDim Preserve Sounds.Entries(mapnumbitmaps).Sizes(mapinternalcount)
+                ReDim Preserve Sounds.Entries(mapnumbitmaps).Names(mapinternalcount)
+                ReDim Preserve Sounds.Entries(mapnumbitmaps).Indexes.DataPositions(mapinternalcount)
+                ReDim Preserve Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(mapinternalcount)
+                ' This is the file position of the offset just read. WriteBitmapOffsets uses it to
+                ' rewrite the offset in place.
+                Sounds.Entries(mapnumbitmaps).Indexes.DataPositions(mapinternalcount - 1) = fs.Position - 4
+
+                ' The top bits choose the source map, and bit 31 is tested first. For example,
+                ' 0x80001000 becomes offset 0x1000 in the shared map, and 0x40002000 becomes
+                ' 0x2000 in mainmenu.map.
+                If maplocation >= &H80000000L Then
+                    maplocation -= &H80000000L
+                    Sounds.Entries(mapnumbitmaps).Names(mapinternalcount - 1) = "External Shared"
+                ElseIf maplocation >= &H40000000L Then
+                    maplocation -= &H40000000L
+                    Sounds.Entries(mapnumbitmaps).Names(mapinternalcount - 1) = "External Main Menu"
+                Else
+                    Sounds.Entries(mapnumbitmaps).Names(mapinternalcount - 1) = "Internal"
+                End If
+
+                Sounds.Entries(mapnumbitmaps).Offsets(mapinternalcount - 1) = maplocation
+            Loop
+            ' Chunk sizes start at byte 52 of the entry, one Int32 per offset counted above, so
+            ' each size lines up with its offset by index.
+            mapReader.BaseStream.Seek(Sounds.Header.Offset + Sounds.Header.Size * mapnumbitmaps + 52L, SeekOrigin.Begin)
+            For sectioncount = 0 To mapinternalcount - 1
+                Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(sectioncount) = fs.Position
+                Sounds.Entries(mapnumbitmaps).Sizes(sectioncount) = mapReader.ReadInt32()
+            Next
+            Sounds.Entries(mapnumbitmaps).Columns = mapinternalcount
+        Next
+
+        For mapnumsubmaps = 0 To Sounds.Header.Count - 1
+            ReDim Sounds.Entries(mapnumsubmaps).Blocks(Sounds.Entries(mapnumsubmaps).Columns)
+
+            For submapcount = 0 To Sounds.Entries(mapnumsubmaps).Columns - 1
+                mapstring2 = Sounds.Entries(mapnumsubmaps).Names(submapcount)
+                Select Case mapstring2
+                    Case "Internal"
+                        Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(mapReader, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
+
+                    Case "External Shared"
+                        ' Only Campaign and Multiplayer maps are handled here. For any other map
+                        ' type, a shared chunk's Bytes stay unset.
+                        mapstring = Map.MapType
+                        Select Case mapstring
+                            Case "Campaign"
+                                ms = New BinaryReader(New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open))
+                                Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(ms, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
+                                ms.Close() : ms = Nothing
+                            Case "Multiplayer"
+                                mp = New BinaryReader(New FileStream(Map.MapDir & "\shared.map", FileMode.Open))
+                                Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(mp, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
+                                mp.Close() : mp = Nothing
+                        End Select
+
+                    Case "External Main Menu"
+                        me2 = New BinaryReader(New FileStream(Map.MapDir & "\mainmenu.map", FileMode.Open))
+                        Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(me2, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
+                        me2.Close() : me2 = Nothing
+                End Select
+            Next
+        Next
+
+        mapReader.Close() : fs.Close()
+        mapReader = Nothing : fs = Nothing
+
+        If refreshTree Then RebuildTree()
+    End Sub
+
+    ''' <summary>
+    ''' On a bad range this closes the given reader before throwing. When that reader is the main
+    ''' map reader, its stream is closed as well.
+    ''' </summary>
+    Private Shared Function ReadChunk(ByVal reader As BinaryReader, ByVal offset As Long, ByVal size As Integer) As Byte()
+        If size < 0 OrElse offset < 0 OrElse offset + size > reader.BaseStream.Length Then
+            reader.Close()
+            Throw New EndOfStreamException
+        End If
+        reader.BaseStream.Seek(offset, SeekOrigin.Begin)
+        Return reader.ReadBytes(size)
+    End Function
+
+    ''' <summary>
+    ''' With rebuild set, the tree is refilled and selection goes back to the first chunk. Without
+    ''' it, only the detail fields for the current selection are refreshed.
+    ''' </summary>
+    Public Sub RebuildTree(Optional ByVal rebuild As Boolean = True)
+        If rebuild Then
+            SelectedParentTag = 0 : ChunkNumber = 0
+            GetNavigationTree().Nodes.Clear()
+
+            Dim mapnode As New TreeNode
+            Dim mapsubnode As New TreeNode
+            Dim mapforeachbitmap As Integer
+            Dim mapforeachsubmap As Integer
+            For mapforeachbitmap = 0 To Sounds.Header.Count - 1
+                mapsubnode = New TreeNode : mapnode = New TreeNode
+                ' A parent node's Tag holds its bitmap index, and a child's Tag holds its chunk
+                ' index within that bitmap.
+                mapnode.Tag = SelectedParentTag
+                mapnode.Text = "Bitmap " & (mapforeachbitmap + 1).ToString
+                GetNavigationTree().Nodes.Add(mapnode)
+
+                ChunkNumber = 0
+                For mapforeachsubmap = 0 To Sounds.Entries(mapforeachbitmap).Columns - 1
+                    mapsubnode = New TreeNode
+                    mapsubnode.Tag = ChunkNumber
+                    mapsubnode.Text = "Submap " & (mapforeachsubmap + 1).ToString
+                    GetNavigationTree().Nodes(GetNavigationTree().Nodes.IndexOf(mapnode)).Nodes.Add(mapsubnode)
+                    ChunkNumber += 1
+                Next
+                SelectedParentTag += 1
+            Next
+
+            ' The counters served as running indexes while the tree was built. Resetting them
+            ' makes the preview below show bitmap 0.
+            SelectedParentTag = 0 : ChunkNumber = 0
+        Else
+            ' If the selected chunk index is outside the current bitmap's arrays, the fields are
+            ' left unchanged instead of raising an error.
+            Try
+                GetCommentTextBox().Text = Hex(Sounds.Entries(SelectedParentTag).Offsets(ChunkNumber))
+                GetDescriptionTextBox().Text = Sounds.Entries(SelectedParentTag).Sizes(ChunkNumber).ToString
+                GetStatusLabel().Text = "Map: " & Sounds.Entries(SelectedParentTag).Names(ChunkNumber)
+            Catch ex As Exception
+            End Try
+        End If
+
+        GetCaptionLabel().Text = Map.Tags(SelectedTagIndex).Filename
+        UpdatePreview()
+    End Sub
+
+    Public Sub UpdatePreview()
+        Dim bitmap As New TagWriter
+        Dim s As New Object
+        Dim spl As New Object
+        Dim mpl As New Object
+        Dim mm As New Object
+        ' All four map files must open. If any one is missing, the whole preview is skipped
+        ' without a message.
+        Try
+            s = New FileStream(Map.MapFile, FileMode.Open)
+            mm = New FileStream(Map.MapDir & "\mainmenu.map", FileMode.Open)
+            spl = New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open)
+            mpl = New FileStream(Map.MapDir & "\shared.map", FileMode.Open)
+
+            Dim logo As PictureBox = GetLogoPictureBox()
+            bitmap.SetPictureBox(logo)
+            SetLogoPictureBox(logo)
+            ' Sounds.Count holds the tag index passed to LoadBitmaps, not a count.
+            bitmap.LoadBitmap(s, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, mpl, mm, spl)
+            bitmap.ShowBitmap(SelectedParentTag)
+            Sounds.Entries(SelectedParentTag).Thumbnail = GetLogoPictureBox().Image
+            Sounds.Entries(SelectedParentTag).Reference.Text2 = bitmap.GetInfoLabel().Text
+            GetHintLabel().Text = Sounds.Entries(SelectedParentTag).Reference.Text2
+        Catch
+
+        End Try
+        Try
+            s.Close() : s = Nothing
+            mpl.Close() : mpl = Nothing
+            spl.Close() : spl = Nothing
+            mm.Close() : mm = Nothing
+        Catch
+
+        End Try
+        bitmap = Nothing
+    End Sub
+
+    Public Sub ShowPreviewDialog()
+        Dim p As New BitmapPreviewForm
+        Dim bitmap As New TagWriter
+        Dim s As New Object
+        Dim spl As New Object
+        Dim mpl As New Object
+        Dim mm As New Object
+        Try
+            s = New FileStream(Map.MapFile, FileMode.Open)
+            mm = New FileStream(Map.MapDir & "\mainmenu.map", FileMode.Open)
+            spl = New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open)
+            mpl = New FileStream(Map.MapDir & "\shared.map", FileMode.Open)
+
+            bitmap.SetPictureBox(p.PreviewBox)
+            bitmap.LoadBitmap(s, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, mpl, mm, spl)
+            bitmap.ShowBitmap(SelectedParentTag)
+
+            p.ShowDialog()
+        Catch
+
+        End Try
+        Try
+            s.Close() : s = Nothing
+            mpl.Close() : mpl = Nothing
+            spl.Close() : spl = Nothing
+            mm.Close() : mm = Nothing
+        Catch
+
+        End Try
+        bitmap = Nothing
+    End Sub
+
+    Public Sub WriteBitmapRaw(ByVal fileName As String, ByVal bitmapIndex As Integer, ByVal submapIndex As Short)
+        Dim mo As New BinaryWriter(New FileStream(fileName, FileMode.Create))
+        mo.Write(Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
+        mo.Close() : mo = Nothing
+    End Sub
+    ''' <summary>
+    ''' The offsets of one bitmap are 4 bytes apart, starting at its first offset slot, and its
+    ''' sizes follow the same layout from the first size slot.
+    ''' </summary>
+    Public Sub WriteBitmapOffsets(ByVal bitmapIndex As Integer, ByVal submapIndex As Short, ByVal size As Integer, ByVal offset As Integer)
+        Dim fs As New FileStream(Map.MapFile, FileMode.Open)
+        Dim mp As New BinaryWriter(fs)
+
+        mp.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.DataPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
+        ' An offset of zero or less is written as 0xFFFFFFFF, which LoadBitmaps reads as the end
+        ' of the offset list.
+        If offset > 0 Then
+            mp.Write(offset)
+        Else : mp.Write(CByte(255)) : mp.Write(CByte(255)) : mp.Write(CByte(255)) : mp.Write(CByte(255))
+        End If
+
+        mp.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.RawPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
+        mp.Write(size)
+        mp.Close() : fs.Close()
+        mp = Nothing : fs = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Raw files go into a folder named after fileName without its extension, as Bitmap[i][j].raw.
+    ''' SaveMap reads the same names back.
+    ''' </summary>
+    Public Sub ExportBitmaps(ByVal fileName As String, ByVal submaps As Boolean)
+        Dim bm As New BinaryReader(New FileStream(Map.MapFile, FileMode.Open))
+
+        DumpTagMetadata(Sounds.Count, fileName, bm, True)
+
+        bm.Close() : bm = Nothing
+
+        ' Not applies to the whole comparison, so the raw files are written when submaps is False
+        ' or when the first chunk of bitmap 0 is stored inside this map.
+        If Not submaps = True Or Sounds.Entries(0).Names(0) = "Internal" Then
+            Dim spo As String = fileName.Substring(0, fileName.LastIndexOf("."))
+
+            Dim mc As BinaryWriter
+            Dim bitmapcount As Integer
+            Dim submapcount As Integer
+
+            If Not Directory.Exists(spo) Then Directory.CreateDirectory(spo)
+            For bitmapcount = 0 To Sounds.Header.Count - 1
+                For submapcount = 0 To Sounds.Entries(bitmapcount).Columns - 1
+                    mc = New BinaryWriter(New FileStream(spo & "\Bitmap[" & bitmapcount.ToString & "][" & submapcount.ToString & "].raw", FileMode.Create))
+                    mc.Write(Sounds.Entries(bitmapcount).Blocks(submapcount).Bytes)
+                    mc.Close() : mc = Nothing
+                Next
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Each file in the folder is inserted into the map at PointerToIndex, one after another. The
+    ''' header size fields are grown by the same aligned length as the inserted gap, so they stay in
+    ''' step.
+    ''' </summary>
+    Public Sub ImportMapFolder(ByVal fileName As String)
+        Dim foruncompressed As Integer
+        Dim walker As Integer
+        Dim uncompressedbitmaps As Integer
+        Dim subuncompressedbitmaps As Integer
+        Dim seclocation As Integer
+        Dim br As BinaryReader
+        Dim bw As BinaryWriter
+
+        Dim compresseddirectory As String = fileName.Substring(0, fileName.LastIndexOf("."))
+        Dim filesinfolder() As String = Directory.GetFiles(compresseddirectory)
+        Dim dataStream As FileStream
+        Dim readinteger As Integer
+
+        ' Each file lands where the previous one ended, and fileoffsets records where each file
+        ' was placed.
+        Dim nextoffset As Integer = Map.PointerToIndex
+
+        Dim fileoffsets(filesinfolder.Length - 1) As Integer
+
+        For foruncompressed = 0 To filesinfolder.Length - 1
+            AdjustInt32AtOffset(Map.MapFile, 8L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+            AdjustInt32AtOffset(Map.MapFile, 16L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+            ' When the string table is found shifted, two more header fields are grown by the same
+            ' amount.
+            Select Case IsStringTableShifted()
+                Case True
+                    AdjustInt32AtOffset(Map.MapFile, 708L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+                    AdjustInt32AtOffset(Map.MapFile, 368L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+                Case False
+            End Select
+            InsertPaddingAtOffset(Map.MapFile, nextoffset, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+
+            bw = New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
+            br = New BinaryReader(New FileStream(filesinfolder(foruncompressed), FileMode.Open))
+            bw.BaseStream.Seek(nextoffset, SeekOrigin.Begin)
+            bw.Write(br.ReadBytes(CInt(br.BaseStream.Length)))
+            bw.Close() : bw = Nothing
+            br.Close() : br = Nothing
+
+            fileoffsets(foruncompressed) = nextoffset
+            nextoffset += AlignTo512(CInt(FileLen(filesinfolder(foruncompressed))))
+        Next
+
+        dataStream = New FileStream(fileName, FileMode.Open)
+        br = New BinaryReader(dataStream)
+        bw = New BinaryWriter(dataStream)
+
+        Dim sr As StreamReader = New StreamReader(fileName & ".data")
+        Dim s() As String = Split(sr.ReadLine, "|")
+
+        ' The .data lines are pipe-separated as type|offset|position|count. The scan stops at the
+        ' bitmap reflexive at 72 or the structure at 68.
+        Do Until s(1) = "72" And s(0) = "Reflexive" Or s(1) = "68" And s(0) = "Structure"
+            s = Split(sr.ReadLine, "|")
+        Loop
+        Dim offsettobitmapblock As Integer = s(2)
+        Dim countofbitmapelement As Integer = CInt(s(3))
+
+        seclocation = 0
+        uncompressedbitmaps = 0
+        subuncompressedbitmaps = 0
+        readinteger = 0
+        For walker = 0 To fileoffsets.Length - 1
+            ' The slot address is block start + 28 + 116 per bitmap + 4 per chunk slot.
+            br.BaseStream.Seek(offsettobitmapblock + 28 + (116 * uncompressedbitmaps) + (4 * seclocation), SeekOrigin.Begin)
+            readinteger = br.ReadInt32
+            ' A -1 slot ends one bitmap's list. Setting seclocation to -1 means the increment
+            ' below restarts at slot 0 of the next bitmap.
+            If readinteger = -1 Then
+                seclocation = -1
+                uncompressedbitmaps += 1
+            Else
+                bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * uncompressedbitmaps) + (4 * seclocation), SeekOrigin.Begin)
+                bw.Write(fileoffsets(subuncompressedbitmaps))
+                subuncompressedbitmaps += 1
+            End If
+            seclocation += 1
+        Next
+
+        sr.Close()
+        sr = Nothing
+        br.Close() : br = Nothing
+        bw.Close() : bw = Nothing
+        dataStream.Close()
+        dataStream = Nothing
+        filesinfolder = Nothing
+        fileoffsets = Nothing
+
+        Map.Load()
+    End Sub
+    Public Sub SaveMap(ByVal fileName As String, Optional ByVal injectFiles As Boolean = False)
+        Dim tbloffset As Integer
+        Dim offsettobitmapblock As Integer
+        Dim parts() As Object
+        Dim foldername As String = fileName.Substring(0, fileName.LastIndexOf("."))
+        Dim bitmapcount As Integer
+        Dim br As BinaryReader
+        Dim bw As BinaryWriter
+        Dim dataStream As FileStream = New FileStream(fileName, FileMode.Open)
+
+        br = New BinaryReader(dataStream)
+        bw = New BinaryWriter(dataStream)
+
+        Dim sr As StreamReader = New StreamReader(fileName & ".data")
+
+        tbloffset = 0
+        parts = Split(sr.ReadLine, "|")
+        Do Until (parts(1) = "72") And (parts(0) = "Reflexive")
+            parts = Split(sr.ReadLine, "|")
+        Loop
+        offsettobitmapblock = parts(2)
+
+        parts = Nothing
+
+        ' Offset 68 of the exported file holds the bitmap count.
+        br.BaseStream.Seek(68, SeekOrigin.Begin)
+        bitmapcount = br.ReadInt32
+
+        If injectFiles = False Then
+            ' If the file lists more bitmaps than are loaded, the count written back comes from
+            ' CurrentMetaInfo.
+            If bitmapcount > Sounds.Header.Count Then
+                bitmapcount = CurrentMetaInfo.Header.Count
+                bw.BaseStream.Seek(68, SeekOrigin.Begin)
+                bw.Write(bitmapcount)
+            End If
+        End If
+
+        Dim filelengths(1) As Integer
+        If injectFiles = True Then
+            Dim filesinfolder() As String = Directory.GetFiles(foldername & "\")
+            ReDim filelengths(filesinfolder.Length)
+            For f As Integer = 0 To filesinfolder.Length - 1
+                filelengths(f) = CInt(FileLen(filesinfolder(f)))
+            Next
+        End If
+
+        For bitmaploop As Integer = 0 To bitmapcount - 1
+            bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmaploop), SeekOrigin.Begin)
+            Dim writer As Short
+
+            ' The 24 bytes of 0xFF fill all six offset slots, so any slot not written below reads
+            ' as the list terminator.
+            For writer = 1 To 24
+                bw.Write(CByte(255))
+            Next
+
+            bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmaploop), SeekOrigin.Begin)
+
+            If injectFiles = True Then
+                For blockloop As Short = 0 To bitmapcount - 1
+                    tbloffset = 0
+                    ' tbloffset is the total length of the files before this block. For example,
+                    ' with lengths 100 and 200, block 2 goes at EndOfFile + 300.
+                    For tbl As Short = 0 To blockloop - 1
+                        tbloffset += filelengths(tbl)
+                    Next
+                    bw.Write(Map.EndOfFile + tbloffset)
+                Next
+            Else
+                For submaploop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
+                    bw.Write(CInt(Sounds.Entries(bitmaploop).Offsets(submaploop)))
+                Next
+            End If
+        Next
+
+        sr.Close() : sr = Nothing
+
+        ' The exported file is closed before the chunk data is copied into the map.
+        br.Close() : br = Nothing
+        bw.Close() : bw = Nothing
+        dataStream.Close() : dataStream = Nothing
+
+        For bitmapindex As Integer = 0 To bitmapcount - 1
+            If injectFiles = True Then
+                For blockloop As Short = 0 To bitmapcount - 1
+                    tbloffset = 0
+                    For tbl As Short = 0 To blockloop - 1
+                        tbloffset += filelengths(tbl)
+                    Next
+                    CopyFileIntoMap(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & blockloop.ToString & "].raw", Map.EndOfFile + tbloffset)
+                    UpdateFileSize()
+                Next
+            Else
+                For submapcount As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
+                    InjectChunkData(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & submapcount.ToString & "].raw", bitmapindex, submapcount)
+                Next
+            End If
+        Next
+
+        ' The metadata is written back only after the chunk data is in place, and LoadBitmaps then
+        ' rereads the new offsets and sizes.
+        WriteMetadataToMap(Sounds.Count, fileName, False)
+
+        ' The tag text is saved here because LoadMap and the tree selection below replace it.
+        Dim oldmtxt As String = GetTagTextBox().Text
+
+        LoadBitmaps(Sounds.Count, True)
+
+        If injectFiles = True Then
+            LoadMap(Map.MapFile, False)
+
+            GetTagTree().SelectedNode = Map.Tags(Sounds.Count).Node
+            GetTagTextBox().Text = oldmtxt
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Each byte is moved by 127 - level and clamped to 0 to 255. Level 127 leaves the data
+    ''' unchanged, and level 100 adds 27, so a byte of 240 becomes 255.
+    ''' </summary>
+    Public Sub AdjustBrightness(ByVal level As Integer)
+        Dim fs As New FileStream(Map.MapFile, FileMode.Open)
+        Dim br As New BinaryReader(fs)
+        Dim bw As New BinaryWriter(fs)
+        Dim ted As Byte
+
+        For Each bitmapsub As BitmapEntry In Sounds.Entries
+            Dim l As Integer
+            For l = 0 To bitmapsub.Columns - 1
+                Dim m As Integer
+                For m = 0 To bitmapsub.Sizes(l)
+                    ' The reader and writer share one stream, so the position is set again before
+                    ' both the read and the write.
+                    br.BaseStream.Seek(bitmapsub.Offsets(l) + m, SeekOrigin.Begin)
+                    ted = br.ReadByte
+                    bw.BaseStream.Seek(bitmapsub.Offsets(l) + m, SeekOrigin.Begin)
+                    ' Exactly one of the three tests is true, so each position is written once.
+                    If ted + (127 - level) <= 0 Then bw.Write(CByte(0))
+                    If ted + (127 - level) >= 255 Then bw.Write(CByte(255))
+                    If ted + (127 - level) > 0 And ted + (127 - level) < 255 Then bw.Write(CByte(ted + (127 - level)))
+                Next
+            Next
+        Next
+        br.Close()
+        br = Nothing
+
+        bw.Close()
+        bw = Nothing
+        fs.Close()
+        fs = Nothing
+    End Sub
+End Class
