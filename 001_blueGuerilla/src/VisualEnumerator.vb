@@ -34,14 +34,20 @@ Partial Public Class VisualEnumerator
 
     ''' <summary>
     ''' Returns the first member whose Text matches the selection; no match or nothing selected
-    ''' reads 0.
+    ''' reads 0. Setting selects the member with that Value, or nothing when none has it.
     ''' </summary>
-    ReadOnly Property Value() As Integer
+    Property Value() As Integer
         Get
             For i = 0 To m_Members.Length - 1
                 If cmbEnum.Text = m_Members(i).Text Then Return m_Members(i).Value
             Next
         End Get
+        Set(ByVal value As Integer)
+            cmbEnum.SelectedIndex = -1
+            For i = 0 To m_Members.Length - 1
+                If m_Members(i).Value = value And m_Members(i).Text <> "" Then cmbEnum.SelectedIndex = cmbEnum.Items.IndexOf(m_Members(i).Text) : Exit For
+            Next
+        End Set
     End Property
 
     ''' <summary>

@@ -621,12 +621,12 @@ Public Class VisualReflexive
         Else
             BR.BaseStream.Seek(iFirstStruct.Offset + (CInt(cmbBlock.Text) * ipFileSize), SeekOrigin.Begin)
         End If
-        hexa.txtBox.Text = ""
+        hexa.rtbHex.Text = ""
         For i As Integer = 1 To ipFileSize / 4
             ' Hex drops leading zeros and the word was read little-endian, so the padding and pair
             ' swap show the bytes in file order. Bytes 01 02 03 04 read as &H04030201 and print as
             ' "01020304".
-            hexa.txtBox.Text &= (Endian(ReverseFix(Hex(BR.ReadInt32))) & " ")
+            hexa.rtbHex.Text &= (Endian(ReverseFix(Hex(BR.ReadInt32))) & " ")
         Next
         BR.Close()
         BR = Nothing

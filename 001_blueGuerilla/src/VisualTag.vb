@@ -26,8 +26,8 @@ Public Class VisualTag
         nlTag = msXML.ChildNodes
 
         'Add the Main structure to the tabcontrol
-        vrxMain.TabCon.Items.Add("Main")
-        vrxMain.TabCon.SelectedIndex = 0
+        vrxMain.cmbBlock.Items.Add("Main")
+        vrxMain.cmbBlock.SelectedIndex = 0
         ' Kept disabled while the view is built, then enabled again.
         vrxMain.Enabled = False
         Dim tAttrib As Xml.XmlAttributeCollection = nlTag(0).Attributes

@@ -64,6 +64,7 @@ Public Class Functions
         Enum HaloFormat
             Halo1 = 1
             Halo2 = 2
+            Trial = 3
         End Enum
 
 #End Region
