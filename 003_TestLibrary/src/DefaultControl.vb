@@ -23,7 +23,7 @@ Public Class DefaultControl
         Show = True
         ' The relative path resolves against the working directory, and the Bitmap constructor
         ' throws if the file is missing.
-        Picture = New Bitmap("Images\folder.ico")
+        Picture = New Bitmap("Images/folder.ico")
     End Sub
     Public Sub TagChanged(ByVal iTag As Integer) Implements Plugin_Interface.IPluginLibrary.TagChanged
         ' LibraryLoad must run first, because Map.Tags is indexed here.

@@ -340,7 +340,7 @@ Public Class Xapien
             StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size = 16
             ' Collision entries are 64 bytes apart and their vertex reflexive sits 56 bytes in.
             ' For example, entry 2 is read at Offset + 128 + 56.
-            rD.BaseStream.Seek((StructureBsp(IIndexer).CollisionBspReflexive.Offset + (StructureBsp(IIndexer).CollisionBspReflexive.Size * index1)) + StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Location + m_MapStruct.Bsp(VertexCount).Offset, SeekOrigin.Begin)
+            rD.BaseStream.Seek((StructureBsp(IIndexer).CollisionBspReflexive.Offset + (StructureBsp(IIndexer).CollisionBspReflexive.Size * index1)) + StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Location + m_MapStruct.Bsp(IIndexer).Offset, SeekOrigin.Begin)
             StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count = ReadEntryCount(rD, StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size)
             StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Offset = rD.ReadInt32 - m_MapStruct.Bsp(IIndexer).Magic
             ' Running total across entries, stored as CollisionVertexCount.
@@ -348,8 +348,8 @@ Public Class Xapien
             ReDim StructureBsp(IIndexer).CollisionBsp(index1).Vertices(StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count)
             For index2 As Integer = 0 To StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count - 1
                 ' Vertices are 16 bytes apart and the first 12 bytes are X, Y and Z. For example,
-                ' vertex 3 starts at Offset + 48.
-                rD.BaseStream.Seek(StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Offset + (StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size * index2), SeekOrigin.Begin)
+                ' vertex 3 starts at Offset + 48, past the section's own offset.
+                rD.BaseStream.Seek(StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Offset + (StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size * index2) + m_MapStruct.Bsp(IIndexer).Offset, SeekOrigin.Begin)
                 StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).X = rD.ReadSingle
                 StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).Y = rD.ReadSingle
                 StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).Z = rD.ReadSingle
