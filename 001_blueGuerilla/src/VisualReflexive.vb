@@ -615,11 +615,12 @@ Public Class VisualReflexive
     Private Sub btnView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnView.Click
         Dim hexa As New VisualHexBox
         Dim BR As New BinaryReader(New FileStream(ipCurrentMap.MapFile, FileMode.Open))
-        ' "Main" stands for the root block, which has no repeats, so no stride is added.
+        ' "Main" stands for the root block, the tag's own metadata, which has no repeats. Repeats
+        ' sit where ReadStruct reads them, so sbsp adds MetaOffset back.
         If cmbBlock.Text = "Main" Then
-            BR.BaseStream.Seek(iFirstStruct.Offset, SeekOrigin.Begin)
+            BR.BaseStream.Seek(ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, SeekOrigin.Begin)
         Else
-            BR.BaseStream.Seek(iFirstStruct.Offset + (CInt(cmbBlock.Text) * ipFileSize), SeekOrigin.Begin)
+            BR.BaseStream.Seek(iFirstStruct.Offset + (CInt(cmbBlock.Text) * ipFileSize) + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)), SeekOrigin.Begin)
         End If
         hexa.rtbHex.Text = ""
         For i As Integer = 1 To ipFileSize / 4

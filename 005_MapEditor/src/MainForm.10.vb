@@ -5,7 +5,7 @@ Partial Public Class MainForm
 
     'Variables for sound viewing/editing
 
-    Private Sub ExportTexture(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExportTexture(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveTexture.Click
         'Simple texture chunk saving method.
 
         Dim Stuff As New TagWriter
@@ -58,7 +58,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ImportTexture(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ImportTexture(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInjectTexture.Click
         'Simple texture chunk injection method.
 
         Dim Stuff As New TagWriter
@@ -128,7 +128,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub GenerateMipChunks(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub GenerateMipChunks(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveBitmapLod.Click
         Dim Permutation As Integer = GetChunkTrackBar().Value
         Dim SoundIndex As Integer
         Dim Width As Integer

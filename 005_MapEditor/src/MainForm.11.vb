@@ -658,7 +658,7 @@ Good:
     End Sub
 
 
-    Private Sub OnBspMagicChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnBspMagicChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtBspMagic.TextChanged
         Dim w As New IO.BinaryWriter(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
         ' BSP table entries are 68 bytes apart, with Magic at byte 8.
         w.BaseStream.Seek(Map.BspOffset + 8 + (_currentBspIndex * 68), IO.SeekOrigin.Begin)

@@ -5,7 +5,7 @@ Imports Functions.Functions
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub SaveBspSize(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveBspSize(ByVal sender As Object, ByVal e As EventArgs) Handles txtBspSize.TextChanged
 
         Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 
@@ -22,7 +22,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub SaveBspOffset(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveBspOffset(ByVal sender As Object, ByVal e As EventArgs) Handles txtBspOffset.TextChanged
 
         Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 
@@ -38,7 +38,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub InjectMetadata(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub InjectMetadata(ByVal sender As Object, ByVal e As EventArgs) Handles btnInjectBsp.Click
 
         GetOpenDialog().Title = "Select the file to inject."
         GetOpenDialog().Filter = "Binary Metadata|*.meta|All Files|*.*"
@@ -307,7 +307,7 @@ Partial Public Class MainForm
 
                         ' Tags with no XML entry are collected and shown in the list when all tags
                         ' are done.
-                        unreferencedList.GetListTree().Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
+                        unreferencedList.ListTree.Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
 
                     Else
 
@@ -341,7 +341,7 @@ Partial Public Class MainForm
 
                     If entryIndex = -1 Then
 
-                        unreferencedList.GetListTree().Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
+                        unreferencedList.ListTree.Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
 
                     Else
 
@@ -369,7 +369,7 @@ Partial Public Class MainForm
 
                     If entryIndex = -1 Then
 
-                        unreferencedList.GetListTree().Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
+                        unreferencedList.ListTree.Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
 
                     Else
 
@@ -396,7 +396,7 @@ Partial Public Class MainForm
 
                     If entryIndex = -1 Then
 
-                        unreferencedList.GetListTree().Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
+                        unreferencedList.ListTree.Nodes.Add(Map.Tags(tagNumber).TagType & " -- " & Map.Tags(tagNumber).Filename)
 
                     Else
 
@@ -574,7 +574,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnLoadStructuralDataClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnLoadStructuralDataClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuReReference.Click
 
         GetOpenDialog().FileName = Map.Title & ".xml"
         GetOpenDialog().Filter = "Xml Document (*.xml)|*.xml|All Files (*.*)|*.*"
@@ -584,7 +584,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnSaveStructuralDataClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnSaveStructuralDataClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuExportStructureXml.Click
 
         GetSaveDialog().FileName = Map.Title & ".xml"
         GetSaveDialog().Filter = "Xml Document (*.xml)|*.xml|All Files (*.*)|*.*"
@@ -610,7 +610,7 @@ Partial Public Class MainForm
     End Function
 
    'Try to build a tag and insert it back into the map.
-    Private Sub OnBuildTagsClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnBuildTagsClick(ByVal sender As Object, ByVal e As EventArgs) Handles lblRandomBox.Click
 
         ' When checked, the tag is built together with its references. Otherwise only the single
         ' tag is inserted.
@@ -639,7 +639,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnShiftStringsClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnShiftStringsClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuShiftStrings.Click
 
         ' The shift runs only once. A second run would copy the table again.
         If IsStringTableShifted() = False Then        'Shift strings?

@@ -288,6 +288,9 @@ Partial Public Class MainForm
         End If
         paths(0) = tagPath
 
+        ' LoadTagInfos reads the Coconuts.meta that this writes.
+        BackupTagData()
+
         ' This first list only drives the bitmap folder imports and is then dropped.
         ' LoadTagInfos also adds one to count.
         tags = LoadTagInfos(paths, count, False)
@@ -298,8 +301,6 @@ Partial Public Class MainForm
         tags = Nothing
         tags = Nothing
         paths = Nothing
-
-        BackupTagData()
 
         'Build the requested tag
         Dim buildPaths(1) As String

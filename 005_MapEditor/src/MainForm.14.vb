@@ -33,11 +33,11 @@ Partial Public Class MainForm
         Public AvgBytesPerSec As Integer
         Public BlockAlign As Short
 
-        Public Sub Initialize(ByVal dataSize As Integer, ByVal channelCount As Integer, Optional ByVal sampleRate As Integer = 44100)
+        Public Sub SetFormat(ByVal dataSize As Integer, ByVal channelCount As Integer, Optional ByVal sampleRate As Integer = 44100)
             Riff = "RIFF"
             Wave = "WAVE"
             Fmt = "fmt "
-            ' FormatLength 20 matches the bytes Write emits from FormatTag through
+            ' FormatLength 20 matches the bytes WriteHeader emits from FormatTag through
             ' SamplesPerBlock.
             FormatLength = 20
             FormatTag = 105
@@ -63,7 +63,7 @@ Partial Public Class MainForm
         ''' would add, so each tag must be four characters. The whole header is 48 bytes, and Read
         ''' must keep this same field order.
         ''' </summary>
-        Public Sub Write(ByRef bw As System.IO.BinaryWriter)
+        Public Sub WriteHeader(ByRef bw As System.IO.BinaryWriter)
             Dim i As Integer
             For i = 1 To Riff.Length
                 bw.BaseStream.WriteByte(CByte(Asc(Mid(Riff, i, 1))))
@@ -189,7 +189,7 @@ Partial Public Class MainForm
     End Structure
 
     Public Structure NamedRef
-        Public Name As String
+        Public Text2 As String
         Public Index As Integer
         Public Size As Integer
     End Structure
@@ -280,8 +280,8 @@ Partial Public Class MainForm
     End Structure
 
     Public Structure FaceIndexes
-        Public Starts() As Integer
-        Public Counts() As Integer
+        Public DataPositions() As Integer
+        Public RawPositions() As Integer
     End Structure
 
     Public Structure ExportOptions
@@ -451,7 +451,7 @@ Partial Public Class MainForm
         Next tmp
     End Sub
 
-    Private Sub OnShowViewerClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShowViewerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVE.Click
         MapBrowser = Nothing
         MapBrowser = New StatusPanel
 
@@ -500,11 +500,11 @@ Partial Public Class MainForm
         frmImportRMD.ShowDialog()
         If frmImportRMD.BuildRequested Then
             ' The combo text must match exactly; only this one format builds.
-            Select Case frmImportRMD.FormatCombo.Text
+            Select Case frmImportRMD.cmbFormat.Text
                 Case "Halo, Xbox"
                     ' The dialog's scenario, globals and soul paths map to BuildMap's first three
                     ' parameters in that order.
-                    BuildMap(frmImportRMD._scenarioPath, frmImportRMD._globalsPath, frmImportRMD._soulPath, frmImportRMD.FilenameLabel.Text, frmImportRMD.DiagnosticCheck.Checked)
+                    BuildMap(frmImportRMD._scenarioPath, frmImportRMD._globalsPath, frmImportRMD._soulPath, frmImportRMD.lblFilename.Text, frmImportRMD.chkDiagnosticMode.Checked)
                 Case Else
                     MsgBox("Unsupported map build format.", MsgBoxStyle.Critical, "Nice try...")
             End Select
@@ -539,7 +539,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnOpenMapClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnOpenMapClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRebuildMap.Click
         OpenMapBuildDialog()
     End Sub
 

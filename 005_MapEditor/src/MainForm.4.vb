@@ -92,12 +92,12 @@ Partial Public Class MainForm
     ''' fileName must contain a backslash, since the directory is cut at its last one. The map
     ''' needs at least one tag, because tag 0 supplies displayed offsets.
     ''' </summary>
-    Public Sub LoadMap(ByVal fileName As String, Optional ByVal computeChecksum As Boolean = False)
+    Public Sub LoadMap(ByVal fileName As String, Optional ByVal doChecksum As Boolean = False)
         ' Lets pending paints run, such as the closed open dialog, before the load blocks the
         ' UI.
         Application.DoEvents()
         Map.MapFile = fileName
-        Map.MapDir = fileName.Substring(0, fileName.LastIndexOf("\"))
+        Map.MapDir = fileName.Substring(0, fileName.LastIndexOfAny("\/".ToCharArray))
         Map.Load()
         PopulateTagTree(Map.Tree)
         ' Adding 2^32 shows a negative magic as its unsigned 32-bit value, so -1 shows as
@@ -120,7 +120,7 @@ Partial Public Class MainForm
             GetFormatLabel().Text = "Hash - 0x" & Hex(Map.Hash)
             ' The checksum is only computed on request. Opening from the dialog never passes
             ' True, so the label reads Unknown there.
-            If computeChecksum Then
+            If doChecksum Then
                 ComputeChecksum()
                 GetAuthorLabel().Text = "Checksum - 0x" & Hex(Map.Checksum)
             Else
@@ -165,7 +165,7 @@ Partial Public Class MainForm
         combo.SelectedIndex = 0
     End Sub
 
-    Private Sub OnOpenMapClicked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnOpenMapClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileOpen.Click
         GetOpenDialog().Title = "Select a map to open."
 
         GetOpenDialog().Filter = "Halo 2 Map|*.map|All Files|*.*"

@@ -7,7 +7,7 @@ Imports Xml_Library
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub SaveSwaps(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SaveSwaps(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSwap.Click
         Dim writer As BinaryWriter
         ' FileMode.Open requires the map file to exist. All branches seek and overwrite in place.
         Dim stream As New FileStream(Map.MapFile, FileMode.Open)
@@ -107,7 +107,7 @@ Partial Public Class MainForm
         writer = Nothing
         stream = Nothing
     End Sub
-    Private Sub LoadSelectedItem(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub LoadSelectedItem(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstDependency.Click
         ' Any error, such as no focused item or text without " - ", is skipped silently. The
         ' combos are left as far as they were filled.
         On Error Resume Next
@@ -127,11 +127,11 @@ Partial Public Class MainForm
             End If
         End If
     End Sub
-    Private Sub ApplyFieldEdit(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ApplyFieldEdit(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSwapTag.SelectedIndexChanged
         ' Refills the name combo with tags of the type now chosen.
         FillComboByTagType(GetStyleComboBox(), GetLayoutComboBox().Text)
     End Sub
-    Private Sub EnableDependencyMode(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub EnableDependencyMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radDependency.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = True
         GetCancelButton().Text = "Swap Dependency"
@@ -141,7 +141,7 @@ Partial Public Class MainForm
         FillComboByTagType(GetStyleComboBox(), GetLayoutComboBox().Text)
         ReloadMetadata()
     End Sub
-    Private Sub EnableLoneIdMode(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub EnableLoneIdMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radLoneID.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = True
         GetCancelButton().Text = "Swap LoneID"
@@ -151,7 +151,7 @@ Partial Public Class MainForm
         FillComboByTagType(GetStyleComboBox(), GetLayoutComboBox().Text)
         ReloadMetadata()
     End Sub
-    Private Sub EnableReflexiveMode(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub EnableReflexiveMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radReflexive.Click
         SetEditorVisible(True)
         ' Single-select because the reflexive and script branches of SaveSwaps write only to
         ' FocusedItem.
@@ -161,7 +161,7 @@ Partial Public Class MainForm
         GetLayoutComboBox().Enabled = True
         ReloadMetadata()
     End Sub
-    Private Sub EnableReferenceSwapMode(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub EnableReferenceSwapMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radScriptReference.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = False
         GetCancelButton().Text = "Swap Reference"
@@ -175,7 +175,7 @@ Partial Public Class MainForm
         GetItemsListView().Visible = isVisible
         GetCancelButton().Visible = isVisible
     End Sub
-    Private Sub NullSelectedReferences(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NullSelectedReferences(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNull.Click
         Dim writer As BinaryWriter
         Dim stream As New FileStream(Map.MapFile, FileMode.Open)
         writer = New BinaryWriter(stream)
@@ -221,12 +221,12 @@ Partial Public Class MainForm
         writer = Nothing
         stream = Nothing
     End Sub
-    Private Sub NavigateToTag(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NavigateToTag(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFind.Click
         ' Item text has the form "type - name". The first 4 characters are the type, and the name
         ' starts at index 7, after the type and " - ".
         GetTagTree().SelectedNode = Map.Tags(FindTagIndex(GetItemsListView().FocusedItem.Text.Substring(0, 4), GetItemsListView().FocusedItem.Text.Substring(7))).Node
     End Sub
-    Private Sub ToggleEditMode(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToggleEditMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuInvsDepMode.Click
         ' Each state is flipped rather than set, so the three stay in step only if they started in
         ' step.
         GetEditModeMenuItem().Checked = Not GetEditModeMenuItem().Checked
@@ -234,7 +234,7 @@ Partial Public Class MainForm
         GetCancelButton().Enabled = Not GetCancelButton().Enabled
         ReloadMetadata()
     End Sub
-    Private Sub SelectUnknownReferences(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SelectUnknownReferences(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNullAll.Click
         Dim itemIndex As Integer
         ' The selection is overwritten so that NullSelectedReferences below nulls exactly the
         ' "Unknown Reference" items.
@@ -248,7 +248,7 @@ Partial Public Class MainForm
         NullSelectedReferences(sender, e)
         MsgBox("Complete.", MsgBoxStyle.Information, "Good News")
     End Sub
-    Private Sub NullFfEntries(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NullFfEntries(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDefuck.Click
         Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
         Dim itemIndex As Integer
         For itemIndex = 0 To GetItemsListView().Items.Count - 1
@@ -264,7 +264,7 @@ Partial Public Class MainForm
         writer = Nothing
         MsgBox("Complete.", MsgBoxStyle.Information, "Good News")
     End Sub
-    Private Sub ShowReflexiveDataAtOffset(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowReflexiveDataAtOffset(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAdvReflexive.Click
         Dim offset As Integer = CInt(GetItemsListView().FocusedItem.Tag.Offset)
         Dim tagIndex As Integer
         For tagIndex = 0 To Map.TagCount - 1
@@ -276,7 +276,7 @@ Partial Public Class MainForm
             End If
         Next tagIndex
     End Sub
-    Private Sub ResetMapView(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ResetMapView(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileClose.Click
         System.Windows.Forms.Application.DoEvents()
         Map.Tags = Nothing
         ' A (0) bound gives a one-element array, not an empty one.
@@ -289,13 +289,13 @@ Partial Public Class MainForm
         GetMainXPander().Visible = False
         GetDetailXPander().Visible = False
     End Sub
-    Private Sub ExitApplication(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExitApplication(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileExit.Click
         System.Windows.Forms.Application.DoEvents()
         Me.Close()
     End Sub
     Private Sub NoOpHandler(ByVal sender As Object, ByVal e As System.EventArgs)
     End Sub
-    Private Sub TreeNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trwTagViewer.AfterSelect
         ' Nodes whose Tag is not numeric carry no tag index and are ignored.
         If IsNumeric(e.Node.Tag) Then
             System.Windows.Forms.Application.DoEvents()
@@ -472,7 +472,7 @@ Partial Public Class MainForm
         writer = Nothing
         fileStream = Nothing
     End Function
-    Private Sub SaveCurrentTag(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SaveCurrentTag(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveTagInfo.Click
         System.Windows.Forms.Application.DoEvents()
         WriteTagType(SelectedTagIndex, GetTagComboBox().Text)
         WriteTagFilename(SelectedTagIndex, GetTagTextBox().Text)
@@ -482,7 +482,7 @@ Partial Public Class MainForm
         ' written.
         LoadMap(Me.Map.MapFile, False)
     End Sub
-    Private Sub RenameTagFile(ByVal sender As Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs)
+    Private Sub RenameTagFile(ByVal sender As Object, ByVal e As System.Windows.Forms.NodeLabelEditEventArgs) Handles trwTagViewer.AfterLabelEdit
         Dim newLabel As String = e.Label
         If (GetRenameMenuItem().Checked) Then
             If (IsNumeric(GetTagTree().SelectedNode.Tag)) Then
@@ -501,7 +501,7 @@ Partial Public Class MainForm
             End If
         End If
     End Sub
-    Private Sub RecalculateChecksum(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RecalculateChecksum(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuChecksums.Click
         ComputeChecksum()
         ' Hash is copied from Checksum first, so the label and message show the value just
         ' computed.

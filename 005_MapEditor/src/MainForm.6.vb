@@ -7,7 +7,7 @@ Partial Public Class MainForm
 #End Region
 
 #Region " Events "
-    Private Sub OnCompileClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnCompileClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCompiler.Click
         With CType(GetOpenDialog(), FileDialog)
             .Title = "Select the high-level file to compile."
             .Filter = "Binary Metadata|*.meta|All Files|*.*"
@@ -28,13 +28,13 @@ Partial Public Class MainForm
         End With
     End Sub
 
-    Private Sub OnShowSettingsClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnShowSettingsClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAbout.Click
         Dim about As New AboutForm
         about.ShowDialog()
         about = Nothing
     End Sub
 
-    Private Sub OnEditTagClick(ByVal sender As Object, ByVal e As EventArgs) 'Tag Editor
+    Private Sub OnEditTagClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuBlueGuerilla.Click 'Tag Editor
         ' Tag types containing "<fx>" are looked up with "_fx_" instead, because '<' and '>'
         ' cannot appear in Windows file names.
         If System.IO.File.Exists(Application.StartupPath & "\Tag Templates\" & Replace(Map.Tags(SelectedTagIndex).TagType, "<fx>", "_fx_") & ".xml") Then
@@ -47,27 +47,27 @@ Partial Public Class MainForm
         End If
     End Sub
 
-    Private Sub OnToggleSortedClick(ByVal sender As Object, ByVal e As EventArgs) 'Alphabetize Items
+    Private Sub OnToggleSortedClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAlphabetize.Click 'Alphabetize Items
         GetSortMenuItem().Checked = Not GetSortMenuItem().Checked
         GetTagTree().Sorted = Not GetTagTree().Sorted
         If Map.MapFile <> "" Then LoadMap(Map.MapFile, False)
     End Sub
 
-    Private Sub OnEnableLabelEditClick(ByVal sender As Object, ByVal e As EventArgs) 'Item Renaming
+    Private Sub OnEnableLabelEditClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSbTagType.Click 'Item Renaming
         GetDisableRenameMenuItem().Checked = False
         GetEnableRenameMenuItem().Checked = True
         GetTagTree().LabelEdit = True
         If Map.MapFile <> "" Then LoadMap(Map.MapFile, False)
     End Sub
 
-    Private Sub OnDisableLabelEditClick(ByVal sender As Object, ByVal e As EventArgs) 'Disable Renaming
+    Private Sub OnDisableLabelEditClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSbFolders.Click 'Disable Renaming
         GetEnableRenameMenuItem().Checked = False
         GetDisableRenameMenuItem().Checked = True
         GetTagTree().LabelEdit = False
         If Map.MapFile <> "" Then LoadMap(Map.MapFile, False)
     End Sub
 
-    Private Sub OnSetDefaultEditorClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnSetDefaultEditorClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDefaultEditor.Click
         Select Case MsgBox("Are you sure you want to set ADI as your default map editor?", MsgBoxStyle.YesNo, "ADI")
             ' 6 is the value MsgBox returns for Yes.
             Case Is = 6
@@ -87,17 +87,17 @@ Partial Public Class MainForm
         End Select
     End Sub
 
-    Private Sub OnOpenMapInfoClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnOpenMapInfoClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSSE.Click
         Dim Check As New MapInfoForm(Map)
         Check.Show()
         Check = Nothing
     End Sub
 
-    Private Sub OnReloadClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnReloadClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuZeroPad.Click
         PadMapWithZeros()
     End Sub
 
-    Private Sub OnOpenXapienClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnOpenXapienClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuXapien.Click
         Dim StupidString As Object = Me.Text
         ' The title is saved and restored around the modal Xapien dialog while this form is
         ' hidden.
@@ -113,7 +113,7 @@ Partial Public Class MainForm
         Me.Text = StupidString
     End Sub
 
-    Private Sub OnLoadMapClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnLoadMapClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddRawToEnd.Click
         With CType(GetOpenDialog(), FileDialog)
             .Filter = "Binary Metadata|*.meta"
             If .ShowDialog = DialogResult.OK Then
@@ -122,7 +122,7 @@ Partial Public Class MainForm
         End With
     End Sub
 
-    Private Sub OnFindLocationClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnFindLocationClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFindLocation.Click
         ' The input is read as hex, so "800" means 0x800; text that is not hex makes CInt throw.
         Dim SomethingStupid As Integer = CInt("&H" & InputBox("Where is the location (in hex) to decypher?", "Location Finder", "800"))
         Dim j As Integer
@@ -221,9 +221,10 @@ Partial Public Class MainForm
 
     ''' <summary>
     ''' The first two lines of the data file are the Filename and TagType headers. Every later line
-    ''' is applied until an empty line or the end of the file.
+    ''' is applied until an empty line or the end of the file. When tags is given, tagIndex indexes
+    ''' it instead of Map.Tags, and tag references are looked up among its first count tags first.
     ''' </summary>
-    Public Sub InjectMetadata(ByVal tagIndex As Integer, ByVal dataFile As String, ByRef stream As FileStream, Optional ByVal nullMissingRefs As Boolean = False, Optional ByVal showReport As Boolean = False)
+    Public Sub InjectMetadata(ByVal tagIndex As Integer, ByVal dataFile As String, ByRef stream As FileStream, Optional ByVal nullMissingRefs As Boolean = False, Optional ByVal showReport As Boolean = False, Optional ByVal tags() As Functions.Functions.TagInfoStruct = Nothing, Optional ByVal count As Integer = 0, Optional ByVal buildStringReferences As Boolean = False)
         Dim Reader As New StreamReader(dataFile)
         Dim Writer As New BinaryWriter(stream)
         Dim Information As New BoundsInts
@@ -233,16 +234,17 @@ Partial Public Class MainForm
         ' A "Magic" line can change MapMagic for the lines that follow it, so the original value
         ' is kept here and restored after the loop.
         Dim JustASimpleVariable As Long = Map.MapMagic
+        Dim MetaOffset As Long = If(tags Is Nothing, Map.Tags(tagIndex).MetaOffset, tags(tagIndex).MetaOffset)
         Do While (Not TheReflexive(0) = "")
             ' Every line except "Magic" must carry an integer byte offset in field 1, because the
             ' write position is set before the kind is known.
-            If Not TheReflexive(0) = "Magic" Then Writer.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + CInt(TheReflexive(1)), SeekOrigin.Begin)
+            If Not TheReflexive(0) = "Magic" Then Writer.BaseStream.Seek(MetaOffset + CInt(TheReflexive(1)), SeekOrigin.Begin)
             Select Case TheReflexive(0)
                 Case Is = "Magic"
                     If L(1) = "sbsp" Then
                         ' The new magic is the given value minus the tag's meta offset. For
                         ' example, 0x5000 with a MetaOffset of 0x1000 gives 0x4000.
-                        Map.MapMagic = CType(CLng(TheReflexive(1)) - Map.Tags(tagIndex).MetaOffset, Long)
+                        Map.MapMagic = CType(CLng(TheReflexive(1)) - MetaOffset, Long)
                         'Now we need to change the Bsp magic for that tag.
                         MsgBox("Don't forget to change the Bsp magic for this tag! It should now be " & TheReflexive(1) & ".", MsgBoxStyle.Information, "Bsp Magic")
                     End If
@@ -251,13 +253,13 @@ Partial Public Class MainForm
                     ' MaxZ field counts the lines written successfully. The report compares each
                     ' pair.
                     Information.MinY += 1
-                    Writer.Write(CType(Map.MapMagic + Map.Tags(tagIndex).MetaOffset + CInt(TheReflexive(2)), Integer))
+                    Writer.Write(CType(Map.MapMagic + MetaOffset + CInt(TheReflexive(2)), Integer))
                     Information.MaxY += 1
                 Case Is = "Structure"
                     Information.MinY += 1
                     ' A "Structure" pointer is written 4 bytes past the recorded offset.
                     Writer.BaseStream.Seek(4, SeekOrigin.Current)
-                    Writer.Write(CType(Map.MapMagic + Map.Tags(tagIndex).MetaOffset + CInt(TheReflexive(2)), Integer))
+                    Writer.Write(CType(Map.MapMagic + MetaOffset + CInt(TheReflexive(2)), Integer))
                     Information.MaxY += 1
                 Case Is = "BspReflexive"
                     ' Nothing is written and MaxY is not raised, so any "BspReflexive" line makes
@@ -273,6 +275,7 @@ Partial Public Class MainForm
                         For i = 0 To Map.ScriptRefCount
                             If Map.Scripts(i) = TheReflexive(2) Then StringLibraryLocation = i
                         Next
+                        If StringLibraryLocation = -1 And buildStringReferences Then StringLibraryLocation = AppendScript(TheReflexive(2), Writer)
                         If Not StringLibraryLocation = -1 Then
                             Writer.Write(CShort(StringLibraryLocation))
                             ' The length goes in the high byte of the second short. For example, a
@@ -292,7 +295,7 @@ Partial Public Class MainForm
                     Information.MinX += 1
                     Try
                         'Lets fix this
-                        Writer.Write(CInt(Map.Tags(FindTagIndex(TheReflexive(3), TheReflexive(2))).Identifier))
+                        Writer.Write(CInt(If(FindIdentifier(TheReflexive(2), TheReflexive(3), tags, count), Map.Tags(FindTagIndex(TheReflexive(3), TheReflexive(2))).Identifier)))
                         Information.MaxX += 1
                     Catch
                         If TheReflexive(3) = "bitm" Or TheReflexive(3) = "snd!" Or TheReflexive(3) = "mode" Or TheReflexive(3) = "PMOD" Or nullMissingRefs = True Then
@@ -305,6 +308,19 @@ Partial Public Class MainForm
                             Writer.Write(CInt(GetIdentifierByTagType(TheReflexive(3))))
                         End If
                     End Try
+                Case Is = "Interflexive"
+                    ' A pointer into another tag's meta: field 2 is the offset inside the tag of type
+                    ' field 3 named in field 5, looked up among tags first and then in the map.
+                    Information.MinY += 1
+                    Dim TargetOffset As Long = -1
+                    For k As Integer = 0 To count - 1
+                        If TargetOffset = -1 And tags(k).Filename = TheReflexive(5) And tags(k).TagType = TheReflexive(3) Then TargetOffset = tags(k).MetaOffset
+                    Next
+                    If TargetOffset = -1 And FindTagIndex(TheReflexive(3), TheReflexive(5)) <> -1 Then TargetOffset = Map.Tags(FindTagIndex(TheReflexive(3), TheReflexive(5))).MetaOffset
+                    If Not TargetOffset = -1 Then
+                        Writer.Write(CType(Map.MapMagic + TargetOffset + CInt(TheReflexive(2)), Integer))
+                        Information.MaxY += 1
+                    End If
                 Case Else
                     MsgBox("There was a weird string in your metadata structure file: " & TheReflexive(0) & vbCrLf & "Skipping line...", MsgBoxStyle.Exclamation, "Inject Metadata")
             End Select
@@ -333,6 +349,18 @@ Partial Public Class MainForm
             End If
         End If
         Information = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Applies each built tag's .meta.data rows at its new place. Their index entries are written
+    ''' only afterwards, so positions and identifiers come from tags rather than Map.Tags.
+    ''' </summary>
+    Public Sub UpdateTagReferences(ByVal tags() As Functions.Functions.TagInfoStruct, ByVal count As Integer, Optional ByVal nullMissingRefs As Boolean = False, Optional ByVal buildStringReferences As Boolean = False)
+        Dim i As Integer
+        For i = 0 To count - 1
+            ' BuildID holds the .meta path; InjectMetadata closes the stream it is given.
+            InjectMetadata(i, tags(i).BuildID & ".data", New FileStream(Map.MapFile, FileMode.Open), nullMissingRefs, False, tags, count, buildStringReferences)
+        Next
     End Sub
 
     ''' <summary>

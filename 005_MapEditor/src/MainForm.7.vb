@@ -193,7 +193,7 @@ Partial Public Class MainForm
         Return IO.Path.GetFullPath(path).StartsWith(basePath, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Private Sub SaveMetadataClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveMetadataClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnSaveMeta.Click
         Dim mapStream As IO.FileStream, reader As IO.BinaryReader
         ' The map is opened before any dialog and is closed at the end even if the dialog is
         ' cancelled.
@@ -232,7 +232,7 @@ Partial Public Class MainForm
     End Sub
 
 
-    Private Sub InjectMetadataClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub InjectMetadataClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnInjectMeta.Click
         Dim injected As Boolean, filenameParts, typeParts As String(), metaStream As IO.FileStream, metaSize As Integer
 
         GetOpenDialog().Title = "Select the file to inject."
@@ -273,7 +273,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ToggleOptionClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ToggleOptionClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuInconsistancies.Click
         GetRecursiveCheckBox().Checked = Not GetRecursiveCheckBox().Checked
     End Sub
 

@@ -58,7 +58,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OpenRecentFile(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
+    Private Sub OpenRecentFile(ByVal sender As Object, ByVal e As System.EventArgs)
         On Error Resume Next 'This allows us to pass it with questionable data if needed
         Dim item As MenuItem = sender
         ' A missing file leaves the current map as it is and only rebuilds the menu.
@@ -80,7 +80,7 @@ Partial Public Class MainForm
         Cursor = Cursors.Default
     End Sub
 
-    Private Sub ShowScenarioPanel(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowScenarioPanel(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDumpMemory.Click
         DumpMapData()
     End Sub
 
@@ -270,7 +270,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnTagTypeSelected(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTagTypeSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles panRawData.VisibleChanged
         SetEditorVisible(False)
         ' Nothing is loaded until a map is open. SelectedTagIndex is used unchecked below.
         If Map.Tags Is Nothing Then Return
@@ -356,7 +356,7 @@ Partial Public Class MainForm
 #End Region
 
 #Region " Button Handling Routines: Sounds"
-    Private Sub ExportSoundAs(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExportSoundAs(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveSound.Click
 
         GetSaveDialog.Title = "Select the file to save the sound to."
         ' With no backslash, LastIndexOf returns -1 and the whole name is kept.
@@ -375,7 +375,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ImportSoundAs(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ImportSoundAs(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInjectSound.Click
 
         GetOpenDialog.Title = "Select the file to inject."
         GetOpenDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1)
@@ -393,7 +393,7 @@ Partial Public Class MainForm
 #End Region
 
 #Region " Button Handling Routines: Sound Subtrees"
-    Private Sub ExportSoundRaw(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExportSoundRaw(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveChunk.Click
 
         GetSaveDialog.Title = "Select the file to save the sound to."
         GetSaveDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1)
@@ -411,7 +411,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ImportSoundRaw(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ImportSoundRaw(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInjectChunk.Click
 
         GetOpenDialog.Title = "Select the file to inject."
         GetOpenDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1)
@@ -430,13 +430,13 @@ Partial Public Class MainForm
 #End Region
 
 #Region " Function Code: Bitmaps, Submaps"
-    Private Sub OnTagNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub OnTagNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trwSoundChunks.AfterSelect
 
         SelectedChunk = e.Node.Tag
         RefreshDisplay(False)
 
     End Sub
-    Private Sub OnSubmapNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub OnSubmapNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trwBitmaps.AfterSelect
 
         Try
             ' The root node has no parent, so this throws and the Catch skips the update, leaving
@@ -450,7 +450,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ExportSubmapRaw(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExportSubmapRaw(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveSubmap.Click
 
         GetSaveDialog.Title = "Select the file to save the submap to."
         GetSaveDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & ChunkNumber.ToString & "].raw"
@@ -461,7 +461,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ImportSubmapRaw(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ImportSubmapRaw(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInjectSubmap.Click
 
         GetOpenDialog.Title = "Select the file to inject."
         GetOpenDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & ChunkNumber.ToString & "].raw"
@@ -473,7 +473,7 @@ Partial Public Class MainForm
         End If
 
     End Sub
-    Private Sub ApplyTagOffsetFromUi(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ApplyTagOffsetFromUi(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveBitmapInfo.Click
 
         ' VB converts the "&h" string as a hex number, so "1A0" gives 416. Text that isn't hex
         ' throws here before anything is written.
@@ -506,14 +506,14 @@ Partial Public Class MainForm
 #End Region
 
 #Region " Sapien Plugins"
-    Private Sub ResetCurrentTag(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ResetCurrentTag(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSavePlugin.Click
 
         SavePluginValues(SelectedTagIndex)
 
     End Sub
 
     ' Plugin handling routine
-    Private Sub ShowPluginList(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowPluginList(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPluginInfo.Click
 
         Dim list As String
         Dim index As Integer
@@ -528,7 +528,7 @@ Partial Public Class MainForm
 #End Region
 
     ' This handles cycling the tables for changing the value
-    Private Sub CycleMapMode(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CycleMapMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblBitmapMap.Click
 
         ' A fixed cycle: Shared, Main Menu, Internal, Nulled Out, then Shared again. Any other
         ' label text is left unchanged. ApplyTagOffsetFromUi reads these exact strings.
@@ -553,13 +553,13 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub RefreshBspList(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub RefreshBspList(ByVal sender As Object, ByVal e As System.EventArgs) Handles picBitmap.Click
 
         ShowPreviewDialog()
 
     End Sub
 
-    Private Sub ShowBitmapFormatInfo(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowBitmapFormatInfo(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblBitmapProperties.Click
         Dim info As String
         ' Keep checking for different compression types
         Select Case GetHintLabel.Text
@@ -581,7 +581,7 @@ Partial Public Class MainForm
         MsgBox(info, MsgBoxStyle.Information, "Bitmap Information")
     End Sub
 
-    Private Sub ExportMetadataAndRaw(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExportMetadataAndRaw(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveModel.Click
 
         GetSaveDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & Map.Tags(SelectedTagIndex).TagType & "].meta"
         GetSaveDialog.Filter = "Binary Metadata|*.meta|All Files|*.*"
@@ -615,7 +615,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ImportMetadataFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ImportMetadataFile(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInjectRawModel.Click
 
         GetOpenDialog.Title = "Select the model metadata to inject."
         GetOpenDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & ChunkNumber.ToString & "].meta"
@@ -626,7 +626,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ExportMetadataFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExportMetadataFile(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveBitmap.Click
 
         GetSaveDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & Map.Tags(SelectedTagIndex).TagType & "].meta"
         GetSaveDialog.Filter = "Binary Metadata|*.meta|All Files|*.*"
@@ -636,7 +636,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ImportMetadataAndRaw(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ImportMetadataAndRaw(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnInjectBitmap.Click
 
         GetOpenDialog.FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & Map.Tags(SelectedTagIndex).TagType & "].meta"
         GetOpenDialog.Filter = "Binary Metadata|*.meta|All Files|*.*"
@@ -647,7 +647,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OpenSecondaryForm(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OpenSecondaryForm(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEditBitmap.Click
 
         Dim editor As New BitmapEditorForm(Me)
         ' Shown modeless. Clearing the local variable does not close the form.
@@ -656,7 +656,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ToggleMediaPlayer(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToggleMediaPlayer(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPlaySound.Click
 
         If GetMediaPlayer.Visible Then
             ' Playback is stopped and the file name cleared before hiding, undoing what the Else
@@ -685,7 +685,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub ResizeRenderPanelToMatch(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ResizeRenderPanelToMatch(ByVal sender As Object, ByVal e As System.EventArgs) Handles panInformation.Resize
 
         GetXPanderItems.Width = GetRenderHost.Width
         GetXPanderItems.Height = GetRenderHost.Height
@@ -693,7 +693,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub LayoutControlsOnResize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub LayoutControlsOnResize(ByVal sender As Object, ByVal e As System.EventArgs) Handles xpcMetaScanner.Resize
 
         ' Widths follow the container minus fixed margins. A width of 300 gives 284, 212 and 284,
         ' and a left edge of 180.

@@ -6,17 +6,6 @@ Partial Public Class MainForm
     Public Sub LoadBitmaps(ByVal tagIndex As Integer, Optional ByVal refreshTree As Boolean = True)
         Dim fs As New FileStream(Map.MapFile, FileMode.Open)
         Dim mapReader As New BinaryReader(fs)
-        Dim mapnumbitmaps As Integer
-        Dim mapnumsubmaps As Integer
-        Dim ms As BinaryReader = Nothing
-        Dim mp As BinaryReader = Nothing
-        Dim me2 As BinaryReader = Nothing
-        Dim mapstring As String
-        Dim mapstring2 As String
-        Dim submapcount As Integer
-        Dim sectioncount As Integer
-        Dim maplocation As UInt32
-        Dim mapinternalcount As Integer
 
         Sounds = New BspCollection
         Sounds = Nothing
@@ -39,6 +28,20 @@ Partial Public Class MainForm
             mapReader.Close() : fs.Close()
             Throw New EndOfStreamException
         End If
+
+        ReadBitmapEntries(mapReader, Sounds)
+        ReadBitmapChunks(fs, mapReader, refreshTree)
+    End Sub
+
+    ''' <summary>
+    ''' Reads the Header.Count entries of Header.Size bytes from Header.Offset into Sounds.Entries.
+    ''' TagWriter reads the bitmap entries with it too.
+    ''' </summary>
+    Public Shared Sub ReadBitmapEntries(ByVal mapReader As BinaryReader, ByRef Sounds As BspCollection)
+        Dim mapnumbitmaps As Integer
+        Dim sectioncount As Integer
+        Dim maplocation As UInt32
+        Dim mapinternalcount As Integer
 
         ' ReDim takes an upper bound, so the array has Count + 1 slots, and only slots 0 to Count
         ' - 1 are filled below.
@@ -78,7 +81,7 @@ Partial Public Class MainForm
                 ReDim Preserve Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(mapinternalcount)
                 ' This is the file position of the offset just read. WriteBitmapOffsets uses it to
                 ' rewrite the offset in place.
-                Sounds.Entries(mapnumbitmaps).Indexes.DataPositions(mapinternalcount - 1) = fs.Position - 4
+                Sounds.Entries(mapnumbitmaps).Indexes.DataPositions(mapinternalcount - 1) = mapReader.BaseStream.Position - 4
 
                 ' The top bits choose the source map, and bit 31 is tested first. For example,
                 ' 0x80001000 becomes offset 0x1000 in the shared map, and 0x40002000 becomes
@@ -99,11 +102,21 @@ Partial Public Class MainForm
             ' each size lines up with its offset by index.
             mapReader.BaseStream.Seek(Sounds.Header.Offset + Sounds.Header.Size * mapnumbitmaps + 52L, SeekOrigin.Begin)
             For sectioncount = 0 To mapinternalcount - 1
-                Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(sectioncount) = fs.Position
+                Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(sectioncount) = mapReader.BaseStream.Position
                 Sounds.Entries(mapnumbitmaps).Sizes(sectioncount) = mapReader.ReadInt32()
             Next
             Sounds.Entries(mapnumbitmaps).Columns = mapinternalcount
         Next
+    End Sub
+
+    Private Sub ReadBitmapChunks(ByVal fs As FileStream, ByVal mapReader As BinaryReader, ByVal refreshTree As Boolean)
+        Dim mapnumsubmaps As Integer
+        Dim ms As BinaryReader = Nothing
+        Dim mp As BinaryReader = Nothing
+        Dim me2 As BinaryReader = Nothing
+        Dim mapstring As String
+        Dim mapstring2 As String
+        Dim submapcount As Integer
 
         For mapnumsubmaps = 0 To Sounds.Header.Count - 1
             ReDim Sounds.Entries(mapnumsubmaps).Blocks(Sounds.Entries(mapnumsubmaps).Columns)
@@ -147,7 +160,7 @@ Partial Public Class MainForm
     ''' On a bad range this closes the given reader before throwing. When that reader is the main
     ''' map reader, its stream is closed as well.
     ''' </summary>
-    Private Shared Function ReadChunk(ByVal reader As BinaryReader, ByVal offset As Long, ByVal size As Integer) As Byte()
+    Friend Shared Function ReadChunk(ByVal reader As BinaryReader, ByVal offset As Long, ByVal size As Integer) As Byte()
         If size < 0 OrElse offset < 0 OrElse offset + size > reader.BaseStream.Length Then
             reader.Close()
             Throw New EndOfStreamException

@@ -15,169 +15,169 @@ Partial Public Class MainForm
     ''' attribute only has effect when this method is the process entry point.
     ''' </summary>
     <STAThread()> _
-    Public Shared Sub RunApplication()
+    Public Shared Sub Main()
         ' This blocks until the form closes.
         Application.Run(New MainForm)
     End Sub
 
-    Friend WithEvents _browseButton As Button
-    Friend WithEvents _menuOpen As MenuItem
-    Friend WithEvents _menuSave As MenuItem
-    Friend WithEvents _menuClose As MenuItem
-    Friend WithEvents _menuExport As MenuItem
-    Friend WithEvents _menuImport As MenuItem
-    Friend WithEvents _menuRefresh As MenuItem
-    Friend WithEvents _treeContextMenu As ContextMenu
-    Friend WithEvents _menuRename As MenuItem
-    Friend WithEvents _menuDelete As MenuItem
-    Friend WithEvents _modeRadioButton As RadioButton
-    Friend WithEvents _menuProperties As MenuItem
-    Friend WithEvents _mediaPlayer As AxMediaPlayer.AxMediaPlayer
-    Friend WithEvents _menuPlay As MenuItem
-    Friend WithEvents _menuPause As MenuItem
-    Friend WithEvents _menuStop As MenuItem
-    Friend WithEvents _menuNext As MenuItem
-    Friend WithEvents _playbackGroup As GroupBox
-    Friend WithEvents _menuCopy As MenuItem
-    Friend WithEvents _menuPaste As MenuItem
-    Friend WithEvents _exportButton As Button
-    Friend WithEvents _menuAbout As MenuItem
-    Friend WithEvents _autoPlayCheckBox As CheckBox
-    Friend WithEvents _paneSplitter As Splitter
-    Friend WithEvents _menuView As MenuItem
-    Friend WithEvents _mapsPane As TD.Eyefinder.NavigationPane
-    Friend WithEvents _menuHelp As MenuItem
-    Friend WithEvents _tagsPane As TD.Eyefinder.NavigationPane
-    Friend WithEvents _menuZoom As MenuItem
-    Friend WithEvents _menuFit As MenuItem
-    Friend WithEvents _menuReset As MenuItem
-    Friend WithEvents _menuUndo As MenuItem
-    Friend WithEvents _menuRedo As MenuItem
-    Friend WithEvents _navigationBar As TD.Eyefinder.NavigationBar
-    Friend WithEvents _menuTools As MenuItem
-    Friend WithEvents _infoPane As TD.Eyefinder.NavigationPane
-    Friend WithEvents _previewPane As TD.Eyefinder.NavigationPane
-    Friend WithEvents _menuWindow As MenuItem
-    Friend WithEvents _menuEdit As MenuItem
-    Friend WithEvents _logPane As TD.Eyefinder.NavigationPane
-    Friend WithEvents _firstMenuItem As MenuItem
-    Friend WithEvents _refreshButton As Button
-    Friend WithEvents _closeButton As Button
-    Friend WithEvents _statusLabel As Label
-    Friend WithEvents _menuSettings As MenuItem
-    Friend WithEvents _menuUpdate As MenuItem
-    Friend WithEvents _fourthMenuItem As MenuItem
-    Friend WithEvents _fifthMenuItem As MenuItem
-    Friend WithEvents _titleLabel As Label
-    Friend WithEvents _menuRecent As MenuItem
-    Friend WithEvents _menuRecentClear As MenuItem
-    Friend WithEvents _pathLabel As Label
-    Friend WithEvents _nameTextBox As TextBox
-    Friend WithEvents _sizeTextBox As TextBox
-    Friend WithEvents _headerLabel As Label
-    Friend WithEvents _versionLabel As Label
-    Friend WithEvents _sizeLabel As Label
-    Friend WithEvents _offsetLabel As Label
-    Friend WithEvents _countLabel As Label
-    Friend WithEvents _menuSearch As MenuItem
-    Friend WithEvents _searchGroup As GroupBox
-    Friend WithEvents _searchButton As Button
-    Friend WithEvents _caseCheckBox As CheckBox
-    Friend WithEvents _searchLabel As Label
-    Friend WithEvents _mapTree As TreeView
-    Friend WithEvents _moveUpButton As Button
-    Friend WithEvents _moveDownButton As Button
-    Friend WithEvents _volumeTrackBar As TrackBar
-    Private WithEvents _currentState As StatusPanel
-    Private WithEvents _viewState As BitmapPreviewForm
-    Friend WithEvents _tagTree As TreeView
-    Friend WithEvents _tagLabel As Label
-    Friend WithEvents _tagCountLabel As Label
-    Friend WithEvents _tagNameLabel As Label
-    Friend WithEvents _tagTextBox As TextBox
-    Friend WithEvents _tagGroup As GroupBox
-    Friend WithEvents _tagAddButton As Button
-    Friend WithEvents _tagComboBox As ComboBox
-    Friend WithEvents _tagRemoveButton As Button
-    Friend WithEvents _applyButton As Button
-    Friend WithEvents _optionsGroup As GroupBox
-    Friend WithEvents _openDialog As OpenFileDialog
-    Friend WithEvents _saveDialog As SaveFileDialog
-    Friend WithEvents _menuOpenFile As MenuItem
-    Friend WithEvents _progressLabel As Label
-    Friend WithEvents _totalLabel As Label
-    Friend WithEvents _nextButton As System.Windows.Forms.Button
-    Friend WithEvents _previousButton As System.Windows.Forms.Button
-    Friend WithEvents _linkLabel As Label
-    Friend WithEvents _filterTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _filterLabel As Label
-    Friend WithEvents _dateLabel As Label
-    Friend WithEvents _timeLabel As Label
-    Friend WithEvents _resetButton As System.Windows.Forms.Button
-    Friend WithEvents _commentTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _authorTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _authorLabel As Label
-    Friend WithEvents _commentLabel As Label
-    Friend WithEvents _idLabel As Label
-    Friend WithEvents _lengthLabel As Label
-    Friend WithEvents _formatLabel As Label
-    Friend WithEvents _menuFind As MenuItem
-    Friend WithEvents _detailsGroup As GroupBox
-    Friend WithEvents _playButton As Button
-    Friend WithEvents _menuSelectAll As MenuItem
-    Friend WithEvents _pathTextBox As TextBox
-    Friend WithEvents _listRadioButton As RadioButton
-    Friend WithEvents _menuShowHidden As MenuItem
-    Friend WithEvents _hiddenCheckBox As CheckBox
-    Friend WithEvents _menuSort As MenuItem
-    Friend WithEvents _folderDialog As FolderBrowserDialog
-    Friend WithEvents _menuFullScreen As MenuItem
-    Friend WithEvents _menuHelpTopics As MenuItem
-    Friend WithEvents _expanderFiles As XPanderControl.XPander
-    Friend WithEvents ChunkPanel As XPanderControl.XPander
-    Friend WithEvents _expanderDetails As XPanderControl.XPander
-    Friend WithEvents _expanderPreview As XPanderControl.XPander
-    Friend WithEvents _expanderOptions As XPanderControl.XPander
-    Friend WithEvents _expanderList As XPanderControl.XPanderList
-    Friend WithEvents _menuToolbar As MenuItem
-    Friend WithEvents _expanderSearch As XPanderControl.XPander
-    Friend WithEvents _sortByNameRadio As RadioButton
-    Friend WithEvents _sortByDateRadio As RadioButton
-    Friend WithEvents _expanderExport As XPanderControl.XPander
-    Friend WithEvents _exportGroup As GroupBox
-    Friend WithEvents _exportPathTextBox As TextBox
-    Friend WithEvents _exportPathLabel As Label
-    Friend WithEvents _exportNameTextBox As TextBox
-    Friend WithEvents _mainMenu As MainMenu
-    Friend WithEvents _exportStatusLabel As Label
-    Friend WithEvents _exportBrowseButton As Button
-    Friend WithEvents _exportFilterTextBox As TextBox
-    Friend WithEvents _menuExportAll As MenuItem
-    Friend WithEvents _exportFormatLabel As Label
-    Friend WithEvents _exportRunButton As Button
-    Friend WithEvents _exportFormatCombo As ComboBox
-    Friend WithEvents _encodingCombo As ComboBox
-    Friend WithEvents _resultsList As ListView
-    Friend WithEvents _nameColumn As ColumnHeader
-    Friend WithEvents _sizeColumn As ColumnHeader
-    Friend WithEvents _columnsGroup As GroupBox
-    Friend WithEvents _columnUpButton As Button
-    Friend WithEvents _columnDownButton As Button
-    Friend WithEvents _previewGroup As GroupBox
-    Friend WithEvents _previewLabel As Label
-    Friend WithEvents _menuPreview As MenuItem
-    Friend WithEvents _previewPlayButton As Button
-    Friend WithEvents _previewStopButton As Button
-    Friend WithEvents _previewNextButton As Button
-    Friend WithEvents _previewPrevButton As Button
-    Friend WithEvents _previewTree As TreeView
-    Friend WithEvents _previewPicture As PictureBox
-    Friend WithEvents _infoGroup As GroupBox
-    Friend WithEvents _infoButton As Button
-    Friend WithEvents _infoNameLabel As Label
-    Friend WithEvents _infoPathLabel As Label
-    Friend WithEvents _infoSizeLabel As Label
-    Friend WithEvents _infoTextBox As TextBox
+    Friend WithEvents btnInjectTexture As Button
+    Friend WithEvents mnuFileExit As MenuItem
+    Friend WithEvents mnuBlueGuerilla As MenuItem
+    Friend WithEvents mnuFileClose As MenuItem
+    Friend WithEvents mnuMicrosoft As MenuItem
+    Friend WithEvents mnuReReference As MenuItem
+    Friend WithEvents mnuDefuck As MenuItem
+    Friend WithEvents mnuDependency As ContextMenu
+    Friend WithEvents mnuSbTagType As MenuItem
+    Friend WithEvents mnuNull As MenuItem
+    Friend WithEvents radScriptReference As RadioButton
+    Friend WithEvents mnuAdvReflexive As MenuItem
+    Friend WithEvents wmpSound As AxMediaPlayer.AxMediaPlayer
+    Friend WithEvents mnuInconsistancies As MenuItem
+    Friend WithEvents mnuBetaSep1 As MenuItem
+    Friend WithEvents mnuMsSep1 As MenuItem
+    Friend WithEvents mnuResourcesSep1 As MenuItem
+    Friend WithEvents grpSoundEditor As GroupBox
+    Friend WithEvents mnuDumpMemory As MenuItem
+    Friend WithEvents mnuAddRawToEnd As MenuItem
+    Friend WithEvents btnSaveBitmap As Button
+    Friend WithEvents mnuAbout As MenuItem
+    Friend WithEvents chkAttachHeader As CheckBox
+    Friend WithEvents splMain As Splitter
+    Friend WithEvents mnuView As MenuItem
+    Friend WithEvents panRawData As TD.Eyefinder.NavigationPane
+    Friend WithEvents mnuDebug As MenuItem
+    Friend WithEvents panTagEditor As TD.Eyefinder.NavigationPane
+    Friend WithEvents mnuFindLocation As MenuItem
+    Friend WithEvents mnuSbFolders As MenuItem
+    Friend WithEvents mnuZeroPad As MenuItem
+    Friend WithEvents mnuSSE As MenuItem
+    Friend WithEvents mnuRebuildMap As MenuItem
+    Friend WithEvents navRight As TD.Eyefinder.NavigationBar
+    Friend WithEvents mnuTools As MenuItem
+    Friend WithEvents panInformation As TD.Eyefinder.NavigationPane
+    Friend WithEvents panMetaFunctions As TD.Eyefinder.NavigationPane
+    Friend WithEvents mnuXapien As MenuItem
+    Friend WithEvents mnuInvsDepMode As MenuItem
+    Friend WithEvents panMetaScanner As TD.Eyefinder.NavigationPane
+    Friend WithEvents mnuFile As MenuItem
+    Friend WithEvents btnSaveBitmapInfo As Button
+    Friend WithEvents btnInjectBitmap As Button
+    Friend WithEvents lblBitmapMap As Label
+    Friend WithEvents mnuDefaultEditor As MenuItem
+    Friend WithEvents mnuChecksums As MenuItem
+    Friend WithEvents mnuDepSep1 As MenuItem
+    Friend WithEvents mnuToolsSep1 As MenuItem
+    Friend WithEvents lblBitmapOffset As Label
+    Friend WithEvents mnuFileSep1 As MenuItem
+    Friend WithEvents mnuFileSep2 As MenuItem
+    Friend WithEvents lblFilename As Label
+    Friend WithEvents txtBspOffset As TextBox
+    Friend WithEvents txtBitmapSize As TextBox
+    Friend WithEvents lblBitmapProperties As Label
+    Friend WithEvents lblBspSize As Label
+    Friend WithEvents lblSoundSize As Label
+    Friend WithEvents lblSoundOffset As Label
+    Friend WithEvents lblSoundChannels As Label
+    Friend WithEvents mnuFind As MenuItem
+    Friend WithEvents grpBspEditor As GroupBox
+    Friend WithEvents btnSwap As Button
+    Friend WithEvents chkBitmapEoF As CheckBox
+    Friend WithEvents lblBspMagic As Label
+    Friend WithEvents trwSoundChunks As TreeView
+    Friend WithEvents btnInjectSubmap As Button
+    Friend WithEvents btnSavePlugin As Button
+    Friend WithEvents sldBitmapLod As TrackBar
+    Private WithEvents MapBrowser As StatusPanel
+    Private WithEvents ViewState As BitmapPreviewForm
+    Friend WithEvents trwTagViewer As TreeView
+    Friend WithEvents lblMN As Label
+    Friend WithEvents lblMM As Label
+    Friend WithEvents lblBitmapName As Label
+    Friend WithEvents txtFilename As TextBox
+    Friend WithEvents grpHaloBitmaps As GroupBox
+    Friend WithEvents btnInjectRawModel As Button
+    Friend WithEvents cmbInfoTagType As ComboBox
+    Friend WithEvents btnSaveModel As Button
+    Friend WithEvents btnInjectBsp As Button
+    Friend WithEvents grpBitmapEditor As GroupBox
+    Friend WithEvents fdlgOpenMap As OpenFileDialog
+    Friend WithEvents dlgSaveMap As SaveFileDialog
+    Friend WithEvents mnuFileOpen As MenuItem
+    Friend WithEvents lblTC As Label
+    Friend WithEvents lblIO As Label
+    Friend WithEvents btnInjectChunk As System.Windows.Forms.Button
+    Friend WithEvents btnSaveChunk As System.Windows.Forms.Button
+    Friend WithEvents lblRandomBox As Label
+    Friend WithEvents txtMO As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As Label
+    Friend WithEvents lblMS As Label
+    Friend WithEvents lblMO As Label
+    Friend WithEvents btnSaveSubmap As System.Windows.Forms.Button
+    Friend WithEvents txtBitmapOffset As System.Windows.Forms.TextBox
+    Friend WithEvents txtTI As System.Windows.Forms.TextBox
+    Friend WithEvents lblTTC As Label
+    Friend WithEvents lblSIO As Label
+    Friend WithEvents lblTI As Label
+    Friend WithEvents lblMDO As Label
+    Friend WithEvents lblCRC As Label
+    Friend WithEvents mnuCompiler As MenuItem
+    Friend WithEvents grpPlugin As GroupBox
+    Friend WithEvents btnPluginInfo As Button
+    Friend WithEvents mnuNullAll As MenuItem
+    Friend WithEvents txtBspMagic As TextBox
+    Friend WithEvents radReflexive As RadioButton
+    Friend WithEvents mnuShiftStrings As MenuItem
+    Friend WithEvents chkRecursive As CheckBox
+    Friend WithEvents mnuAlphabetize As MenuItem
+    Friend WithEvents folderBrowserDialog As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents mnuBetaStuff As MenuItem
+    Friend WithEvents mnuResources As MenuItem
+    Friend WithEvents xpcHaloData As XPanderControl.XPander
+    Friend WithEvents xpcUseless As XPanderControl.XPander
+    Friend WithEvents xpcRawData As XPanderControl.XPander
+    Friend WithEvents xpcMapInfo As XPanderControl.XPander
+    Friend WithEvents xpcTagInfo As XPanderControl.XPander
+    Friend WithEvents xplLeft As XPanderControl.XPanderList
+    Friend WithEvents mnuSortBy As MenuItem
+    Friend WithEvents xpcMetaScanner As XPanderControl.XPander
+    Friend WithEvents radLoneID As RadioButton
+    Friend WithEvents radDependency As RadioButton
+    Friend WithEvents xpcMetaFunctions As XPanderControl.XPander
+    Friend WithEvents grpBitmapLod As GroupBox
+    Friend WithEvents txtSoundOffset As TextBox
+    Friend WithEvents lblBspOffset As Label
+    Friend WithEvents txtSoundSize As TextBox
+    Friend WithEvents mnuMain As MainMenu
+    Friend WithEvents lblBitmapSize As Label
+    Friend WithEvents btnSaveMeta As Button
+    Friend WithEvents txtBspSize As TextBox
+    Friend WithEvents mnuExportStructureXml As MenuItem
+    Friend WithEvents lblSoundFormat As Label
+    Friend WithEvents btnInjectMeta As Button
+    Friend WithEvents cmbSwapTag As ComboBox
+    Friend WithEvents cmbSwapName As ComboBox
+    Friend WithEvents lstDependency As ListView
+    Friend WithEvents clmDependencyName As ColumnHeader
+    Friend WithEvents clmDependencyType As ColumnHeader
+    Friend WithEvents grpModelEditor As GroupBox
+    Friend WithEvents btnSaveBitmapLod As Button
+    Friend WithEvents btnEditBitmap As Button
+    Friend WithEvents grpBitmapProperties As GroupBox
+    Friend WithEvents lblBitmapLod As Label
+    Friend WithEvents mnuVE As MenuItem
+    Friend WithEvents btnPlaySound As Button
+    Friend WithEvents btnSaveSound As Button
+    Friend WithEvents btnInjectSound As Button
+    Friend WithEvents btnSaveTexture As Button
+    Friend WithEvents trwBitmaps As TreeView
+    Friend WithEvents picBitmap As PictureBox
+    Friend WithEvents grpSoundProperties As GroupBox
+    Friend WithEvents btnSaveTagInfo As Button
+    Friend WithEvents lblSoundName As Label
+    Friend WithEvents lblSoundMap As Label
+    Friend WithEvents lblCombinedSize As Label
+    Friend WithEvents txtMS As TextBox
 #End Region
 #Region " Central Data "
 
@@ -251,15 +251,15 @@ Partial Public Class MainForm
 
         ' Paths are built from Application.StartupPath, not the current directory. A missing or
         ' unreadable file makes the Bitmap constructor throw, and construction of the form fails.
-        b.Images.Add(New Bitmap(Application.StartupPath + "\Data\Images\folder.ico"))
-        b.Images.Add(New Bitmap(Application.StartupPath + "\Data\Images\pgear.ico"))
-        b.Images.Add(New Bitmap(Application.StartupPath + "\Data\Images\pcd.ico"))
-        b.Images.Add(New Bitmap(Application.StartupPath + "\Data\Images\ppencil.ico"))
+        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/folder.ico"))
+        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/pgear.ico"))
+        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/pcd.ico"))
+        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/ppencil.ico"))
 
         ' Each image's position in the list is the ImageIndex a node uses for it: folder 0, pgear
         ' 1, pcd 2, ppencil 3. Appending keeps these indices, while inserting or reordering shifts
         ' them.
-        _tagTree.ImageList = b
+        trwTagViewer.ImageList = b
 
         LoadLibraryList()
         ResolveLibraryNames()
@@ -293,23 +293,23 @@ Partial Public Class MainForm
 
             ' Both branches set every item explicitly, so visibility never depends on designer
             ' defaults or on a previous map.
-            If Map.Format = HaloMapStruct.HaloFormat.Custom Then
-                ' For a Custom map, this item is shown only when the string table is not shifted.
+            If Map.Format = HaloMapStruct.HaloFormat.Halo2 Then
+                ' For a Halo2 map, this item is shown only when the string table is not shifted.
                 ' Otherwise it keeps whatever visibility it already had.
                 If Not IsStringTableShifted() Then
-                    _menuShowHidden.Visible = True
+                    mnuShiftStrings.Visible = True
                 End If
-                _menuFind.Visible = True
+                mnuCompiler.Visible = True
                 F5().Visible = True
-                _menuFullScreen.Visible = True
+                mnuBetaStuff.Visible = True
                 X4().Visible = True
                 E5().Visible = True
 
             Else
-                _menuShowHidden.Visible = False
-                _menuFind.Visible = False
+                mnuShiftStrings.Visible = False
+                mnuCompiler.Visible = False
                 F5().Visible = False
-                _menuFullScreen.Visible = False
+                mnuBetaStuff.Visible = False
                 X4().Visible = False
                 E5().Visible = False
             End If

@@ -1,0 +1,391 @@
+Partial Public Class MainForm
+
+    Private Function GetOpenDialog() As OpenFileDialog
+        Return fdlgOpenMap
+    End Function
+    Private Function GetSaveDialog() As SaveFileDialog
+        Return dlgSaveMap
+    End Function
+    Private Function GetFolderDialog() As System.Windows.Forms.FolderBrowserDialog
+        Return folderBrowserDialog
+    End Function
+    Private Function GetTagTree() As TreeView
+        Return trwTagViewer
+    End Function
+    Private Function GetTagTextBox() As TextBox
+        Return txtFilename
+    End Function
+    Private Function GetFilterTextBox() As TextBox
+        Return txtMO
+    End Function
+    Private Function GetCommentTextBox2() As TextBox
+        Return txtMS
+    End Function
+    Private Function GetAuthorTextBox() As TextBox
+        Return txtTI
+    End Function
+    Private Function GetTagComboBox() As ComboBox
+        Return cmbInfoTagType
+    End Function
+    Private Function GetTagInfoPanel() As GroupBox
+        Return grpPlugin
+    End Function
+    Private Function GetTagCountLabel() As Label
+        Return lblMM
+    End Function
+    Private Function GetAuthorLabel() As Label
+        Return lblTTC
+    End Function
+    Private Function GetFormatLabel() As Label
+        Return lblCRC
+    End Function
+    Private Function GetCommentLabel() As Label
+        Return lblSIO
+    End Function
+    Private Function GetTagLabel() As Label
+        Return lblMN
+    End Function
+    Private Function GetProgressLabel() As Label
+        Return lblTC
+    End Function
+    Private Function GetTotalLabel() As Label
+        Return lblIO
+    End Function
+    Private Function GetLengthLabel() As Label
+        Return lblMDO
+    End Function
+    Private Function GetMainXPander() As XPanderControl.XPander
+        Return xpcHaloData
+    End Function
+    Private Function GetDetailXPander() As XPanderControl.XPander
+        Return xpcRawData
+    End Function
+    Private Function GetItemsListView() As ListView
+        Return lstDependency
+    End Function
+    Private Function GetLayoutComboBox() As ComboBox
+        Return cmbSwapTag
+    End Function
+    Private Function GetStyleComboBox() As ComboBox
+        Return cmbSwapName
+    End Function
+    Private Function GetCancelButton() As Button
+        Return btnSwap
+    End Function
+    Private Function GetResizeXPander() As XPanderControl.XPander
+        Return xpcMetaScanner
+    End Function
+    Private Function GetOptionTwo() As RadioButton
+        Return radDependency
+    End Function
+    Private Function GetOptionOne() As RadioButton
+        Return radLoneID
+    End Function
+    Private Function GetReflexiveOption() As RadioButton
+        Return radReflexive
+    End Function
+    Private Function GetStringRefOption() As RadioButton
+        Return radScriptReference
+    End Function
+    Private Function GetScriptOption() As RadioButton
+        Return radScriptReference
+    End Function
+    Private Function GetReferencedByOption() As MenuItem
+        Return mnuInvsDepMode
+    End Function
+    Private Function GetEditModeMenuItem() As MenuItem
+        Return mnuInvsDepMode
+    End Function
+    Private Function GetEditorControl() As ComboBox
+        Return cmbSwapName
+    End Function
+    Private Function GetFourthXPander() As XPanderControl.XPander
+        Return xpcUseless
+    End Function
+    Private Function GetHiddenCheckBox() As CheckBox
+        Return chkRecursive
+    End Function
+    Private Function GetRecursiveCheckBox() As MenuItem
+        Return mnuInconsistancies
+    End Function
+    Private Function GetMenuTools() As MenuItem
+        Return mnuTools
+    End Function
+    Private Function GetMapMenu() As MenuItem
+        Return mnuTools
+    End Function
+    Private Function I4() As MenuItem
+        Return mnuTools
+    End Function
+    Private Function GetMenuShowHidden() As MenuItem
+        Return mnuShiftStrings
+    End Function
+    Private Function GetMenuFind() As MenuItem
+        Return mnuCompiler
+    End Function
+    Private Function F5() As MenuItem
+        Return mnuBlueGuerilla
+    End Function
+    Private Function GetMenuSwaps() As MenuItem
+        Return mnuBlueGuerilla
+    End Function
+    Private Function GetMenuFullScreen() As MenuItem
+        Return mnuBetaStuff
+    End Function
+    Private Function GetMenuRebuild() As MenuItem
+        Return mnuMicrosoft
+    End Function
+    Private Function X4() As MenuItem
+        Return mnuMicrosoft
+    End Function
+    Private Function GetMenuStrings() As MenuItem
+        Return mnuDebug
+    End Function
+    Private Function E5() As MenuItem
+        Return mnuDebug
+    End Function
+    Private Function GetSortMenuItem() As MenuItem
+        Return mnuAlphabetize
+    End Function
+    Private Function GetGroupByTypeOption() As MenuItem
+        Return mnuSbTagType
+    End Function
+    Private Function GetFolderViewOption() As MenuItem
+        Return mnuSbFolders
+    End Function
+    Private Function GetEnableRenameMenuItem() As MenuItem
+        Return mnuSbTagType
+    End Function
+    Private Function GetDisableRenameMenuItem() As MenuItem
+        Return mnuSbFolders
+    End Function
+    Private Function GetRenameMenuItem() As MenuItem
+        Return mnuSbTagType
+    End Function
+    Private Function GetFileMenu() As MenuItem
+        Return mnuFile
+    End Function
+    Private Function GetMenuOpenFile() As MenuItem
+        Return mnuFileOpen
+    End Function
+    Private Function GetMenuSecondItem() As MenuItem
+        Return mnuFileClose
+    End Function
+    Private Function GetMenuThirdItem() As MenuItem
+        Return mnuFileSep1
+    End Function
+    Private Function GetMenuSeparator() As MenuItem
+        Return mnuFileSep2
+    End Function
+    Private Function GetMenuLastItem() As MenuItem
+        Return mnuFileExit
+    End Function
+    Private Function GetHeaderGroup() As GroupBox
+        Return grpSoundEditor
+    End Function
+    Private Function GetFilterGroup() As GroupBox
+        Return grpSoundProperties
+    End Function
+    Private Function GetSoundGroup() As Button
+        Return btnPlaySound
+    End Function
+    Private Function GetMediaPlayer() As AxMediaPlayer.AxMediaPlayer
+        Return wmpSound
+    End Function
+    Private Function GetEnabledCheckBox() As CheckBox
+        Return chkAttachHeader
+    End Function
+    Private Function GetFolderTree() As TreeView
+        Return trwSoundChunks
+    End Function
+    Private Function GetSoundLocationBox() As Label
+        Return lblSoundName
+    End Function
+    Private Function GetChannelCountBox() As Label
+        Return lblSoundChannels
+    End Function
+    Private Function GetMessageLabel() As Label
+        Return lblCombinedSize
+    End Function
+    Private Function GetFormatBox() As Label
+        Return lblSoundFormat
+    End Function
+    Private Function GetDetailLabel() As Label
+        Return lblSoundMap
+    End Function
+    Private Function GetSoundOffsetBox() As TextBox
+        Return txtSoundOffset
+    End Function
+    Private Function GetSoundLengthBox() As TextBox
+        Return txtSoundSize
+    End Function
+    Private Function GetUpdateButton() As Button
+        Return btnInjectChunk
+    End Function
+    Private Function GetBackButton() As Button
+        Return btnSaveChunk
+    End Function
+    Private Function GetConfirmButton() As Button
+        Return btnInjectSound
+    End Function
+    Private Function GetErrorLabel() As Label
+        Return lblSoundOffset
+    End Function
+    Private Function GetIconLabel() As Label
+        Return lblSoundSize
+    End Function
+    Private Function GetSoundItem1() As Button
+        Return btnSaveSound
+    End Function
+    Private Function GetSoundItem2() As TextBox
+        Return txtSoundOffset
+    End Function
+    Private Function GetSoundItem3() As TextBox
+        Return txtSoundSize
+    End Function
+    Private Function GetSoundItem4() As Label
+        Return lblSoundFormat
+    End Function
+    Private Function GetSoundItem5() As Label
+        Return lblSoundChannels
+    End Function
+    Private Function GetSoundItem6() As Label
+        Return lblSoundName
+    End Function
+    Private Function GetSettingsGroup() As GroupBox
+        Return grpBspEditor
+    End Function
+    Private Function GetSearchTextBox() As TextBox
+        Return txtBspMagic
+    End Function
+    Private Function GetValueTextBox() As TextBox
+        Return txtBspSize
+    End Function
+    Private Function GetNameTextBox() As TextBox
+        Return txtBspOffset
+    End Function
+    Private Function GetSearchLabel() As Label
+        Return lblBspMagic
+    End Function
+    Private Function GetScenarioItem1() As Label
+        Return lblBspSize
+    End Function
+    Private Function GetNameLabel() As Label
+        Return lblBspOffset
+    End Function
+    Private Function GetApplyButton() As Button
+        Return btnInjectBsp
+    End Function
+    Private Function GetColumnsGroup() As GroupBox
+        Return grpModelEditor
+    End Function
+    Private Function GetRemoveButton() As Button
+        Return btnInjectRawModel
+    End Function
+    Private Function GetAddButton() As Button
+        Return btnSaveModel
+    End Function
+    Private Function GetDetailsGroup() As GroupBox
+        Return grpPlugin
+    End Function
+    Private Function GetPlayButton() As Button
+        Return btnPluginInfo
+    End Function
+    Private Function GetBrowseButton2() As Button
+        Return btnSavePlugin
+    End Function
+    Private Function GetOptionsGroup() As GroupBox
+        Return grpBitmapEditor
+    End Function
+    Private Function GetPreviewGroup() As GroupBox
+        Return grpBitmapProperties
+    End Function
+    Private Function GetLogoPictureBox() As PictureBox
+        Return picBitmap
+    End Function
+    Private Sub SetLogoPictureBox(ByVal value As PictureBox)
+        picBitmap = value
+    End Sub
+    Private Function GetNavigationTree() As TreeView
+        Return trwBitmaps
+    End Function
+    Private Function GetCaptionLabel() As Label
+        Return lblBitmapName
+    End Function
+    Private Function GetStatusLabel() As Label
+        Return lblBitmapMap
+    End Function
+    Private Function GetHintLabel() As Label
+        Return lblBitmapProperties
+    End Function
+    Private Function GetCommentTextBox() As TextBox
+        Return txtBitmapOffset
+    End Function
+    Private Function GetOffsetTextBox() As TextBox
+        Return txtBitmapSize
+    End Function
+    Private Function GetDescriptionTextBox() As TextBox
+        Return txtBitmapSize
+    End Function
+    Private Function GetIncludeRawCheckBox() As CheckBox
+        Return chkBitmapEoF
+    End Function
+    Private Function GetChunkTrackBar() As TrackBar
+        Return sldBitmapLod
+    End Function
+    Private Function GetTitleLabel() As Label
+        Return lblBitmapOffset
+    End Function
+    Private Function GetFooterLabel() As Label
+        Return lblBitmapSize
+    End Function
+    Private Function GetBrowseButton() As Button
+        Return btnInjectTexture
+    End Function
+    Private Function GetLoadButton() As Button
+        Return btnSaveTexture
+    End Function
+    Private Function GetCloseButton() As Button
+        Return btnInjectBitmap
+    End Function
+    Private Function GetExportButton() As Button
+        Return btnSaveBitmap
+    End Function
+    Private Function GetPreviewButton() As Button
+        Return btnSaveBitmapInfo
+    End Function
+    Private Function GetSaveButton() As Button
+        Return btnInjectSubmap
+    End Function
+    Private Function GetResetButton() As Button
+        Return btnSaveSubmap
+    End Function
+    Private Function GetBitmapItem1() As GroupBox
+        Return grpBitmapLod
+    End Function
+    Private Function GetBitmapItem2() As Button
+        Return btnSaveBitmapLod
+    End Function
+    Private Function GetBitmapItem3() As Label
+        Return lblBitmapLod
+    End Function
+    Private Function GetBitmapItem4() As TrackBar
+        Return sldBitmapLod
+    End Function
+    Private Function GetBitmapItem5() As Button
+        Return btnEditBitmap
+    End Function
+    Private Function GetXPanderItems() As XPanderControl.XPanderList
+        Return xplLeft
+    End Function
+    Private Function GetRenderHost() As TD.Eyefinder.NavigationPane
+        Return panInformation
+    End Function
+    Private Function z3() As TD.Eyefinder.NavigationBar
+        Return navRight
+    End Function
+    Private Function pnlDisplay() As TD.Eyefinder.NavigationBar
+        Return navRight
+    End Function
+
+End Class
