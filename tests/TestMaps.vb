@@ -8,10 +8,14 @@ Public Module TestMaps
     Public Const Magic2 As Integer = &H10000000, Magic1 As Integer = &H40440000, BspMagic As Integer = &H20000000
     ''' <summary>Halo 2 file offsets: scnr metadata, bitmap raw, sound raw, and the BSP block (WithBsp).</summary>
     Public Const ScnrAt As Integer = &H1000, RawBitmAt As Integer = &H1400, RawSoundAt As Integer = &H1500, BspAt As Integer = &H1600
+    ''' <summary>Halo 2 without WithBsp: the bitm metadata and its 116-byte bitmap entry (chunk offsets at +28, sizes at +52).</summary>
+    Public Const BitmAt As Integer = &H1240, BitmEntryAt As Integer = BitmAt + &H80
     ''' <summary>Values in the Halo 2 scnr metadata: a float at +0x10, an integer at +0x14, a string
     ''' reference to Scripts(1) at +0x20 and a tag reference (class, ID) to the bitm at +0x40.</summary>
     Public Const ScnrFloat As Single = 2.5F, ScnrInteger As Integer = 1234
     Public ReadOnly Scripts() As String = {"", "default", "beep_string"}
+    ''' <summary>The length of the model section's raw data written by WriteHalo2(ModelRaw:=True).</summary>
+    Public Const ModelRawLength As Integer = &H40
     ''' <summary>The collision vertices (X, Y, Z) of the sbsp written by WriteHalo2(WithBsp:=True).</summary>
     Public ReadOnly Vertices()() As Single = {New Single() {1, 2, 3}, New Single() {-4.5F, 5.25F, 6}, New Single() {7, -8, 0.5F}}
     ''' <summary>A new temp folder per test run, deleted when the test domain unloads.</summary>
@@ -23,8 +27,8 @@ Public Module TestMaps
         Return Made
     End Function
 
-    Public Function WriteHalo2(Optional ByVal WithBsp As Boolean = False, Optional ByVal WithModel As Boolean = False) As String
-        Return WriteBytes(Halo2(WithBsp, WithModel))
+    Public Function WriteHalo2(Optional ByVal WithBsp As Boolean = False, Optional ByVal WithModel As Boolean = False, Optional ByVal ModelRaw As Boolean = False, Optional ByVal TwoSoundChunks As Boolean = False) As String
+        Return WriteBytes(Halo2(WithBsp, WithModel, ModelRaw, TwoSoundChunks))
     End Function
 
     Public Function WriteHalo1(Optional ByVal Version As Short = 7) As String
@@ -49,7 +53,10 @@ Public Module TestMaps
         Return ((&HE174 + Index) << 16) Or Index
     End Function
 
-    Public Function Halo2(Optional ByVal WithBsp As Boolean = False, Optional ByVal WithModel As Boolean = False) As Byte()
+    ''' <param name="ModelRaw">With WithModel: the mode metadata moves to the old end of the file and holds one
+    ''' 92-byte section entry (at +0x30, pointer at +40) whose ModelRawLength raw bytes lie at +0x100.</param>
+    ''' <param name="TwoSoundChunks">The sound's 256 raw bytes become two 128-byte chunks (table in the scnr's tail).</param>
+    Public Function Halo2(Optional ByVal WithBsp As Boolean = False, Optional ByVal WithModel As Boolean = False, Optional ByVal ModelRaw As Boolean = False, Optional ByVal TwoSoundChunks As Boolean = False) As Byte()
         Dim Tags As New List(Of String()) From {New String() {"scnr", "scenarios\test\test"}}
         If WithBsp Then Tags.Add(New String() {"sbsp", "scenarios\test\test_bsp"})
         Tags.Add(New String() {"bitm", "textures\test\bitmap"})
@@ -107,6 +114,21 @@ Public Module TestMaps
         End If
         If WithModel Then At(W, MetaAt("mode") + 36).Write(0) : W.Write(Magic2 + MetaAt("mode"))  ' no model sections
         BitmapAndSound(W, Magic2, MetaAt("bitm"), MetaAt("snd!"), RawBitmAt, RawSoundAt)
+        If TwoSoundChunks Then
+            At(W, MetaAt("snd!") + &H60 + 14).Write(CShort(2)) : At(W, MetaAt("snd!") + 68).Write(Magic2 + ScnrAt + &H220)
+            At(W, ScnrAt + &H220).Write(RawSoundAt) : W.Write(CShort(&H80))      ' 12-byte entries: offset, length
+            At(W, ScnrAt + &H22C).Write(RawSoundAt + &H80) : W.Write(CShort(&H80))
+        End If
+        If ModelRaw Then
+            Dim ModeAt As Integer = EndOfFile
+            At(W, TagsStart + 16 * Tags.FindIndex(Function(T) T(0) = "mode") + 8).Write(Magic2 + ModeAt) : W.Write(&H90)
+            At(W, ModeAt + 36).Write(1) : W.Write(Magic2 + ModeAt + &H30)
+            At(W, ModeAt + &H30 + 56).Write(ModeAt + &H100) : W.Write(ModelRawLength)
+            For i As Integer = 0 To ModelRawLength - 1
+                At(W, ModeAt + &H100 + i).Write(CByte((i * 5 + 3) And &HFF))
+            Next
+            EndOfFile = ModeAt + &H200 : At(W, 8).Write(EndOfFile)
+        End If
         W.BaseStream.SetLength(EndOfFile)
         Return CType(W.BaseStream, MemoryStream).ToArray
     End Function

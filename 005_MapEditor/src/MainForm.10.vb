@@ -176,13 +176,13 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Acts only when the selected chunk's name is "Internal"; otherwise nothing is written and the
+    ''' Acts only when the chunk's name is "Internal"; otherwise nothing is written and the
     ''' function returns 0. The return value is the length of the source file, not the number of
     ''' bytes written.
     ''' </summary>
     Public Function InjectChunkData(ByVal OutputPath As String, ByVal BlockIndex As Integer, ByVal PermutationIndex As Short) As Long
 
-        If Sounds.Entries(SelectedParentTag).Names(ChunkNumber) = "Internal" Then
+        If Sounds.Entries(BlockIndex).Names(PermutationIndex) = "Internal" Then
             Dim MapInject As New FileStream(Map.MapFile, FileMode.Open)
             Dim MapExtract As New FileStream(OutputPath, FileMode.Open)
             Dim Reader As New BinaryReader(MapExtract)
@@ -629,7 +629,7 @@ Partial Public Class MainForm
 
         ' A file starting with RIFF has its first 48 bytes skipped, so a 10048-byte file injects
         ' 10000 bytes. Any other file is injected whole.
-        RIFFString = Reader.ReadChars(4)
+        RIFFString = System.Text.Encoding.ASCII.GetString(Reader.ReadBytes(4))
 
         'Quick statement just to make sure that this is a RIFF-style sample.
         If RIFFString = "RIFF" Then

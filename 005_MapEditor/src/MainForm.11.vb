@@ -23,7 +23,7 @@ Partial Public Class MainForm
 
         ' A RIFF source has its first 48 bytes skipped, so only the data after that header is
         ' injected and counted in SourceLen.
-        If New String(MainReader.ReadChars(4)) = "RIFF" Then
+        If System.Text.Encoding.ASCII.GetString(MainReader.ReadBytes(4)) = "RIFF" Then
             MainReader.BaseStream.Seek(48, SeekOrigin.Begin)
             SourceLen = SourceStream.Length - 48
         Else
@@ -33,7 +33,7 @@ Partial Public Class MainForm
 
         '//Check Size
         If SourceLen > CurrentTagInfo.Part.PartSize Then
-            If MsgBox("The sound you are injecting is bigger than the current sound and will be truncated to fit the alotted space. Continue?", MsgBoxStyle.YesNo, "Sound Injector") = MsgBoxResult.No Then Exit Sub
+            If MsgBox("The sound you are injecting is bigger than the current sound and will be truncated to fit the alotted space. Continue?", MsgBoxStyle.YesNo, "Sound Injector") = MsgBoxResult.No Then MainReader.Close() : MainWriter.Close() : Exit Sub
         End If
 
         Dim i As Short
@@ -138,7 +138,7 @@ Partial Public Class MainForm
             ' followed by its length.
             newWriter.BaseStream.Seek(56 + ReflexivePointer + (92 * i), SeekOrigin.Begin)
             newWriter.Write(insertPoint)
-            newWriter.Write(ModelStream.BaseStream.Length)
+            newWriter.Write(CInt(ModelStream.BaseStream.Length))
 
             insertPoint = insertPoint + DifferenceSize
             TotalChange = TotalChange + DifferenceSize

@@ -176,6 +176,8 @@ Partial Public Class MainForm
         If GetOpenDialog().ShowDialog = DialogResult.OK Then
             LoadMap(GetOpenDialog().FileName)
             Me.Text = "ADI: " & Map.Title
+            ' Shown first: on Mono, showing a menu shows all its items too.
+            GetMenuTools().Visible = True
             If Map.Format = Functions.Functions.HaloMapStruct.HaloFormat.Halo2 Then
                 ' Show-hidden is offered only when the string table is not shifted. The other
                 ' Halo 2 menus show regardless, and all of them are hidden for other formats.
@@ -195,7 +197,6 @@ Partial Public Class MainForm
                 GetMenuRebuild().Visible = False
                 GetMenuStrings().Visible = False
             End If
-            GetMenuTools().Visible = True
         End If
         Me.Cursor = Cursors.Default
     End Sub

@@ -295,6 +295,16 @@ Partial Public Class MainForm
     End Sub
     Private Sub NoOpHandler(ByVal sender As Object, ByVal e As System.EventArgs)
     End Sub
+    ''' <summary>
+    ''' A double-click on a tag node opens the hex view of that tag's metadata.
+    ''' </summary>
+    Private Sub ShowTagHex(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles trwTagViewer.NodeMouseDoubleClick
+        If IsNumeric(e.Node.Tag) Then
+            Dim viewer As New HexViewerForm(CInt(e.Node.Tag), Map, Me)
+            viewer.Show()
+        End If
+    End Sub
+
     Private Sub TreeNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trwTagViewer.AfterSelect
         ' Nodes whose Tag is not numeric carry no tag index and are ignored.
         If IsNumeric(e.Node.Tag) Then

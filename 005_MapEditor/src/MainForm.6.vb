@@ -210,12 +210,12 @@ Partial Public Class MainForm
         Writer = Nothing
         MetaValues = Nothing
         If Map.Tags(tagIndex).TagType = "sbsp" Then
-            ' The output path must contain a backslash, because the folder is everything before
+            ' The output path must contain a \ or /, because the folder is everything before
             ' the last one.
-            If Not Directory.Exists(Filename.Substring(0, Filename.LastIndexOf("\"))) Then
-                Directory.CreateDirectory(Filename.Substring(0, Filename.LastIndexOf("\")))
+            If Not Directory.Exists(Filename.Substring(0, Filename.LastIndexOfAny("\/".ToCharArray))) Then
+                Directory.CreateDirectory(Filename.Substring(0, Filename.LastIndexOfAny("\/".ToCharArray)))
             End If
-            ExportBspMeshes(Filename.Substring(0, Filename.LastIndexOf("\")))
+            ExportBspMeshes(Filename.Substring(0, Filename.LastIndexOfAny("\/".ToCharArray)))
         End If
     End Sub
 

@@ -303,8 +303,8 @@ Partial Public Class MainForm
             Next
 
             If metaStream.Length < tag.MetaSize Then
-                mapReader.BaseStream.Seek(tag.MetaOffset + metaStream.Length - 1, IO.SeekOrigin.Begin)
-                For byteIndex As Integer = 0 To tag.MetaSize - metaStream.Length
+                mapReader.BaseStream.Seek(tag.MetaOffset + metaStream.Length, IO.SeekOrigin.Begin)
+                For byteIndex As Integer = 1 To tag.MetaSize - metaStream.Length
                     ' "0" converts as a number, so the byte written is 0, not the character
                     ' code of "0".
                     mapReader.BaseStream.WriteByte("0")
@@ -582,11 +582,11 @@ Partial Public Class MainForm
         writer = New IO.BinaryWriter(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
 
         ' Start is PointerToIndex + IndexLen + 12 per tag type + 16 per tag; for example,
-        ' &H1000 + &H40 + 10×12 + 100×16 = &H16F8. Zeros are written up to and including
-        ' Tags(0).MetaOffset.
+        ' &H1000 + &H40 + 10×12 + 100×16 = &H16F8. Zeros are written up to Tags(0).MetaOffset,
+        ' where tag 0's meta begins.
         writer.BaseStream.Seek(16 * Map.TagCount + Map.TagTypeCount * 12 + Map.IndexLen + Map.PointerToIndex, IO.SeekOrigin.Begin)
 
-        For position As Long = 16 * Map.TagCount + Map.TagTypeCount * 12 + Map.IndexLen + Map.PointerToIndex To Map.Tags(0).MetaOffset
+        For position As Long = 16 * Map.TagCount + Map.TagTypeCount * 12 + Map.IndexLen + Map.PointerToIndex To Map.Tags(0).MetaOffset - 1
             writer.Write(CByte(0))
         Next
 

@@ -695,12 +695,10 @@ Partial Public Class MainForm
 
     Private Sub LayoutControlsOnResize(ByVal sender As Object, ByVal e As System.EventArgs) Handles xpcMetaScanner.Resize
 
-        ' Widths follow the container minus fixed margins. A width of 300 gives 284, 212 and 284,
-        ' and a left edge of 180.
+        ' Widths follow the container minus fixed margins. A width of 300 gives 284, 212 and 284.
         GetItemsListView.Width = GetResizeXPander.Width - 16
         GetStyleComboBox.Width = GetResizeXPander.Width - 88
         GetCancelButton.Width = GetResizeXPander.Width - 16
-        GetOptionOne.Left = GetResizeXPander.Width - 120
 
     End Sub
 

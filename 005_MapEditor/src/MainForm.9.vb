@@ -302,9 +302,9 @@ Partial Public Class MainForm
         Dim mp As New BinaryWriter(fs)
 
         mp.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.DataPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
-        ' An offset of zero or less is written as 0xFFFFFFFF, which LoadBitmaps reads as the end
-        ' of the offset list.
-        If offset > 0 Then
+        ' An offset of 0 or -1 is written as 0xFFFFFFFF, which LoadBitmaps reads as the end of the
+        ' offset list. A shared offset has the sign bit set and is written as it is.
+        If offset > 0 Or offset < -1 Then
             mp.Write(offset)
         Else : mp.Write(CByte(255)) : mp.Write(CByte(255)) : mp.Write(CByte(255)) : mp.Write(CByte(255))
         End If
@@ -471,10 +471,9 @@ Partial Public Class MainForm
         bitmapcount = br.ReadInt32
 
         If injectFiles = False Then
-            ' If the file lists more bitmaps than are loaded, the count written back comes from
-            ' CurrentMetaInfo.
+            ' If the file lists more bitmaps than are loaded, the loaded count is written back.
             If bitmapcount > Sounds.Header.Count Then
-                bitmapcount = CurrentMetaInfo.Header.Count
+                bitmapcount = Sounds.Header.Count
                 bw.BaseStream.Seek(68, SeekOrigin.Begin)
                 bw.Write(bitmapcount)
             End If
@@ -483,6 +482,8 @@ Partial Public Class MainForm
         Dim filelengths(1) As Integer
         If injectFiles = True Then
             Dim filesinfolder() As String = Directory.GetFiles(foldername & "\")
+            ' In name order, as the chunks are numbered (Mono lists a folder unsorted).
+            Array.Sort(filesinfolder)
             ReDim filelengths(filesinfolder.Length)
             For f As Integer = 0 To filesinfolder.Length - 1
                 filelengths(f) = CInt(FileLen(filesinfolder(f)))
@@ -502,7 +503,7 @@ Partial Public Class MainForm
             bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmaploop), SeekOrigin.Begin)
 
             If injectFiles = True Then
-                For blockloop As Short = 0 To bitmapcount - 1
+                For blockloop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
                     tbloffset = 0
                     ' tbloffset is the total length of the files before this block. For example,
                     ' with lengths 100 and 200, block 2 goes at EndOfFile + 300.
@@ -513,7 +514,8 @@ Partial Public Class MainForm
                 Next
             Else
                 For submaploop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
-                    bw.Write(CInt(Sounds.Entries(bitmaploop).Offsets(submaploop)))
+                    ' The location flag that LoadBitmaps took off is put back, so an external chunk stays external.
+                    bw.Write(CInt(Sounds.Entries(bitmaploop).Offsets(submaploop)) Or If(Sounds.Entries(bitmaploop).Names(submaploop) = "External Main Menu", &H40000000, If(Sounds.Entries(bitmaploop).Names(submaploop) = "External Shared", &H80000000, 0)))
                 Next
             End If
         Next
@@ -527,7 +529,7 @@ Partial Public Class MainForm
 
         For bitmapindex As Integer = 0 To bitmapcount - 1
             If injectFiles = True Then
-                For blockloop As Short = 0 To bitmapcount - 1
+                For blockloop As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
                     tbloffset = 0
                     For tbl As Short = 0 To blockloop - 1
                         tbloffset += filelengths(tbl)
@@ -573,7 +575,7 @@ Partial Public Class MainForm
             Dim l As Integer
             For l = 0 To bitmapsub.Columns - 1
                 Dim m As Integer
-                For m = 0 To bitmapsub.Sizes(l)
+                For m = 0 To bitmapsub.Sizes(l) - 1
                     ' The reader and writer share one stream, so the position is set again before
                     ' both the read and the write.
                     br.BaseStream.Seek(bitmapsub.Offsets(l) + m, SeekOrigin.Begin)

@@ -1274,7 +1274,7 @@ Partial Public Class MainForm
         Me.lblRandomBox.TabIndex = 7
         Me.lblRandomBox.Text = "Click me to add a tag!"
         Me.lblRandomBox.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
-        Me.lblRandomBox.Visible = False
+        Me.lblRandomBox.Visible = True
         '
         'panInformation
         '

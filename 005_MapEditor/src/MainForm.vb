@@ -290,6 +290,9 @@ Partial Public Class MainForm
             LoadMap(commands(1), False)
             ' Title is read after LoadMap, so the caption reflects the map just loaded.
             Text = "ADI: " + Map.Title
+            ' This is shown for every format once a map is loaded from the command line. It is
+            ' shown first: on Mono, showing a menu shows all its items too.
+            I4().Visible = True
 
             ' Both branches set every item explicitly, so visibility never depends on designer
             ' defaults or on a previous map.
@@ -314,8 +317,6 @@ Partial Public Class MainForm
                 E5().Visible = False
             End If
 
-            ' This is shown for every format once a map is loaded from the command line.
-            I4().Visible = True
             Cursor = Cursors.Default
         End If
 

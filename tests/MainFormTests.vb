@@ -1,0 +1,158 @@
+''' <summary>MainForm's step-2 jobs (start, open, view, browse, edit tag entries, recent files, close),
+''' driven through its menus and tree as a user does (Program.vb).</summary>
+Public Class MainFormTests
+    Private Shared ReadOnly Halo2Tools() As String = {"mnuCompiler", "mnuBlueGuerilla", "mnuBetaStuff", "mnuMicrosoft", "mnuDebug"}
+
+    Private Shared Function Tree(ByVal Form As MapEditor.MainForm) As TreeView
+        Return Item(Of TreeView)(Form, "trwTagViewer")
+    End Function
+
+    Private Shared Function Texts(ByVal Nodes As TreeNodeCollection) As String()
+        Return Nodes.Cast(Of TreeNode).Select(Function(N) N.Text).ToArray
+    End Function
+
+    Private Shared Sub Click(ByVal Form As MapEditor.MainForm, ByVal Name As String)
+        Item(Of MenuItem)(Form, Name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Sub SelectTag(ByVal Form As MapEditor.MainForm, ByVal Index As Integer)
+        Tree(Form).SelectedNode = Form.Map.Tags(Index).Node
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function LibraryPane(ByVal Form As MapEditor.MainForm) As TD.Eyefinder.NavigationPane
+        Return Item(Of TD.Eyefinder.NavigationBar)(Form, "navRight").Controls.OfType(Of TD.Eyefinder.NavigationPane).Single(Function(P) P.Text = "Test Library")
+    End Function
+
+    <Fact>
+    Sub StartsWithTheLibraryPane()
+        Using Form As MapEditor.MainForm = Program.Start()
+            Assert.True(Form.Visible)
+            Assert.Equal("Test_Library.DefaultControl", LibraryPane(Form).Controls.Cast(Of Control).Single.GetType.FullName)
+            Assert.Empty(Tree(Form).Nodes)
+        End Using
+    End Sub
+
+    ''' <summary>The program reads its argument from Environment.GetCommandLineArgs, which a test host cannot
+    ''' set: MapEditor.exe runs as a child process on the test's display; its window title (xwininfo) and
+    ''' the recent-files list it keeps beside itself show the map it opened.</summary>
+    <Fact>
+    Sub OpensTheMapGivenOnTheCommandLine()
+        Dim MapPath As String = TestMaps.WriteHalo2()
+        Dim Output As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim Recent As String = Path.Combine(Output, "ADI_619259.recent")
+        Dim Start As New ProcessStartInfo("mono", "MapEditor.exe """ & MapPath & """") With {.WorkingDirectory = Output, .UseShellExecute = False}
+        Start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim Child As Process = Process.Start(Start)
+        Try
+            Dim Windows As String = ""
+            Dim Until As Date = Now.AddSeconds(60)
+            Do Until Windows.Contains("""ADI: Unknown: testmap""") OrElse Now > Until OrElse Child.HasExited
+                Threading.Thread.Sleep(500)
+                Dim Info As Process = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                Windows = Info.StandardOutput.ReadToEnd
+                Info.WaitForExit()
+            Loop
+            Assert.Contains("""ADI: Unknown: testmap""", Windows)
+            Assert.Equal(MapPath, File.ReadLines(Recent).First)
+        Finally
+            If Not Child.HasExited Then Child.Kill()
+            Child.WaitForExit()
+            File.Delete(Recent)
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData(8)>
+    <InlineData(7)>
+    <InlineData(5)>
+    <InlineData(609)>
+    Sub FileOpenLoadsEachFormat(ByVal Version As Short)
+        Using Form As MapEditor.MainForm = Program.Start(If(Version = 8, TestMaps.WriteHalo2(), TestMaps.WriteHalo1(Version)))
+            Assert.Equal("ADI: Unknown: testmap", Form.Text)
+            Assert.Equal({"[bitm] Bitmap Texture (1 Item)", "[scnr] Scenario (1 Item)", "[snd!] Sound (1 Item)"}, Texts(Tree(Form).Nodes))
+            Assert.Equal({"Map Name - testmap", "Tag Count - 3", "Tag Index Offset - 0xA00", "Metadata Offset - 0x" & If(Version = 8, "1000", "C00")},
+                         {"lblMN", "lblTC", "lblIO", "lblMDO"}.Select(Function(Name) Item(Of Label)(Form, Name).Text))
+            Assert.True(Item(Of MenuItem)(Form, "mnuTools").Visible)
+            Assert.All(Halo2Tools, Sub(Name) Assert.Equal(Version = 8, Item(Of MenuItem)(Form, Name).Visible))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub ViewMenuRegroupsTheTree()
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2())
+            Click(Form, "mnuSbFolders")
+            Assert.Equal({"scenarios", "sound", "textures"}, Texts(Tree(Form).Nodes))
+            Assert.Equal({"beep.snd!"}, Texts(Tree(Form).Nodes(1).Nodes(0).Nodes))
+            Click(Form, "mnuSbTagType")
+            Assert.Equal({"[bitm] Bitmap Texture (1 Item)", "[scnr] Scenario (1 Item)", "[snd!] Sound (1 Item)"}, Texts(Tree(Form).Nodes))
+            Click(Form, "mnuAlphabetize")
+            Assert.Equal({"[scnr] Scenario (1 Item)", "[bitm] Bitmap Texture (1 Item)", "[snd!] Sound (1 Item)"}, Texts(Tree(Form).Nodes))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SelectingATagShowsItsInformation()
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2(WithModel:=True))
+            Item(Of RadioButton)(Form, "radDependency").PerformClick()
+            SelectTag(Form, 0)
+            Assert.Equal({"scenarios\test\test", "scnr", "1000", "576", Hex(TestMaps.TagId(0))},
+                         {"txtFilename", "cmbInfoTagType", "txtMO", "txtMS", "txtTI"}.Select(Function(Name) Item(Of Control)(Form, Name).Text))
+            Assert.Equal({"bitm - textures\test\bitmap"}, Item(Of ListView)(Form, "lstDependency").Items.Cast(Of ListViewItem).Select(Function(I) I.Text))
+            Assert.True(LibraryPane(Form).Enabled)
+            SelectTag(Form, 2)
+            Assert.Equal("mode", Item(Of ComboBox)(Form, "cmbInfoTagType").Text)
+            Assert.False(LibraryPane(Form).Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SavesTagInformationAndRenamesInTheTree()
+        Dim MapPath As String = TestMaps.WriteHalo2()
+        Using Form As MapEditor.MainForm = Program.Start(MapPath)
+            SelectTag(Form, 0)
+            Item(Of TextBox)(Form, "txtFilename").Text = "scenarios\test\tess"
+            Item(Of TextBox)(Form, "txtMS").Text = "560"
+            Item(Of Button)(Form, "btnSaveTagInfo").PerformClick()
+            Assert.Equal(560, BitConverter.ToInt32(File.ReadAllBytes(MapPath), Form.Map.TagsStart + 12))
+            ' The label edit renames the selected tag; a shorter name is padded with NULs.
+            SelectTag(Form, 2)
+            Form.Map.Tags(2).Node.BeginEdit()
+            Tree(Form).Controls.OfType(Of TextBox).Single.Text = "snd"
+            Form.Map.Tags(2).Node.EndEdit(False)
+            Program.Open(Form, MapPath)
+            Assert.Equal({"scenarios\test\tess", "textures\test\bitmap", "snd"}, Form.Map.Tags.Select(Function(T) T.Filename))
+            Assert.Equal(560, Form.Map.Tags(0).MetaSize)
+            Assert.Contains("snd", Texts(Tree(Form).Nodes(2).Nodes))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub RecentFilesListBothMapsAndReopen()
+        Dim First As String = TestMaps.WriteHalo2(), Second As String = TestMaps.WriteHalo1()
+        Using Form As MapEditor.MainForm = Program.Start(First)
+            Program.Open(Form, Second)
+            Dim Menu As MenuItem = Item(Of MenuItem)(Form, "mnuFile")
+            Dim Listed As Func(Of String()) = Function() Menu.MenuItems.Cast(Of MenuItem).SkipWhile(Function(M) M.Text <> "-").Skip(1).TakeWhile(Function(M) M.Text <> "-").Select(Function(M) M.Text).ToArray
+            Assert.Equal({Second, First}, Listed().Take(2))
+            Menu.MenuItems.Cast(Of MenuItem).First(Function(M) M.Text = First).PerformClick()
+            Application.DoEvents()
+            Assert.Equal(First, Form.Map.MapFile)
+            Assert.Equal(HaloMapStruct.HaloFormat.Halo2, Form.Map.Format)
+            Assert.Equal({First, Second}, Listed().Take(2))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub CloseClearsTheMapAndExitClosesTheWindow()
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2())
+            Click(Form, "mnuFileClose")
+            Assert.Empty(Tree(Form).Nodes)
+            Assert.Equal("ADI", Form.Text)
+            Assert.Equal("", Form.Map.MapFile)
+            Click(Form, "mnuFileExit")
+            Assert.True(Form.IsDisposed)
+        End Using
+    End Sub
+End Class
