@@ -35,32 +35,53 @@ Public Class MainFormTests
     End Sub
 
     ''' <summary>The program reads its argument from Environment.GetCommandLineArgs, which a test host cannot
-    ''' set: MapEditor.exe runs as a child process on the test's display; its window title (xwininfo) and
-    ''' the recent-files list it keeps beside itself show the map it opened.</summary>
-    <Fact>
-    Sub OpensTheMapGivenOnTheCommandLine()
-        Dim MapPath As String = TestMaps.WriteHalo2()
-        Dim Output As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim Recent As String = Path.Combine(Output, "ADI_619259.recent")
-        Dim Start As New ProcessStartInfo("mono", "MapEditor.exe """ & MapPath & """") With {.WorkingDirectory = Output, .UseShellExecute = False}
+    ''' set: MapEditor.exe runs with MapPath as a child process on the test's display. Returns whether a window
+    ''' titled Title shows (xwininfo) within 60 s while the child runs; its message boxes (titled "Functions",
+    ''' the parser's) are answered with Return (xdotool) on the way.</summary>
+    Private Shared Function ChildShows(ByVal MapPath As String, ByVal Title As String) As Boolean
+        Dim Start As New ProcessStartInfo("mono", "MapEditor.exe """ & MapPath & """") With {.WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory, .UseShellExecute = False}
         Start.EnvironmentVariables("MONO_IOMAP") = "all"
         Dim Child As Process = Process.Start(Start)
         Try
             Dim Windows As String = ""
             Dim Until As Date = Now.AddSeconds(60)
-            Do Until Windows.Contains("""ADI: Unknown: testmap""") OrElse Now > Until OrElse Child.HasExited
+            Do Until Windows.Contains("""" & Title & """") OrElse Now > Until OrElse Child.HasExited
                 Threading.Thread.Sleep(500)
+                Process.Start(New ProcessStartInfo("xdotool", "search --name ^Functions$ key --window %1 Return") With {.UseShellExecute = False}).WaitForExit()
                 Dim Info As Process = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
                 Windows = Info.StandardOutput.ReadToEnd
                 Info.WaitForExit()
             Loop
-            Assert.Contains("""ADI: Unknown: testmap""", Windows)
-            Assert.Equal(MapPath, File.ReadLines(Recent).First)
+            Threading.Thread.Sleep(1000)
+            Return Windows.Contains("""" & Title & """") AndAlso Not Child.HasExited
         Finally
             If Not Child.HasExited Then Child.Kill()
             Child.WaitForExit()
+        End Try
+    End Function
+
+    <Fact>
+    Sub OpensTheMapGivenOnTheCommandLine()
+        Dim MapPath As String = TestMaps.WriteHalo2()
+        Dim Recent As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ADI_619259.recent")
+        Try
+            Assert.True(ChildShows(MapPath, "ADI: Unknown: testmap"))
+            Assert.Equal(MapPath, File.ReadLines(Recent).First)
+        Finally
             File.Delete(Recent)
         End Try
+    End Sub
+
+    ''' <summary>Load's message is the only report; the window is left as Close leaves it, on both paths.</summary>
+    <Fact>
+    Sub AFileThatIsNotAMapLeavesTheWindowEmpty()
+        Dim NotAMap As String = TestMaps.WriteBytes(Text.Encoding.ASCII.GetBytes("not a map"))
+        Assert.True(ChildShows(NotAMap, "ADI"))
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2())
+            Assert.Equal("Invalid map.", Program.Answer(Sub() Item(Of MenuItem)(Form, "mnuFileOpen").PerformClick(), NotAMap))
+            Assert.Empty(Tree(Form).Nodes)
+            Assert.Equal("ADI", Form.Text)
+        End Using
     End Sub
 
     <Theory>

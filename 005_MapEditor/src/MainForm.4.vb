@@ -99,6 +99,8 @@ Partial Public Class MainForm
         Map.MapFile = fileName
         Map.MapDir = fileName.Substring(0, fileName.LastIndexOfAny("\/".ToCharArray))
         Map.Load()
+        ' A rejected file (MapFile cleared, or a compressed Halo 1 map) leaves the window as Close does.
+        If Map.MapFile = "" Or (Map.Format = Functions.Functions.HaloMapStruct.HaloFormat.Halo1 And Map.Compression) Then ResetMapView(Nothing, Nothing) : Exit Sub
         PopulateTagTree(Map.Tree)
         ' Adding 2^32 shows a negative magic as its unsigned 32-bit value, so -1 shows as
         ' FFFFFFFF.
@@ -175,6 +177,7 @@ Partial Public Class MainForm
         Application.DoEvents()
         If GetOpenDialog().ShowDialog = DialogResult.OK Then
             LoadMap(GetOpenDialog().FileName)
+            If Map.MapFile = "" Then Me.Cursor = Cursors.Default : Exit Sub
             Me.Text = "ADI: " & Map.Title
             ' Shown first: on Mono, showing a menu shows all its items too.
             GetMenuTools().Visible = True

@@ -288,6 +288,7 @@ Partial Public Class MainForm
             ' This runs inside the constructor on the UI thread. An exception from LoadMap
             ' propagates out of New, so Application.Run never receives a form.
             LoadMap(commands(1), False)
+            If Map.MapFile = "" Then Cursor = Cursors.Default : Exit Sub
             ' Title is read after LoadMap, so the caption reflects the map just loaded.
             Text = "ADI: " + Map.Title
             ' This is shown for every format once a map is loaded from the command line. It is
