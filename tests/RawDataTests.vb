@@ -6,10 +6,12 @@ Public Class RawDataTests
     ' Tag indices: scnr 0, sbsp 1, bitm 2, mode 3, snd! 4 (last). The scenario's BSP table holds one entry.
     Private Const Sbsp As Integer = 1, Model As Integer = 3, Sound As Integer = 4
     Private Const BspTable As Integer = TestMaps.ScnrAt + &H100
+    ''' <summary>What the three maps beside External's map hold: a byte of their own each.</summary>
+    Private Shared ReadOnly Fills As New Dictionary(Of String, Byte) From {{"shared.map", &H11}, {"single_player_shared.map", &H22}, {"mainmenu.map", &H33}}
 
-    ''' <summary>Opens a new map, shows the Raw Data Editor pane and selects the tag, as a user does.</summary>
-    Private Shared Function Opened(ByVal TagIndex As Integer) As MapEditor.MainForm
-        Dim Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2(WithBsp:=True, WithModel:=True, ModelRaw:=True, TwoSoundChunks:=True))
+    ''' <summary>Opens the map (a new one by default), shows the Raw Data Editor pane and selects the tag, as a user does.</summary>
+    Private Shared Function Opened(ByVal TagIndex As Integer, Optional ByVal MapPath As String = Nothing) As MapEditor.MainForm
+        Dim Form As MapEditor.MainForm = Program.Start(If(MapPath, TestMaps.WriteHalo2(WithBsp:=True, WithModel:=True, ModelRaw:=True, TwoSoundChunks:=True)))
         Ui.AllControls(Program.Item(Of Control)(Form, "navRight")).OfType(Of Button).Single(Function(B) B.Text = "Raw Data Editor").PerformClick()
         SelectTag(Form, TagIndex)
         Return Form
@@ -39,6 +41,19 @@ Public Class RawDataTests
         Directory.CreateDirectory(Path.GetDirectoryName(Made))
         If Bytes IsNot Nothing Then File.WriteAllBytes(Made, Bytes)
         Return Made
+    End Function
+
+    ''' <summary>The map of Opened with type byte MapType and both sound chunks' offsets flagged Flag (&amp;H80000000 a
+    ''' shared map, &amp;H40000000 mainmenu.map), in a folder of its own beside the three maps of Fills.</summary>
+    Private Shared Function External(ByVal Flag As Integer, ByVal MapType As Byte) As String
+        Dim Bytes() As Byte = TestMaps.Halo2(WithBsp:=True, WithModel:=True, ModelRaw:=True, TwoSoundChunks:=True)
+        Bytes = TestMaps.Patch(TestMaps.Patch(Bytes, TestMaps.ScnrAt + &H220, TestMaps.RawSoundAt Or Flag), TestMaps.ScnrAt + &H22C, (TestMaps.RawSoundAt + &H80) Or Flag)
+        Bytes(&H140) = MapType
+        Dim MapPath As String = NewFile("test.map", Bytes)
+        For Each Fill As KeyValuePair(Of String, Byte) In Fills
+            File.WriteAllBytes(Path.Combine(Path.GetDirectoryName(MapPath), Fill.Key), Enumerable.Repeat(Fill.Value, Bytes.Length).ToArray)
+        Next
+        Return MapPath
     End Function
 
     Private Shared Sub SelectChunk(ByVal Form As MapEditor.MainForm, ByVal Index As Integer)
@@ -208,6 +223,43 @@ Public Class RawDataTests
             Click(Form, "btnInjectChunk", NewFile("chunk.raw", Source), DialogResult.Yes)
             Assert.Equal(Source.Take(&H80).ToArray, MapBytes(Form, TestMaps.RawSoundAt, &H80))
             Assert.Equal(Second, MapBytes(Form, TestMaps.RawSoundAt + &H80, &H80))
+        End Using
+    End Sub
+
+    ''' <summary>A shared sound comes from single_player_shared.map on a Campaign map (type byte 0), from shared.map on a Multiplayer one.</summary>
+    <Theory>
+    <InlineData(0, "single_player_shared.map")>
+    <InlineData(1, "shared.map")>
+    Sub SaveSoundReadsASharedSoundFromTheSharedMapOfTheMapsType(ByVal MapType As Byte, ByVal Holder As String)
+        Using Form As MapEditor.MainForm = Opened(Sound, External(&H80000000, MapType))
+            Dim Saved As String = NewFile("beep.wav")
+            Click(Form, "btnSaveSound", Saved)
+            Assert.Equal(Enumerable.Repeat(Fills(Holder), &H100), File.ReadAllBytes(Saved).Skip(48))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SelectingASoundAgainShowsItsFirstChunk()
+        Using Form As MapEditor.MainForm = Opened(Sound)
+            SelectChunk(Form, 1)
+            SelectChunk(Form, 0)
+            SelectTag(Form, Sbsp)
+            SelectTag(Form, Sound)
+            Assert.Equal({Hex(TestMaps.RawSoundAt), "128"}, {Program.Item(Of TextBox)(Form, "txtSoundOffset").Text, Program.Item(Of TextBox)(Form, "txtSoundSize").Text})
+        End Using
+    End Sub
+
+    ''' <summary>Inject Sound and Inject Chunk write into the map that holds the chunks and leave this map as it was.</summary>
+    <Theory>
+    <InlineData("btnInjectSound", &H80000000, 0, "single_player_shared.map")>
+    <InlineData("btnInjectChunk", &H40000000, 1, "mainmenu.map")>
+    Sub InjectWritesIntoTheMapThatHoldsTheSound(ByVal Button As String, ByVal Flag As Integer, ByVal MapType As Byte, ByVal Holder As String)
+        Dim MapPath As String = External(Flag, MapType), Before() As Byte = File.ReadAllBytes(MapPath)
+        Using Form As MapEditor.MainForm = Opened(Sound, MapPath)
+            Dim Source() As Byte = Enumerable.Range(0, &H80).Select(Function(i) CByte(&H80 + i)).ToArray
+            Click(Form, Button, NewFile("beep.raw", Source))
+            Assert.Equal(Source, File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(MapPath), Holder)).Skip(TestMaps.RawSoundAt).Take(&H80))
+            Assert.Equal(Before, File.ReadAllBytes(MapPath))
         End Using
     End Sub
 End Class

@@ -140,6 +140,9 @@ Public Class Functions
                     Loop
                     BR.BaseStream.Seek(&H140, SeekOrigin.Begin)
                     MapTypeNum = BR.ReadByte
+                    If MapTypeNum = 0 Then MapType = "Campaign"
+                    If MapTypeNum = 1 Then MapType = "Multiplayer"
+                    If MapTypeNum = 2 Then MapType = "User Interface"
                     BR.BaseStream.Seek(&H2C4, SeekOrigin.Begin)
                     StringOffset = BR.ReadInt32
                     BR.BaseStream.Seek(&H2CC, SeekOrigin.Begin)

@@ -221,6 +221,9 @@ Partial Public Class MainForm
         Dim temp3 As UInteger
 
         Dim TempTagInfo As ExportOptions
+        ' The chunk tree is emptied while it still matches CurrentTagInfo: under Mono, Clear moves
+        ' the selection and raises AfterSelect, which sets SelectedChunk and shows that chunk.
+        If SmartLoad = True Then GetFolderTree().Nodes.Clear()
         CurrentTagInfo = Nothing
         CurrentTagInfo = TempTagInfo
         MapStream = New FileStream(Map.MapFile, FileMode.Open)
@@ -376,7 +379,6 @@ Partial Public Class MainForm
             GetDetailLabel().Text = "Map: " & CurrentTagInfo.Part.Material
             GetSoundOffsetBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
             GetSoundLengthBox().Text = CurrentTagInfo.Part.Indices(SelectedChunk)
-            GetFolderTree().Nodes.Clear()
             Dim BoxCounter As Short
             Dim SoundBox As TreeNode
 
@@ -503,16 +505,38 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' All chunks are written back to back, in index order, from the single file named by Material.
+    ''' The file that holds the sound's chunks: this map for Internal, mainmenu.map for External Main
+    ''' Menu, and for External Shared single_player_shared.map on a Campaign map or shared.map on a
+    ''' Multiplayer one. Any other case gives "". ExportSound reads this file; InjectSound and
+    ''' InjectChunk write into it.
+    ''' </summary>
+    Private Function SoundFile() As String
+        Select Case CurrentTagInfo.Part.Material
+            Case Is = "Internal"
+                Return Map.MapFile
+            Case Is = "External Shared"
+                If Map.MapType = "Campaign" Then Return Map.MapDir & "\" & "single_player_shared.map"
+                If Map.MapType = "Multiplayer" Then Return Map.MapDir & "\" & "shared.map"
+            Case Is = "External Main Menu"
+                Return Map.MapDir & "\" & "mainmenu.map"
+        End Select
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' All chunks are written back to back, in index order, from the one file SoundFile gives.
     ''' </summary>
     Public Sub ExportSound(ByVal OutputPath As String, Optional ByVal MakeRiffWave As Boolean = False)
         Dim SimpleWriter As New FileStream(OutputPath, FileMode.Create)
         Dim Writer As New BinaryWriter(SimpleWriter)
 
         Select Case CurrentTagInfo.Part.Material
-            Case Is = "Internal"
+            Case Is = "Internal", "External Shared", "External Main Menu"
+                ' An External Shared sound of a map neither Campaign nor Multiplayer has no file, and
+                ' nothing is read.
+                If SoundFile() = "" Then Exit Select
                 Dim Reader As BinaryReader
-                Dim MapExtract As New FileStream(Map.MapFile, FileMode.Open)
+                Dim MapExtract As New FileStream(SoundFile(), FileMode.Open)
                 Dim SoundBlockData As WaveHeaderWriter
                 Dim SoundCounter As Short
                 Reader = New BinaryReader(MapExtract)
@@ -535,77 +559,6 @@ Partial Public Class MainForm
                 Reader = Nothing
                 MapExtract = Nothing
 
-
-            Case Is = "External Shared"
-                Select Case Map.MapType
-                    Case Is = "Campaign"
-                        Dim Reader As BinaryReader
-                        Dim MapStream As New FileStream(Map.MapDir & "\" & "single_player_shared.map", FileMode.Open)
-                        Dim SoundBlockData As WaveHeaderWriter
-                        Dim SoundCounter As Short
-                        Reader = New BinaryReader(MapStream)
-
-                        If MakeRiffWave = True Then
-                            SoundBlockData.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.Flags, 44100)
-                            SoundBlockData.WriteHeader(Writer)
-                        End If
-
-                        For SoundCounter = 0 To CurrentTagInfo.Range.Max - 1
-                            Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(SoundCounter), IO.SeekOrigin.Begin)
-                            Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(SoundCounter)))
-                        Next
-
-                        Reader.Close()
-                        MapStream.Close()
-                        Reader = Nothing
-                        MapStream = Nothing
-
-                    Case Is = "Multiplayer"
-                        Dim Reader As BinaryReader
-                        Dim MapStream As New FileStream(Map.MapDir & "\" & "shared.map", FileMode.Open)
-                        Dim SoundBlockData As WaveHeaderWriter
-                        Dim SoundCounter As Short
-                        Reader = New BinaryReader(MapStream)
-
-                        If MakeRiffWave = True Then
-                            SoundBlockData.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.Flags, 44100)
-                            SoundBlockData.WriteHeader(Writer)
-                        End If
-
-                        For SoundCounter = 0 To CurrentTagInfo.Range.Max - 1
-                            Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(SoundCounter), IO.SeekOrigin.Begin)
-                            Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(SoundCounter)))
-                        Next
-
-                        Reader.Close()
-                        MapStream.Close()
-                        Reader = Nothing
-                        MapStream = Nothing
-                End Select
-
-
-            Case Is = "External Main Menu"
-                Dim Reader As BinaryReader
-                Dim MapStream As New FileStream(Map.MapDir & "\" & "mainmenu.map", FileMode.Open)
-                Dim SoundBlockData As WaveHeaderWriter
-                Dim SoundCounter As Short
-                Reader = New BinaryReader(MapStream)
-
-                If MakeRiffWave = True Then
-                    SoundBlockData.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.Flags, 44100)
-                    SoundBlockData.WriteHeader(Writer)
-                End If
-
-                For SoundCounter = 0 To CurrentTagInfo.Range.Max - 1
-                    Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(SoundCounter), IO.SeekOrigin.Begin)
-                    Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(SoundCounter)))
-                Next
-
-                Reader.Close()
-                MapStream.Close()
-                Reader = Nothing
-                MapStream = Nothing
-
             Case Else
                 MsgBox("Unknown sound/map type.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "Sound Editor")
         End Select
@@ -623,7 +576,7 @@ Partial Public Class MainForm
         Dim FileLength As Long
         Dim RIFFString As String
         Dim SoundBlockStream As New FileStream(OutputPath, FileMode.Open)
-        Dim MapStream As New FileStream(Map.MapFile, FileMode.Open)
+        Dim MapStream As New FileStream(SoundFile(), FileMode.Open)
         Reader = New BinaryReader(SoundBlockStream)
         Writer = New BinaryWriter(MapStream)
 
@@ -655,7 +608,6 @@ Partial Public Class MainForm
             End If
         End If
 
-        ' The target is always Map.MapFile, whatever Material says.
         Writer.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
         Writer.Write(Reader.ReadBytes(FileLength))
 

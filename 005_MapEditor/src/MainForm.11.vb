@@ -15,8 +15,8 @@ Partial Public Class MainForm
         Dim SourceStream As New System.IO.FileStream(SourceFile, System.IO.FileMode.Open)
         Dim SourceLen As Integer
 
-        '//MapFile
-        Dim MapStream As New System.IO.FileStream(Map.MapFile, System.IO.FileMode.Open)
+        '//The file that holds the chunks
+        Dim MapStream As New System.IO.FileStream(SoundFile(), System.IO.FileMode.Open)
 
         MainReader = New System.IO.BinaryReader(SourceStream)
         MainWriter = New System.IO.BinaryWriter(MapStream)
