@@ -52,14 +52,12 @@ Public Class BitmapEditorTests
         Return File.ReadAllBytes(FilePath).Skip(Offset).Take(Length).ToArray
     End Function
 
-    ''' <summary>Save Bitmap into Folder\out, then, as a user does before Inject Bitmap, the .meta and .meta.data
-    ''' put beside the raw folder, each raw file filled with Fill(file index); returns the .meta path.</summary>
+    ''' <summary>Save Bitmap into Folder\out, each raw file then filled with Fill(chunk index); returns the .meta
+    ''' path, for Inject Bitmap.</summary>
     Private Shared Function Exported(ByVal Form As MapEditor.MainForm, ByVal MapPath As String, ByVal ParamArray Fill() As Byte) As String
         Dim Meta As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(MapPath), "out")).FullName, "bitmap[bitm].meta")
         Program.Answer(Sub() Program.Item(Of Button)(Form, "btnSaveBitmap").PerformClick(), Meta)
-        Dim Written As String = Path.Combine(Meta, "textures", "test", "bitmap[bitm].meta")
-        File.Move(Written, Meta & ".tmp") : File.Move(Written & ".data", Meta & ".data")
-        Directory.Delete(Meta, True) : File.Move(Meta & ".tmp", Meta)
+        Assert.True(File.Exists(Meta))
         For Each Raw As String In Directory.GetFiles(Path.ChangeExtension(Meta, Nothing))
             File.WriteAllBytes(Raw, Enumerable.Repeat(Fill(CInt(Raw(Raw.Length - 6).ToString)), CInt(New FileInfo(Raw).Length)).ToArray)
         Next
@@ -132,10 +130,9 @@ Public Class BitmapEditorTests
         Using Form As MapEditor.MainForm = OpenBitmap(MapPath)
             Program.Answer(Sub() Program.Item(Of Button)(Form, "btnSaveBitmap").PerformClick(), Meta)
         End Using
-        ' The chosen .meta path is used as a folder for the tag's path; the raw folder is that path less ".meta".
-        Dim Written As String = Path.Combine(Meta, "textures", "test", "bitmap[bitm].meta")
-        Assert.Equal(Span(MapPath, TestMaps.BitmAt, &H100), File.ReadAllBytes(Written))
-        Assert.Contains("Reflexive|72|128|1", File.ReadAllLines(Written & ".data"))
+        ' The .meta goes to the chosen path, the raw files into that path less ".meta".
+        Assert.Equal(Span(MapPath, TestMaps.BitmAt, &H100), File.ReadAllBytes(Meta))
+        Assert.Contains("Reflexive|72|128|1", File.ReadAllLines(Meta & ".data"))
         For k As Integer = 0 To 2
             Assert.Equal(Span(MapPath, Three(2 * k), Three(2 * k + 1)), File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(MapPath), "out", "bitmap[bitm]", "Bitmap[0][" & k & "].raw")))
         Next
@@ -170,24 +167,31 @@ Public Class BitmapEditorTests
     End Sub
 
     <Fact>
-    Sub InjectBitmapWithEoFAppendsEveryChunkAtTheEndOfTheFile()
-        Dim MapPath As String = WriteMap(Three)
+    Sub InjectBitmapWithEoFAppendsEveryChunkOfEveryBitmapAtTheEndOfTheFile()
+        ' Two bitmaps: a copy of the entry, cut to its first chunk, goes 116 bytes before it; its unused size slots
+        ' 1 and 2 take the count and pointer at +68.
+        Dim MapPath As String = WriteMap(&H1400, &H80, &H1480, &H40)
+        Dim Bytes() As Byte = File.ReadAllBytes(MapPath)
+        Array.Copy(Bytes, TestMaps.BitmEntryAt, Bytes, TestMaps.BitmEntryAt - 116, 116)
+        File.WriteAllBytes(MapPath, TestMaps.Patch(TestMaps.Patch(TestMaps.Patch(Bytes, TestMaps.BitmEntryAt - 116 + 32, -1), TestMaps.BitmAt + 68, 2), TestMaps.BitmAt + 72, TestMaps.Magic2 + TestMaps.BitmEntryAt - 116))
         Using Form As MapEditor.MainForm = OpenBitmap(MapPath)
-            Dim Meta As String = Exported(Form, MapPath, &H11, &H22, &H33)
+            Dim Meta As String = Exported(Form, MapPath, &H11, &H22)
             Program.Item(Of CheckBox)(Form, "chkBitmapEoF").Checked = True
             Program.Answer(Sub() Program.Item(Of Button)(Form, "btnInjectBitmap").PerformClick(), Meta)
         End Using
         Dim After() As Byte = File.ReadAllBytes(MapPath)
-        Assert.Equal({TestMaps.BspAt, TestMaps.BspAt + &H80, TestMaps.BspAt + &HC0, -1}, Slots(MapPath, 28).Take(4))
-        Assert.Equal({&H11, &H22, &H33}, {After(TestMaps.BspAt + &H7F), After(TestMaps.BspAt + &H80), After(TestMaps.BspAt + &HFF)})
+        ' One running offset: bitmap 2's chunks follow bitmap 1's.
+        Assert.Equal({TestMaps.BspAt, -1}, Slots(MapPath, 28 - 116).Take(2))
+        Assert.Equal({TestMaps.BspAt + &H80, TestMaps.BspAt + &H100, -1}, Slots(MapPath, 28).Take(3))
+        Assert.Equal({&H11, &H11, &H22}, {After(TestMaps.BspAt + &H7F), After(TestMaps.BspAt + &HFF), After(TestMaps.BspAt + &H13F)})
         ' The file is padded to a multiple of 2048 bytes and its length written into the header.
         Assert.Equal(&H1800, After.Length)
         Assert.Equal(After.Length, BitConverter.ToInt32(After, 8))
     End Sub
 
     <Fact>
-    Sub EditBitmapShiftsEachChunkByteByTheBrightness()
-        Dim MapPath As String = WriteMap()
+    Sub EditBitmapShiftsEachInternalChunkByteByTheBrightness()
+        Dim MapPath As String = WriteMap(&H1400, &H100, &H40000100, &H40)
         Dim Before() As Byte = File.ReadAllBytes(MapPath)
         Using Form As MapEditor.MainForm = OpenBitmap(MapPath)
             Program.Item(Of Button)(Form, "btnEditBitmap").PerformClick()
@@ -197,23 +201,24 @@ Public Class BitmapEditorTests
                 GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Link, {New LinkLabelLinkClickedEventArgs(Link.Links(0))})
             End Using
         End Using
-        ' Level 100 adds 127 - 100 = 27, up to 255; the sound's bytes after the chunk stay.
-        Assert.Equal(Before.Skip(&H1400).Take(&H100).Select(Function(B) CByte(Math.Min(255, B + 27))), Span(MapPath, &H1400, &H100))
-        Assert.Equal(Before.Skip(&H1500), File.ReadAllBytes(MapPath).Skip(&H1500))
+        ' Level 100 adds 127 - 100 = 27, up to 255; all else stays, this map's 0x100 too (the external chunk's offset).
+        Dim After() As Byte = File.ReadAllBytes(MapPath)
+        Assert.Equal(Before.Skip(&H1400).Take(&H100).Select(Function(B) CByte(Math.Min(255, B + 27))), After.Skip(&H1400).Take(&H100))
+        Assert.Equal(Before.Take(&H1400).Concat(Before.Skip(&H1500)), After.Take(&H1400).Concat(After.Skip(&H1500)))
     End Sub
 
     <Fact>
     Sub LevelOfDetailSaveRewritesTheMipChunks()
-        Dim MapPath As String = WriteMap(Three)
+        Dim MapPath As String = WriteMap(&H1400, &H80, &H1480, &H40, &H14C0, &H20, &H14E0, &H20)
         Using Form As MapEditor.MainForm = OpenBitmap(MapPath)
             ' The designer hides the group; selecting a bitm tag shows it.
             Assert.True(Box(Form, "grpBitmapLod").Visible)
             Dim Level As TrackBar = Program.Item(Of TrackBar)(Form, "sldBitmapLod")
-            ' Below the chunk count: chunk 1 follows a 16 x 16 x 1 chunk 0, a quarter of its size.
-            Level.Value = 2
+            ' Below the chunk count: each mip, a quarter of the one before, follows it, from a 16 x 16 x 1 chunk 0.
+            Level.Value = 3
             Program.Item(Of Button)(Form, "btnSaveBitmapLod").PerformClick()
-            Assert.Equal({&H1400, &H1500, &H14C0, -1}, Slots(MapPath, 28).Take(4))
-            Assert.Equal({&H80, 64, &H40}, Slots(MapPath, 52).Take(3))
+            Assert.Equal({&H1400, &H1500, &H1540, &H14E0, -1}, Slots(MapPath, 28).Take(5))
+            Assert.Equal({&H80, 64, 16, &H20}, Slots(MapPath, 52).Take(4))
             ' At or above it: the offsets from chunk 6 - level on are nulled.
             Level.Value = 5
             Program.Item(Of Button)(Form, "btnSaveBitmapLod").PerformClick()

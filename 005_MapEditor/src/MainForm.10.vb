@@ -154,6 +154,7 @@ Partial Public Class MainForm
                     'Beginning Counter Value
                     WriteBitmapOffsets(SoundIndex, Counter, CInt((Width / 2) * (Height / 2) * Sounds.Entries(SoundIndex).ShaderCount), (Width * Height * Sounds.Entries(SoundIndex).ShaderCount) + Offset)
                     'End Counter
+                    Offset += Width * Height * Sounds.Entries(SoundIndex).ShaderCount
                     Width = Width / 2
                     Height = Height / 2
                     'End Each Block Loop

@@ -316,13 +316,13 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Raw files go into a folder named after fileName without its extension, as Bitmap[i][j].raw.
-    ''' SaveMap reads the same names back.
+    ''' The metadata goes to fileName and fileName.data, and the raw files into a folder named after
+    ''' fileName without its extension, as Bitmap[i][j].raw. SaveMap reads the same names back.
     ''' </summary>
     Public Sub ExportBitmaps(ByVal fileName As String, ByVal submaps As Boolean)
         Dim bm As New BinaryReader(New FileStream(Map.MapFile, FileMode.Open))
 
-        DumpTagMetadata(Sounds.Count, fileName, bm, True)
+        ExportTagData(Sounds.Count, fileName, bm, False)
 
         bm.Close() : bm = Nothing
 
@@ -479,17 +479,6 @@ Partial Public Class MainForm
             End If
         End If
 
-        Dim filelengths(1) As Integer
-        If injectFiles = True Then
-            Dim filesinfolder() As String = Directory.GetFiles(foldername & "\")
-            ' In name order, as the chunks are numbered (Mono lists a folder unsorted).
-            Array.Sort(filesinfolder)
-            ReDim filelengths(filesinfolder.Length)
-            For f As Integer = 0 To filesinfolder.Length - 1
-                filelengths(f) = CInt(FileLen(filesinfolder(f)))
-            Next
-        End If
-
         For bitmaploop As Integer = 0 To bitmapcount - 1
             bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmaploop), SeekOrigin.Begin)
             Dim writer As Short
@@ -504,13 +493,11 @@ Partial Public Class MainForm
 
             If injectFiles = True Then
                 For blockloop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
-                    tbloffset = 0
-                    ' tbloffset is the total length of the files before this block. For example,
-                    ' with lengths 100 and 200, block 2 goes at EndOfFile + 300.
-                    For tbl As Short = 0 To blockloop - 1
-                        tbloffset += filelengths(tbl)
-                    Next
+                    ' tbloffset is the total length of the files before this block, over all
+                    ' bitmaps. For example, with lengths 100 and 200, the third block goes at
+                    ' EndOfFile + 300.
                     bw.Write(Map.EndOfFile + tbloffset)
+                    tbloffset += FileLen(foldername & "\Bitmap[" & bitmaploop.ToString & "][" & blockloop.ToString & "].raw")
                 Next
             Else
                 For submaploop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
@@ -527,14 +514,12 @@ Partial Public Class MainForm
         bw.Close() : bw = Nothing
         dataStream.Close() : dataStream = Nothing
 
+        tbloffset = 0
         For bitmapindex As Integer = 0 To bitmapcount - 1
             If injectFiles = True Then
                 For blockloop As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
-                    tbloffset = 0
-                    For tbl As Short = 0 To blockloop - 1
-                        tbloffset += filelengths(tbl)
-                    Next
                     CopyFileIntoMap(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & blockloop.ToString & "].raw", Map.EndOfFile + tbloffset)
+                    tbloffset += FileLen(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & blockloop.ToString & "].raw")
                     UpdateFileSize()
                 Next
             Else
@@ -574,6 +559,8 @@ Partial Public Class MainForm
         For Each bitmapsub As BitmapEntry In Sounds.Entries
             Dim l As Integer
             For l = 0 To bitmapsub.Columns - 1
+                ' Chunks in mainmenu.map or shared.map are left alone, as InjectChunkData does.
+                If bitmapsub.Names(l) <> "Internal" Then Continue For
                 Dim m As Integer
                 For m = 0 To bitmapsub.Sizes(l) - 1
                     ' The reader and writer share one stream, so the position is set again before
