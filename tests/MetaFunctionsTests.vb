@@ -106,7 +106,7 @@ Public Class MetaFunctionsTests
     End Sub
 
     <Fact>
-    Sub AddingATagInsertsItBeforeTheLastTag()
+    Sub AddingATagInsertsItBeforeTheLastTagAndKeepsTheScriptStrings()
         Dim MapPath As String = TestMaps.WriteHalo2()
         Using Form As MapEditor.MainForm = Open(MapPath, 0)
             Program.Item(Of MenuItem)(Form, "mnuShiftStrings").PerformClick()
@@ -115,6 +115,8 @@ Public Class MetaFunctionsTests
             Assert.Equal({"scnr", "bitm", "matg", "snd!"}, Form.Map.Tags.Take(Form.Map.TagCount).Select(Function(T) T.TagType))
             Dim Matg As TagInfoStruct = Form.Map.Tags(2), Bytes() As Byte = File.ReadAllBytes(MapPath)
             Assert.Equal({Matg.MetaOffset + &H30 + Form.Map.MapMagic, &H44444444}, {&H14, &H30}.Select(Function(At) CLng(BitConverter.ToInt32(Bytes, Matg.MetaOffset + At))))
+            Dim Table As String = String.Join(vbNullChar, TestMaps.Scripts)
+            Assert.Equal(Table, System.Text.Encoding.ASCII.GetString(Bytes, BitConverter.ToInt32(Bytes, &H170), Table.Length))
         End Using
     End Sub
 

@@ -244,27 +244,75 @@ Public Class ToolsTests
         End Using
     End Sub
 
-    <Fact>
-    Sub InterpretShowsTheSelectedWordAsEachType()
-        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Halo2(), TestMaps.ScnrAt + &H30, &H3F800000))
+    ''' <summary>Selects the first Word in the viewer's hex box, clicks Interpret and hands the modal Hex Properties to
+    ''' Reply; returns the hex box.</summary>
+    Private Shared Function Interpret(ByVal Viewer As Form, ByVal Word As String, ByVal Reply As Action(Of Form)) As RichTextBox
+        Dim Box As RichTextBox = Program.Item(Of RichTextBox)(Viewer, "HexBox")
+        Box.Select(Box.Text.IndexOf(Word), 8)
+        Meanwhile(Sub() Program.Item(Of MenuItem)(Viewer, "InterpretItem").PerformClick(), Function(F) TypeOf F Is MapEditor.HexPropertiesForm, Reply)
+        Return Box
+    End Function
+
+    ''' <summary>1.0 at +0x30 and the bitm's ID at +0x44; Hex Properties closed with no link leaves the text as it was.</summary>
+    <Theory>
+    <InlineData("3F800000", "FloatTextBox", "1")>
+    <InlineData("E1750001", "TagComboBox", "textures\test\bitmap")>
+    Sub InterpretShowsTheSelectedWordAsEachType(ByVal Word As String, ByVal Name As String, ByVal Expected As String)
+        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Halo2(), TestMaps.ScnrAt + &H30, &H3F800000)), Shown As String = Nothing
         Using Form As MapEditor.MainForm = Program.Start(MapPath), Viewer As Form = OpenHexViewer(Form, 0)
-            Dim Box As RichTextBox = Program.Item(Of RichTextBox)(Viewer, "HexBox"), Text As String = Box.Text
-            Box.Select(Text.IndexOf("3F800000"), 8)
-            Program.Item(Of MenuItem)(Viewer, "InterpretItem").PerformClick()
-            Using Properties As MapEditor.HexPropertiesForm = Application.OpenForms.OfType(Of MapEditor.HexPropertiesForm).Single
-                Assert.Equal({"1", "1065353216", "3F800000"}, {"FloatTextBox", "IntegerTextBox", "HexTextBox"}.Select(Function(Name) Program.Item(Of TextBox)(Properties, Name).Text))
-            End Using
+            Dim Text As String = Program.Item(Of RichTextBox)(Viewer, "HexBox").Text
+            Dim Box As RichTextBox = Interpret(Viewer, Word, Sub(Properties)
+                                                                 Shown = Program.Item(Of Control)(Properties, Name).Text
+                                                                 Properties.Close()
+                                                             End Sub)
+            Assert.Equal(Expected, Shown)
             Assert.Equal(Text, Box.Text)
         End Using
     End Sub
 
-    ''' <summary>The offset counts hex digits: 0x000004D2 is the 6th word, 40 digits in.</summary>
+    ''' <summary>A link's value replaces the selected word 000004D2 (+0x14) and closes Hex Properties: the Single's 32 bits,
+    ''' the letters' codes, the pointer word (magic 0x10000000 + meta 0x1000 + place).</summary>
+    <Theory>
+    <InlineData("FloatLink", "FloatTextBox", "1", "3F800000")>
+    <InlineData("AsciiLink", "AsciiTextBox", "abcd", "61626364")>
+    <InlineData("PointerLink", "PointerTextBox", "16", "10001010")>
+    Sub HexPropertiesLinksReplaceTheSelection(ByVal Link As String, ByVal Name As String, ByVal Typed As String, ByVal Expected As String)
+        Dim Left As Boolean = True
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2()), Viewer As Form = OpenHexViewer(Form, 0)
+            Dim Box As RichTextBox = Interpret(Viewer, "000004D2", Sub(Properties)
+                                                                       Program.Item(Of Control)(Properties, Name).Text = Typed
+                                                                       Dim Label As LinkLabel = Program.Item(Of LinkLabel)(Properties, Link)
+                                                                       GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Label, {New LinkLabelLinkClickedEventArgs(Label.Links(0))})
+                                                                       Left = Properties.Visible
+                                                                       Properties.Close()
+                                                                   End Sub)
+            Assert.False(Left)
+            Assert.Equal("40200000 " & Expected & " 00000000 00000000", Box.Text.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)(1).Trim)
+        End Using
+    End Sub
+
     <Fact>
-    Sub ValueInformationShowsTheOffsetInHexDigits()
+    Sub HighlightBlockHighlightsTheSelection()
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2()), Viewer As Form = OpenHexViewer(Form, 0)
+            Dim Box As RichTextBox = Program.Item(Of RichTextBox)(Viewer, "HexBox"), At As Integer = Box.Text.IndexOf("000004D2")
+            Box.Select(At, 8)
+            Program.Item(Of MenuItem)(Viewer, "HighlightItem").PerformClick()
+            Dim Colors As New List(Of Color)
+            For Each Start As Integer In {At, At + 7, 0, At + 9}
+                Box.Select(Start, 1)
+                Colors.Add(Box.SelectionColor)
+            Next
+            Assert.Equal({Color.Red, Color.Red, Box.ForeColor, Box.ForeColor}, Colors)
+        End Using
+    End Sub
+
+    ''' <summary>0x000004D2 is the 6th word: byte 0x14.</summary>
+    <Fact>
+    Sub ValueInformationShowsTheByteOffset()
         Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2()), Viewer As Form = OpenHexViewer(Form, 0)
             Dim Box As RichTextBox = Program.Item(Of RichTextBox)(Viewer, "HexBox")
             Box.Select(Box.Text.IndexOf("000004D2"), 8)
-            Assert.Equal("Offset: 0x28", Program.Answer(Sub() Program.Item(Of MenuItem)(Viewer, "ValueInfoItem").PerformClick()))
+            Assert.Equal("Offset: 0x14", Program.Answer(Sub() Program.Item(Of MenuItem)(Viewer, "ValueInfoItem").PerformClick()))
         End Using
     End Sub
 End Class

@@ -15,7 +15,7 @@ Partial Public Class HexPropertiesForm
     End Sub
 
     ''' <summary>
-    ''' Stays Nothing until a link is clicked; Ascii and Pointer never set it.
+    ''' Holds what the viewer pushed until a link sets it; every link then closes the form.
     ''' </summary>
     Public HexValue As String
 
@@ -38,7 +38,7 @@ Partial Public Class HexPropertiesForm
     End Sub
 
     Private Sub FloatLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles FloatLink.LinkClicked
-        HexValue = Hex(CSng(FloatTextBox.Text))
+        HexValue = Hex(BitConverter.ToInt32(BitConverter.GetBytes(CSng(FloatTextBox.Text)), 0))
     End Sub
 
     Private Sub TagLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles TagLink.LinkClicked
@@ -51,9 +51,14 @@ Partial Public Class HexPropertiesForm
     End Sub
 
     Private Sub AsciiLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles AsciiLink.LinkClicked
+        HexValue = ""
+        For Each letter As Char In AsciiTextBox.Text
+            HexValue &= HexViewerForm.PadHex(Hex(AscW(letter)), 2)
+        Next
     End Sub
 
     Private Sub PointerLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles PointerLink.LinkClicked
+        HexValue = Hex(CInt(CLng(PointerTextBox.Text) + mapData.MapMagic + mapData.Tags(Offset).MetaOffset))
     End Sub
 
     Private Sub ScriptLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ScriptLink.LinkClicked
@@ -66,6 +71,10 @@ Partial Public Class HexPropertiesForm
                 HexValue = scriptIndex
             End If
         Next
+    End Sub
+
+    Private Sub AnyLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ByteLink.LinkClicked, ShortLink.LinkClicked, IntegerLink.LinkClicked, FloatLink.LinkClicked, TagLink.LinkClicked, HexLink.LinkClicked, AsciiLink.LinkClicked, PointerLink.LinkClicked, ScriptLink.LinkClicked
+        Me.Close()
     End Sub
 #End Region
 

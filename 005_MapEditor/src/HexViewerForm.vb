@@ -86,27 +86,27 @@ Public Class HexViewerForm
                 End Try
             Case 8
                 hex.HexText = bf
-                hex.IntValue = CInt("&h" & bf)
+                hex.IntValue = Convert.ToInt32(bf, 16)
                 hex.FloatValue = CLibrary.AdiHelpers.HexToFloat(bf)
                 hex.CharText = ChrW(CInt("&h" & bf.Substring(0, 2))) & _
                              ChrW(CInt("&h" & bf.Substring(2, 2))) & _
                              ChrW(CInt("&h" & bf.Substring(4, 2))) & _
                              ChrW(CInt("&h" & bf.Substring(6, 2)))
-                If _owner.HasTagId(CInt("&h" & bf)) Then
-                    hex.TagIndex = CInt(_owner.FindTagIndexById(CInt("&h" & bf)))
+                If _owner.HasTagId(Convert.ToInt32(bf, 16)) Then
+                    hex.TagIndex = CInt(_owner.FindTagIndexById(Convert.ToInt32(bf, 16)))
                 End If
 
-                If _owner.IsInMapMagicRange(CInt("&h" & bf)) Then
+                If _owner.IsInMapMagicRange(Convert.ToInt32(bf, 16)) Then
                     ' This is the target's place inside this tag. For example, 0x40001000 - magic
                     ' 0x40000000 - MetaOffset 0x800 = 0x800.
-                    hex.MetaPosition = CInt("&h" & bf) - _map.MapMagic - _map.Tags(_tagIndex).MetaOffset
+                    hex.MetaPosition = Convert.ToInt32(bf, 16) - _map.MapMagic - _map.Tags(_tagIndex).MetaOffset
                 End If
 
                 ' A BSP match overwrites the map-magic result. If the BSP lookup fails, the
                 ' earlier value is kept.
                 Try
-                    If _owner.IsInMapRangeAt(CInt("&h" & bf), _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic) Then
-                        hex.MetaPosition = CInt("&h" & bf) - _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic - _map.Tags(_tagIndex).MetaOffset
+                    If _owner.IsInMapRangeAt(Convert.ToInt32(bf, 16), _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic) Then
+                        hex.MetaPosition = Convert.ToInt32(bf, 16) - _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic - _map.Tags(_tagIndex).MetaOffset
                     End If
                 Catch
 
@@ -130,24 +130,24 @@ Public Class HexViewerForm
         frm.ShortTextBox.Text = CStr(hex.ShortValue)
         frm.ScriptComboBox.Text = hex.ScriptName
         frm.TagComboBox.Text = _map.Tags(hex.TagIndex).Filename
-        frm.Show()
+        frm.ShowDialog()
 
         Me.HexBox.SelectedText = frm.HexValue
         frm = Nothing
     End Sub
 
     Private Sub HighlightItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles HighlightItem.Click
-
+        Me.HexBox.SelectionColor = Color.Red
     End Sub
 
     Private Sub ValueInfoItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ValueInfoItem.Click
         Dim orig As String = Me.HexBox.Text
         orig = Replace(orig, " ", "")
         orig = Replace(orig, vbCrLf, "")
-        ' Spaces and line breaks are stripped first, so this counts hex digits, which is twice the
-        ' byte offset. It finds only the first match. A selection holding a space finds none, and
-        ' Hex(-1) shows FFFFFFFF.
-        MsgBox("Offset: 0x" & Hex(orig.IndexOf(Me.HexBox.SelectedText)), MsgBoxStyle.Information, "Information!")
+        ' Spaces and line breaks are stripped first, so the index counts hex digits; halved, it
+        ' is the byte offset. It finds only the first match. A selection holding a space finds
+        ' none, and Hex(-1) shows FFFFFFFF.
+        MsgBox("Offset: 0x" & Hex(orig.IndexOf(Me.HexBox.SelectedText) >> 1), MsgBoxStyle.Information, "Information!")
     End Sub
 
     ''' <summary>

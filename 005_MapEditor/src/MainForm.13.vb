@@ -118,8 +118,10 @@ Partial Public Class MainForm
 
             WriteStringAt(Map.MapFile, Map.Tags(Map.TagCount - 1).Filename & Chr(0), Map.Tags(Map.TagCount - 1).FilenameOffset + name.Length + 1) 'adding +1 to the offset to make up for the terminating null
 
-            ' Offset 708 grows by the meta size plus one index entry.
+            ' Offsets 708 and 368 (the names and the script strings after them) grow by the
+            ' meta size plus one index entry.
             AdjustInt32AtOffset(Map.MapFile, 708, CInt(tagStream.Length + 16))
+            AdjustInt32AtOffset(Map.MapFile, 368, CInt(tagStream.Length + 16))
 
             ' The new tag keeps the last tag's MetaOffset, so its meta fills this gap. The
             ' last tag's meta moves forward by tagStream.Length, as set below.
