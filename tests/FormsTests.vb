@@ -43,6 +43,7 @@ Public Class FormsTests
         Return Application.OpenForms.OfType(Of T).SingleOrDefault(Function(F) F.Visible)
     End Function
 
+    ''' <summary>An edited integer and a newly chosen string id are saved; the string id keeps its length (length << 24 | index).</summary>
     <Fact>
     Sub TagEditorSavesAnEditedValueIntoTheMap()
         Dim MapPath As String = TestMaps.WriteHalo2()
@@ -53,14 +54,17 @@ Public Class FormsTests
                           Using Editor As MapEditor.TagEditor = Shown(Of MapEditor.TagEditor)()
                               Assert.Equal(TestMaps.ScnrInteger, CInt(Field(Editor, 1).Text))
                               Field(Editor, 1).Text = "4321"
+                              Program.Item(Of ComboBox)(Ui.AllControls(Editor).OfType(Of blueGuerilla.VisualReference).Single, "cmbReference").Text = TestMaps.Scripts(2)
                               Click(Editor, "SaveButton")
                           End Using
                       End Using
-                  End Sub, "Tag Templates\scnr.xml", Scenario)
+                  End Sub, "Tag Templates\scnr.xml", Scenario.Replace("</scnr>", "<value type=""stringref"" name=""Name"" offset=""0x20""/></scnr>"))
         Assert.Equal(4321, BitConverter.ToInt32(File.ReadAllBytes(MapPath), TestMaps.ScnrAt + &H14))
+        Assert.Equal((TestMaps.Scripts(2).Length << 24) Or 2, BitConverter.ToInt32(File.ReadAllBytes(MapPath), TestMaps.ScnrAt + &H20))
     End Sub
 
-    ''' <summary>Pointers in an sbsp count from its BSP's magic: the collision block's vertex count shows.</summary>
+    ''' <summary>Pointers in an sbsp count from its BSP's magic: the collision block's vertex count shows; its child
+    ''' block with no entries (the zero count at the entry's start) shows disabled, with no blocks.</summary>
     <Fact>
     Sub TagEditorReadsSbspPointersWithTheBspMagic()
         WithFiles(Sub()
@@ -68,10 +72,14 @@ Public Class FormsTests
                           SelectTag(Main, 1)
                           Assert.Null(Program.Answer(Sub() Click(Main, "mnuBlueGuerilla")))
                           Using Editor As MapEditor.TagEditor = Shown(Of MapEditor.TagEditor)()
-                              Assert.Equal(TestMaps.Vertices.Length, CInt(Field(Editor, 0).Text))
+                              Assert.Equal(TestMaps.Vertices.Length, CInt(Field(Editor, 1).Text))
+                              Dim Empty As Control = Ui.AllControls(Editor).OfType(Of blueGuerilla.VisualReflexive).Last
+                              Assert.False(Program.Item(Of Panel)(Empty, "pnlMain").Enabled)
+                              Assert.Equal(0, Program.Item(Of ComboBox)(Empty, "cmbBlock").Items.Count)
                           End Using
                       End Using
                   End Sub, "Tag Templates\sbsp.xml", "<sbsp name=""Structure BSP"" size=""0x100""><struct name=""Collision"" offset=""36"" size=""64"">" &
+                                                      "<struct name=""Empty"" offset=""0"" size=""8""><value type=""integer"" name=""Value"" offset=""0""/></struct>" &
                                                       "<value type=""integer"" name=""Vertices"" offset=""56""/></struct></sbsp>")
     End Sub
 

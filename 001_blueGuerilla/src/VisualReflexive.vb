@@ -569,7 +569,8 @@ Public Class VisualReflexive
                         End Try
                     Case "stringref"
                         Try
-                            BW.Write(CInt(mBlocks(0).Items(i).Value))
+                            BW.Write(CShort(mBlocks(0).Items(i).Value))
+                            BW.Write(CShort(CShort(ipCurrentMap.Scripts(CInt(mBlocks(0).Items(i).Value)).Length) << 8))
                         Catch ex As Exception
                             BW.Write(CShort(CShort(ipCurrentMap.Scripts(1).Length) << 8))
                             BW.Write(CShort(1))
@@ -605,8 +606,8 @@ Public Class VisualReflexive
                     ' otherwise.
                     If .pnlMain.Enabled Then .cmbBlock.SelectedIndex = 0
                     .InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes.Item(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + ipParentOffset + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize)
-                    .cmbBlock.SelectedIndex = 0
-                    .ShowValues(0)
+                    If .pnlMain.Enabled Then .cmbBlock.SelectedIndex = 0
+                    If .pnlMain.Enabled Then .ShowValues(0)
                 End With
             End If
         Next
