@@ -134,10 +134,6 @@ Namespace Microsoft.DirectX.Direct3D
         D24S8 = 75
     End Enum
 
-    Public Enum MeshFlags
-        Managed = &H220
-    End Enum
-
     Public Class CustomVertex
         Public Structure TransformedColored
             Public Const Format As VertexFormats = VertexFormats.Transformed Or VertexFormats.Diffuse
@@ -214,7 +210,7 @@ Namespace Microsoft.DirectX.Direct3D
     End Class
 
     Public Class Mesh
-        Public Shared Function FromFile(ByVal filename As String, ByVal options As MeshFlags, ByVal device As Device) As Mesh
+        Public Shared Function FromFile(ByVal filename As String, ByVal options As Integer, ByVal device As Device) As Mesh
             Return New Mesh
         End Function
     End Class

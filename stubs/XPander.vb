@@ -18,7 +18,6 @@ Namespace XPanderControl
         Private _captionText As String
         Private _collapsed As Boolean
         Private _expandedHeight As Integer
-        Private _hot As Boolean
 
         Public Property Anchored As Boolean
         Public Property Animated As Boolean
@@ -54,26 +53,12 @@ Namespace XPanderControl
             Invalidate()
         End Sub
 
-        Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
-            MyBase.OnMouseMove(e)
-            If _hot <> (e.Y < CaptionHeight) Then
-                _hot = e.Y < CaptionHeight
-                Invalidate(New Rectangle(0, 0, Width, CaptionHeight))
-            End If
-        End Sub
-
-        Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
-            MyBase.OnMouseLeave(e)
-            _hot = False
-            Invalidate(New Rectangle(0, 0, Width, CaptionHeight))
-        End Sub
-
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
             Dim caption As New Rectangle(0, 0, Width, CaptionHeight)
-            e.Graphics.FillRectangle(If(_hot, SystemBrushes.Highlight, SystemBrushes.ActiveCaption), caption)
+            e.Graphics.FillRectangle(SystemBrushes.ActiveCaption, caption)
             TextRenderer.DrawText(e.Graphics, _captionText, CaptionFont, New Rectangle(6, 0, Width - 30, CaptionHeight), SystemColors.ActiveCaptionText, TextFormatFlags.Left Or TextFormatFlags.VerticalCenter)
-            Dim image As Image = If(_collapsed, If(_hot, CollapsedHighlightImage, CollapsedImage), If(_hot, ExpandedHighlightImage, ExpandedImage))
+            Dim image As Image = If(_collapsed, CollapsedImage, ExpandedImage)
             If image IsNot Nothing Then
                 e.Graphics.DrawImage(image, Width - image.Width - 4, (CaptionHeight - image.Height) \ 2)
             ElseIf CanToggle Then

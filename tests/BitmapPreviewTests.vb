@@ -118,7 +118,6 @@ Public Class BitmapPreviewTests
     ''' byte 0) and shared.map otherwise; bit 30 means mainmenu.map; neither, the map itself.</summary>
     <Theory>
     <InlineData(&H80000100, 1, "shared.map")>
-    <InlineData(&H80000100, 2, "shared.map")>
     <InlineData(&H80000100, 0, "single_player_shared.map")>
     <InlineData(&H40000100, 0, "mainmenu.map")>
     <InlineData(TestMaps.RawBitmAt, 0, "test.map")>

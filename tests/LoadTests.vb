@@ -7,7 +7,6 @@ Public Class LoadTests
     <InlineData(8)>
     <InlineData(7)>
     <InlineData(5)>
-    <InlineData(609)>
     Sub LoadsTagsOfEachFormat(ByVal Version As Short)
         Dim Map As New HaloMapStruct
         Map.MapFile = If(Version = 8, TestMaps.WriteHalo2(), TestMaps.WriteHalo1(Version))

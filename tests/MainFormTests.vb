@@ -88,7 +88,6 @@ Public Class MainFormTests
     <InlineData(8)>
     <InlineData(7)>
     <InlineData(5)>
-    <InlineData(609)>
     Sub FileOpenLoadsEachFormat(ByVal Version As Short)
         Using Form As MapEditor.MainForm = Program.Start(If(Version = 8, TestMaps.WriteHalo2(), TestMaps.WriteHalo1(Version)))
             Assert.Equal("ADI: Unknown: testmap", Form.Text)

@@ -8,8 +8,9 @@ Public Class RecentFileTests
             Dim Writer As New Functions.RecentFile With {.Application_Name = Name, .Session_ID = "619259"}
             Writer.SaveItem(First)
             Writer.SaveItem(Second)
+            Writer.SaveItem(First)
             Dim Reader As New Functions.RecentFile With {.Application_Name = Name, .Session_ID = "619259"}
-            Assert.Equal({Second, First}, Reader.GetRecentFilesList.Rows.Cast(Of DataRow).Select(Function(Row) CStr(Row(0))))
+            Assert.Equal({First, Second}, Reader.GetRecentFilesList.Rows.Cast(Of DataRow).Select(Function(Row) CStr(Row(0))))
             File.Delete(Second)
             Assert.Equal({First}, Reader.GetRecentFilesList.Rows.Cast(Of DataRow).Select(Function(Row) CStr(Row(0))))
         Finally

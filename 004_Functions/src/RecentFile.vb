@@ -17,11 +17,16 @@ Public Class RecentFile
     ''' </summary>
     Public Sub SaveItem(ByVal Path As String)
         If Path = "" Then Exit Sub
-        Dim Items As New Collections.Generic.List(Of String)
-        If IO.File.Exists(ListFile) Then Items.AddRange(IO.File.ReadAllLines(ListFile))
-        Items.RemoveAll(Function(Item) String.Equals(Item, Path, StringComparison.OrdinalIgnoreCase))
-        Items.Insert(0, Path)
-        IO.File.WriteAllLines(ListFile, Items.ToArray)
+        Dim Items() As String = {Path}
+        If IO.File.Exists(ListFile) Then
+            For Each Item As String In IO.File.ReadAllLines(ListFile)
+                If Not String.Equals(Item, Path, StringComparison.OrdinalIgnoreCase) Then
+                    ReDim Preserve Items(Items.Length)
+                    Items(Items.Length - 1) = Item
+                End If
+            Next
+        End If
+        IO.File.WriteAllLines(ListFile, Items)
     End Sub
 
     ''' <summary>

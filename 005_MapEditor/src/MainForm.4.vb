@@ -89,7 +89,7 @@ Partial Public Class MainForm
         combo.SelectedIndex = 0
     End Sub
     ''' <summary>
-    ''' fileName must contain a backslash, since the directory is cut at its last one. The map
+    ''' fileName must contain a backslash or a '/', since the directory is cut at its last one. The map
     ''' needs at least one tag, because tag 0 supplies displayed offsets.
     ''' </summary>
     Public Sub LoadMap(ByVal fileName As String, Optional ByVal doChecksum As Boolean = False)

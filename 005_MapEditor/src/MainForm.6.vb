@@ -234,7 +234,8 @@ Partial Public Class MainForm
         ' A "Magic" line can change MapMagic for the lines that follow it, so the original value
         ' is kept here and restored after the loop.
         Dim JustASimpleVariable As Long = Map.MapMagic
-        Dim MetaOffset As Long = If(tags Is Nothing, Map.Tags(tagIndex).MetaOffset, tags(tagIndex).MetaOffset)
+        Dim MetaOffset As Long
+        If tags Is Nothing Then MetaOffset = Map.Tags(tagIndex).MetaOffset Else MetaOffset = tags(tagIndex).MetaOffset
         Do While (Not TheReflexive(0) = "")
             ' Every line except "Magic" must carry an integer byte offset in field 1, because the
             ' write position is set before the kind is known.

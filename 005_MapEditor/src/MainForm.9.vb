@@ -502,7 +502,7 @@ Partial Public Class MainForm
             Else
                 For submaploop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
                     ' The location flag that LoadBitmaps took off is put back, so an external chunk stays external.
-                    bw.Write(CInt(Sounds.Entries(bitmaploop).Offsets(submaploop)) Or If(Sounds.Entries(bitmaploop).Names(submaploop) = "External Main Menu", &H40000000, If(Sounds.Entries(bitmaploop).Names(submaploop) = "External Shared", &H80000000, 0)))
+                    bw.Write(CInt(Sounds.Entries(bitmaploop).Offsets(submaploop)) Or CInt(IIf(Sounds.Entries(bitmaploop).Names(submaploop) = "External Main Menu", &H40000000, IIf(Sounds.Entries(bitmaploop).Names(submaploop) = "External Shared", &H80000000, 0))))
                 Next
             End If
         Next
