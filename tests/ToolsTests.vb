@@ -248,24 +248,28 @@ Public Class ToolsTests
     ''' Reply; returns the hex box.</summary>
     Private Shared Function Interpret(ByVal Viewer As Form, ByVal Word As String, ByVal Reply As Action(Of Form)) As RichTextBox
         Dim Box As RichTextBox = Program.Item(Of RichTextBox)(Viewer, "HexBox")
-        Box.Select(Box.Text.IndexOf(Word), 8)
+        Box.Select(Box.Text.IndexOf(Word), Word.Length)
         Meanwhile(Sub() Program.Item(Of MenuItem)(Viewer, "InterpretItem").PerformClick(), Function(F) TypeOf F Is MapEditor.HexPropertiesForm, Reply)
         Return Box
     End Function
 
-    ''' <summary>1.0 at +0x30 and the bitm's ID at +0x44; Hex Properties closed with no link leaves the text as it was.</summary>
+    ''' <summary>1.0 at +0x30, FFFE (a negative short, so no script) as the low half of +0x34 and the bitm's ID at +0x44;
+    ''' Hex Properties closed with no link leaves the text as it was.</summary>
     <Theory>
-    <InlineData("3F800000", "FloatTextBox", "1")>
-    <InlineData("E1750001", "TagComboBox", "textures\test\bitmap")>
-    Sub InterpretShowsTheSelectedWordAsEachType(ByVal Word As String, ByVal Name As String, ByVal Expected As String)
-        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Halo2(), TestMaps.ScnrAt + &H30, &H3F800000)), Shown As String = Nothing
+    <InlineData("3F800000", "FloatTextBox", "1", "")>
+    <InlineData("FFFE", "ShortTextBox", "-2", "Unavailable.")>
+    <InlineData("E1750001", "TagComboBox", "textures\test\bitmap", "")>
+    Sub InterpretShowsTheSelectedWordAsEachType(ByVal Word As String, ByVal Name As String, ByVal Expected As String, ByVal Script As String)
+        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Patch(TestMaps.Halo2(), TestMaps.ScnrAt + &H30, &H3F800000), TestMaps.ScnrAt + &H34, &H9FFFE))
+        Dim Shown As String = Nothing, ShownScript As String = Nothing
         Using Form As MapEditor.MainForm = Program.Start(MapPath), Viewer As Form = OpenHexViewer(Form, 0)
             Dim Text As String = Program.Item(Of RichTextBox)(Viewer, "HexBox").Text
             Dim Box As RichTextBox = Interpret(Viewer, Word, Sub(Properties)
                                                                  Shown = Program.Item(Of Control)(Properties, Name).Text
+                                                                 ShownScript = Program.Item(Of Control)(Properties, "ScriptComboBox").Text
                                                                  Properties.Close()
                                                              End Sub)
-            Assert.Equal(Expected, Shown)
+            Assert.Equal({Expected, Script}, {Shown, ShownScript})
             Assert.Equal(Text, Box.Text)
         End Using
     End Sub

@@ -74,7 +74,7 @@ Public Class HexViewerForm
                 hex.CharText = ChrW(CInt("&h" & bf))
             Case 4
                 hex.HexText = bf
-                hex.ShortValue = CShort("&h" & bf)
+                hex.ShortValue = Convert.ToInt16(bf, 16)
 
                 hex.CharText = ChrW(CInt("&h" & bf.Substring(0, 2))) & _
                          ChrW(CInt("&h" & bf.Substring(2, 2)))
