@@ -38,7 +38,7 @@ Partial Public Class VisualReference
                 Case Format.TagReference
                     ' An unknown class and filename pair reads as -1; a match gives the tag's
                     ' Identifier, not its index.
-                    Return IIf(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text) = -1, -1, stuff.Tags(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text)).Identifier)
+                    Return If(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text) = -1, -1, stuff.Tags(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text)).Identifier)
                 Case Format.StringReference
                     ' An unknown string reads as 0, unlike -1 for tags.
                     Return IIf(stuff.FindString(cmbReference.Text) = -1, 0, stuff.FindString(cmbReference.Text))
@@ -72,9 +72,10 @@ Partial Public Class VisualReference
                         Next
                     End If
                 Case Format.StringReference
-                    ' Value is an index into Scripts; the side box shows the string's length.
+                    ' Value is an index into Scripts; the side box shows the string's length. The
+                    ' empty string 0 is loaded as Nothing, so Len gives its length 0.
                     cmbReference.Text = stuff.Scripts(Value)
-                    cmbAux.Text = stuff.Scripts(Value).Length
+                    cmbAux.Text = Len(stuff.Scripts(Value))
             End Select
         End Set
     End Property

@@ -123,6 +123,15 @@ Public Class VisualReflexive
         If Not mFirst Then cmbBlock.Items.Clear()                   'Clear the combo box, as we aren't the root.
         Dim mCurrent As Integer                                     'Holds the current height of the current block.
         mCurrent = Me.pnlHeader.Height + 8                          'Calculates current height of the current block.
+        ' A nested reflexive is built again on each parent block change, so the controls of the last
+        ' build go first and its height starts again from the header.
+        If Not mFirst AndAlso mItems IsNot Nothing Then
+            For Each Old As BlockItem In mItems
+                If Old.Container IsNot Nothing Then Old.Container.Dispose()
+                If Old.Lbl IsNot Nothing Then Old.Lbl.Dispose()
+            Next
+            Me.Height = mCurrent
+        End If
         ' Entries are indexed by XML child position, so a control's Tag leads straight back to its
         ' entry. The extra slot and any child that is neither struct nor value keep an entry with
         ' no Type, which every Select Case skips.
@@ -206,10 +215,11 @@ Public Class VisualReflexive
                         Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes(i), ipFileSize, mMagic)
                     Else 'This is called if it is not the root reflexive.
                         ' The child's parent offset is made relative to the tag's meta, because
-                        ' the child's InitialCall adds MetaOffset back when it seeks. With Offset
-                        ' 0x5000, MetaOffset 0x4000, parent offset 0, repeat 2 and size 0x30, this
-                        ' gives 0x1000 + 0x60 = 0x1060. sbsp offsets are passed unchanged.
-                        Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + ipParentOffset + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize) 'calculates the actual offset on the fly... large equation for large cases, messy yet flexible.
+                        ' the child's InitialCall adds MetaOffset back when it seeks. Offset is
+                        ' already a map position, so this reflexive's own parent offset is not
+                        ' added. With Offset 0x5000, MetaOffset 0x4000, repeat 2 and size 0x30,
+                        ' this gives 0x1000 + 0x60 = 0x1060. sbsp offsets are passed unchanged.
+                        Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize) 'calculates the actual offset on the fly... large equation for large cases, messy yet flexible.
                     End If
                     ' mCurrent and Me.Height grow together. Each control is stacked below the last
                     ' with an 8-pixel gap, and single-row controls take 32 pixels.
@@ -349,7 +359,7 @@ Public Class VisualReflexive
                 mBlocks(0).Items(i).Size = mItems(i).Size
                 mBlocks(0).Items(i).Description = mItems(i).Description
                 Select Case mItems(i).Type
-                    Case "float"
+                    Case "float", "real"
                         mBlocks(0).Items(i).Value = BR.ReadSingle()
                         mItems(i).Container.Text = mBlocks(0).Items(i).Value
                     Case "short"
@@ -476,7 +486,7 @@ Public Class VisualReflexive
     Public Sub ShowValues(ByVal Block As Integer)
         For i As Integer = 0 To mItems.Length - 1
             Select Case mItems(i).Type
-                Case "integer", "float", "short", "string32"
+                Case "integer", "float", "real", "short", "string32"
                     mItems(i).Container.Text = mBlocks(Block).Items(i).Value
                 Case "bitmask16", "bitmask32"
                     CType(mItems(i).Container, VisualBitmask).Value = mBlocks(Block).Items(i).Value
@@ -504,12 +514,12 @@ Public Class VisualReflexive
                         BW.Write(CInt(mBlocks(j).Items(i).Value))
                     Case "string32"
                         Dim TmpStr As String = CStr(mBlocks(j).Items(i).Value)
-                        For n As Integer = 0 To TmpStr.Length - 1
-                            ' Characters go through the writer's encoding, followed by one zero
-                            ' byte.
+                        For n As Integer = 0 To Math.Min(TmpStr.Length, 32) - 1
+                            ' At most 32 characters go through the writer's encoding, followed by
+                            ' one zero byte when there are fewer.
                             BW.Write(TmpStr(n))
                         Next
-                        BW.Write(CByte(0)) ' Null the string, this may be irrelevant.
+                        If TmpStr.Length < 32 Then BW.Write(CByte(0)) ' Null the string, this may be irrelevant.
                     Case "dependency"
                         Try
                             BW.BaseStream.Seek(4, SeekOrigin.Current)
@@ -524,8 +534,7 @@ Public Class VisualReflexive
                     Case "stringref"
                         Try
                             BW.Write(CShort(mBlocks(j).Items(i).Value))
-                            BW.Write(CShort(CShort(ipCurrentMap.Scripts(CInt(mBlocks(j).Items(i).Value)).Length) << 8))
-                            MsgBox(Hex(CInt(mBlocks(j).Items(i).Value)))
+                            BW.Write(CShort(CShort(Len(ipCurrentMap.Scripts(CInt(mBlocks(j).Items(i).Value)))) << 8))
                         Catch ex As Exception
                             BW.Write(CShort(CShort(ipCurrentMap.Scripts(1).Length) << 8))
                             BW.Write(CShort(1))
@@ -554,10 +563,10 @@ Public Class VisualReflexive
                     Case "string32"
 
                         Dim TmpStr As String = CStr(mBlocks(0).Items(i).Value)
-                        For n As Integer = 0 To TmpStr.Length - 1
+                        For n As Integer = 0 To Math.Min(TmpStr.Length, 32) - 1
                             BW.Write(TmpStr(n))
                         Next
-                        BW.Write(CByte(0)) ' Null the string, this may be irrelevant.
+                        If TmpStr.Length < 32 Then BW.Write(CByte(0)) ' Null the string, this may be irrelevant.
                     Case "dependency"
                         Try
                             BW.BaseStream.Seek(4, SeekOrigin.Current)
@@ -570,7 +579,7 @@ Public Class VisualReflexive
                     Case "stringref"
                         Try
                             BW.Write(CShort(mBlocks(0).Items(i).Value))
-                            BW.Write(CShort(CShort(ipCurrentMap.Scripts(CInt(mBlocks(0).Items(i).Value)).Length) << 8))
+                            BW.Write(CShort(CShort(Len(ipCurrentMap.Scripts(CInt(mBlocks(0).Items(i).Value)))) << 8))
                         Catch ex As Exception
                             BW.Write(CShort(CShort(ipCurrentMap.Scripts(1).Length) << 8))
                             BW.Write(CShort(1))
@@ -592,10 +601,9 @@ Public Class VisualReflexive
     Public Sub ParentBlockChanged(ByVal iParentBlock As Integer)
         ' Edits live only in mBlocks until saved. Children re-read the map in InitialCall, so
         ' writing first keeps edits from being replaced by the file contents.
-        Dim BW As New BinaryWriter(New FileStream(ipCurrentMap.MapFile, FileMode.Open))
-        Save(BW)
-        BW.Close()
-        BW = Nothing
+        Using BW As New BinaryWriter(New FileStream(ipCurrentMap.MapFile, FileMode.Open))
+            Save(BW)
+        End Using
         ' Kept for ReadStruct(True), which re-reads the header at this block's position.
         ipParentBlock = iParentBlock 'Makes global so as to avoid passing it everywhere.
         For i As Integer = 0 To mItems.Length - 1
@@ -605,7 +613,7 @@ Public Class VisualReflexive
                     ' Only touched when the child has repeats, because its list is empty
                     ' otherwise.
                     If .pnlMain.Enabled Then .cmbBlock.SelectedIndex = 0
-                    .InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes.Item(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + ipParentOffset + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize)
+                    .InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes.Item(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize)
                     If .pnlMain.Enabled Then .cmbBlock.SelectedIndex = 0
                     If .pnlMain.Enabled Then .ShowValues(0)
                 End With

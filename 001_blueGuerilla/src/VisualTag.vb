@@ -63,9 +63,8 @@ Public Class VisualTag
     Public Sub Save()
         ' FileMode.Open needs an existing map file and writes over bytes in place without
         ' truncating it.
-        Dim bWriter As New BinaryWriter(New FileStream(hmsMap.MapFile, FileMode.Open))
-        Call vrxMain.Save(bWriter)
-        bWriter.Close()
-        bWriter = Nothing
+        Using bWriter As New BinaryWriter(New FileStream(hmsMap.MapFile, FileMode.Open))
+            Call vrxMain.Save(bWriter)
+        End Using
     End Sub
 End Class
