@@ -58,6 +58,26 @@ Public Class CompilerTests
         Assert.Equal((9 << 24) Or 3, BitConverter.ToInt32(File.ReadAllBytes(MapPath), NewScnr + &H20))
     End Sub
 
+    ''' <summary>With "Build Unsupported Raw Files?" the compiler imports each bitm's folder (ImportMapFolder): the
+    ''' files go in at the index, 512 bytes apart, and their offsets fill the chunk slots (+28) of the .meta's
+    ''' bitmaps (116-byte entries at +0x80) in turn, past the -1 that ends each bitmap's list.</summary>
+    <Fact>
+    Sub ImportingABitmapFolderFillsTheSlotsOfEveryBitmap()
+        Dim Folder As String = Directory.CreateDirectory(Path.Combine(TestMaps.Folder, Guid.NewGuid.ToString("N"), "bitmap[bitm]")).FullName
+        Dim Meta As String = Folder & ".meta", Bytes(&H1FF) As Byte
+        For b As Integer = 0 To 1
+            BitConverter.GetBytes(&H7777).CopyTo(Bytes, &H80 + 116 * b + 28) : BitConverter.GetBytes(-1).CopyTo(Bytes, &H80 + 116 * b + 32)
+            File.WriteAllBytes(Path.Combine(Folder, "Bitmap[" & b & "][0].raw"), New Byte(&HFF) {})
+        Next
+        File.WriteAllBytes(Meta, Bytes)
+        File.WriteAllLines(Meta & ".data", {"Filename|textures\test\bitmap", "TagType|bitm", "Reflexive|72|128|2"})
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2())
+            Dim Index As Integer = CInt(Form.Map.PointerToIndex)
+            Form.ImportMapFolder(Meta)
+            Assert.Equal({Index, Index + &H200}, {0, 1}.Select(Function(b) BitConverter.ToInt32(File.ReadAllBytes(Meta), &H80 + 116 * b + 28)))
+        End Using
+    End Sub
+
     <Fact>
     Sub CompilerRefusesAnUnshiftedMap()
         Dim MapPath As String = WriteMap(), Before() As Byte = File.ReadAllBytes(MapPath)

@@ -187,7 +187,8 @@ Public Class FormsTests
 
     ''' <summary>
     ''' a (scenario) names d and the map's own bitmap; b (globals) names d again; d names e; c (soul) names
-    ''' nothing. The list starts with an empty slot and ends with a spare one.
+    ''' nothing. a and b write d's path with a doubled backslash, which the list holds single, and once.
+    ''' The list starts with an empty slot and ends with a spare one.
     ''' </summary>
     <Theory>
     <InlineData(True)>
@@ -195,9 +196,10 @@ Public Class FormsTests
     Sub RebuildCollectsTheReferencedPaths(ByVal Diagnostic As Boolean)
         Dim Dir As String = Directory.CreateDirectory(Path.Combine(TestMaps.Folder, Guid.NewGuid.ToString("N"))).FullName
         Dim Meta As Func(Of String, String) = Function(Name) Path.Combine(Dir, Name & ".meta")
+        Dim Doubled As String = Dir & "\\d.meta"
         Dim Rows As New Dictionary(Of String, String) From {
-            {"a", "Interflexive|64|x|bitm|" & Meta("d") & "|textures\new\d" & vbCrLf & "TagReference|68|textures\test\bitmap|bitm|" & Meta("x")},
-            {"b", "TagReference|0|textures\new\d|bitm|" & Meta("d")}, {"c", ""}, {"d", "TagReference|0|textures\new\e|bitm|" & Meta("e")}, {"e", ""}}
+            {"a", "Interflexive|64|x|bitm|" & Doubled & "|textures\new\d" & vbCrLf & "TagReference|68|textures\test\bitmap|bitm|" & Meta("x")},
+            {"b", "TagReference|0|textures\new\d|bitm|" & Doubled}, {"c", ""}, {"d", "TagReference|0|textures\new\e|bitm|" & Meta("e")}, {"e", ""}}
         For Each Row As KeyValuePair(Of String, String) In Rows
             File.WriteAllText(Meta(Row.Key), "")
             File.WriteAllText(Meta(Row.Key) & ".data", "Filename|tags\" & Row.Key & vbCrLf & "TagType|x" & vbCrLf & Row.Value & vbCrLf)
@@ -229,6 +231,6 @@ Public Class FormsTests
             End Using
         End Using
         Assert.Equal({"tags\a", "tags\b", "tags\c"}, Labels)
-        Assert.Equal(If(Diagnostic, {"", Meta("d"), Meta("e"), ""}, Nothing), Listed)
+        Assert.Equal(If(Diagnostic, {"", Dir & "\d.meta", Meta("e"), ""}, Nothing), Listed)
     End Sub
 End Class

@@ -161,6 +161,11 @@ Public Class MainFormTests
             Assert.Equal(First, Form.Map.MapFile)
             Assert.Equal(HaloMapStruct.HaloFormat.Halo2, Form.Map.Format)
             Assert.Equal({First, Second}, Listed().Take(2))
+            ' A listed map that no longer loads shows why and leaves the window as Close does.
+            File.WriteAllBytes(Second, TestMaps.Patch(TestMaps.Halo2(), &H164, &H7FFFFFFF))
+            Assert.Equal("Invalid map.", Program.Answer(Sub() Menu.MenuItems.Cast(Of MenuItem).First(Function(M) M.Text = Second).PerformClick()))
+            Assert.Empty(Tree(Form).Nodes)
+            Assert.Equal("ADI", Form.Text)
         End Using
     End Sub
 

@@ -79,6 +79,42 @@ Public Class MetaFunctionsTests
         Assert.Contains("BspReflexive|40|64|1", File.ReadAllLines(Target & ".data"))
     End Sub
 
+    ''' <summary>Save Meta, alone and Recursive!, of a scnr with LongScript whose first word (none before it: 0) is
+    ''' the bitm's ID or a pointer to its own +0x180: each word's line is written.</summary>
+    <Theory>
+    <InlineData(False, 0, &HE1750001, "TagReference|0|textures\test\bitmap|bitm")>
+    <InlineData(True, 0, &HE1750001, "TagReference|0|textures\test\bitmap|bitm|")>
+    <InlineData(False, 0, TestMaps.Magic2 + TestMaps.ScnrAt + &H180, "Reflexive|0|384|0")>
+    <InlineData(True, 0, TestMaps.Magic2 + TestMaps.ScnrAt + &H180, "Reflexive|0|384|0")>
+    <InlineData(False, &H30, &H14000002, "StringReference|48|" & TestMaps.LongScript & "|20")>
+    <InlineData(True, &H30, &H14000002, "StringReference|48|" & TestMaps.LongScript & "|20")>
+    Sub SaveMetaWritesTheLineOfTheWord(ByVal Recursive As Boolean, ByVal At As Integer, ByVal Word As Integer, ByVal Expected As String)
+        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.WithLongScript(TestMaps.Halo2()), TestMaps.ScnrAt + At, Word))
+        Dim Dump As String = Path.GetDirectoryName(NewPath("x")), Target As String = Dump & If(Recursive, "\scenarios\test\test[scnr].meta", "\test[scnr].meta")
+        Using Form As MapEditor.MainForm = Open(MapPath, 0)
+            Program.Item(Of CheckBox)(Form, "chkRecursive").Checked = Recursive
+            Click(Form, "btnSaveMeta", If(Recursive, Dump, Target))
+        End Using
+        Assert.Contains(File.ReadAllLines(Target & ".data"), Function(Line) Line.StartsWith(Expected))
+    End Sub
+
+    ''' <summary>ScanReflexives on the scnr's words with a reflexive (count 1) at +0x80 to the bitm's +0x80: the whole
+    ''' bitm is appended after the scnr's 0x90 words, the pointer keeps its place in it, and the bitm's own reflexive
+    ''' (+0x48) is met again in the copy and points to the same place.</summary>
+    <Fact>
+    Sub ScanReflexivesAppendsTheWholeTagAPointerLeadsInto()
+        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Patch(TestMaps.Halo2(), TestMaps.ScnrAt + &H80, 1), TestMaps.ScnrAt + &H84, TestMaps.Magic2 + TestMaps.BitmEntryAt))
+        Dim Data As String = NewPath("scan.data"), Values() As String = Nothing, Reflexives() As Reflexive = {}
+        Dim Infos() As TagInfoStruct = {New TagInfoStruct With {.Filename = "scenarios\test\test", .TagType = "scnr", .MetaSize = &H240}}
+        Using Form As MapEditor.MainForm = Program.Start(MapPath), Reader As New BinaryReader(File.OpenRead(MapPath)), Writer As New StreamWriter(Data)
+            Form.ReadStringArray(TestMaps.ScnrAt, &H90, Values, Reader)
+            Form.ScanReflexives(0, Values, Reader, Nothing, Writer, Infos, Reflexives)
+        End Using
+        Assert.Equal(&H90 + &H40, Values.Length)
+        Assert.Equal(File.ReadAllBytes(MapPath).Skip(TestMaps.BitmAt).Take(&H100), Values.Skip(&H90).SelectMany(Function(V) BitConverter.GetBytes(CInt(V))))
+        Assert.Equal({"Reflexive|132|" & &H2C0, "Reflexive|" & (&H90 * 4 + 72) & "|" & &H2C0}, File.ReadAllLines(Data))
+    End Sub
+
     <Fact>
     Sub InjectMetaWritesTheFileAndFixesItsReferences()
         Dim MapPath As String = TestMaps.WriteHalo2(), Meta As String = NewPath("test[scnr].meta"), Bytes(&HFF) As Byte

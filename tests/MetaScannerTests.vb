@@ -49,19 +49,21 @@ Public Class MetaScannerTests
         Return Enumerable.Range(0, Count).Select(Function(k) BitConverter.ToInt32(Bytes, Offset + 4 * k)).ToArray
     End Function
 
+    ''' <summary>A bitm class as the scnr's last word (+0x23C) has no ID after it and is no reference.</summary>
     <Fact>
     Sub DependencyListsEachTagReference()
-        Using Form As MapEditor.MainForm = Open(TestMaps.WriteBytes(Scanned()), Scnr, "radDependency")
+        Using Form As MapEditor.MainForm = Open(TestMaps.WriteBytes(TestMaps.Patch(Scanned(), TestMaps.ScnrAt + &H23C, Cls("mtib"))), Scnr, "radDependency")
             Assert.Equal({"bitm - " & Bitm, "bitm - Unknown Reference"}, Texts(Form))
             Assert.Equal({TestMaps.ScnrAt + &H40, TestMaps.ScnrAt + &H70}, List(Form).Items.Cast(Of ListViewItem).Select(Function(I) CInt(I.Tag)))
             Assert.Equal("Dependency Swapper", Program.Item(Of XPanderControl.XPander)(Form, "xpcMetaScanner").CaptionText)
         End Using
     End Sub
 
+    ''' <summary>The bitm's ID as the scnr's first word has no word before it, so it is outside a tag reference.</summary>
     <Fact>
     Sub LoneIdListsIdsOutsideATagReference()
-        Using Form As MapEditor.MainForm = Open(TestMaps.WriteBytes(Scanned()), Scnr, "radLoneID")
-            Assert.Equal({"snd! - sound\test\beep"}, Texts(Form))
+        Using Form As MapEditor.MainForm = Open(TestMaps.WriteBytes(TestMaps.Patch(Scanned(), TestMaps.ScnrAt, TestMaps.TagId(1))), Scnr, "radLoneID")
+            Assert.Equal({"bitm - " & Bitm, "snd! - sound\test\beep"}, Texts(Form))
         End Using
     End Sub
 
@@ -84,8 +86,8 @@ Public Class MetaScannerTests
 
     <Fact>
     Sub StringIndicesListStringReferences()
-        Using Form As MapEditor.MainForm = Open(TestMaps.WriteHalo2(), Scnr, "radScriptReference")
-            Assert.Equal({"0x20: default"}, Texts(Form))
+        Using Form As MapEditor.MainForm = Open(TestMaps.WriteBytes(TestMaps.WithLongScript(TestMaps.Halo2())), Scnr, "radScriptReference")
+            Assert.Equal({"0x20: default", "0x30: " & TestMaps.LongScript}, Texts(Form))
         End Using
     End Sub
 

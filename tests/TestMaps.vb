@@ -48,6 +48,16 @@ Public Module TestMaps
         Return Copy
     End Function
 
+    ''' <summary>A script string longer than 15 characters, which WithLongScript puts in.</summary>
+    Public Const LongScript As String = "a_long_script_string"
+
+    ''' <summary>A copy of Halo 2 Bytes whose Scripts(2) is LongScript, referred to (length 20, index 2) at scnr +0x30.</summary>
+    Public Function WithLongScript(ByVal Bytes() As Byte) As Byte()
+        Dim Copy() As Byte = Patch(Bytes, ScnrAt + &H30, (LongScript.Length << 24) Or 2)
+        Ascii(LongScript & vbNullChar).CopyTo(Copy, &H800 + Scripts(1).Length + 2)
+        Return Copy
+    End Function
+
     ''' <summary>Tag IDs: both 16-bit halves rise by one per tag (tag 0 is 0xE1740000).</summary>
     Public Function TagId(ByVal Index As Integer) As Integer
         Return ((&HE174 + Index) << 16) Or Index

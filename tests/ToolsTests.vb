@@ -145,6 +145,20 @@ Public Class ToolsTests
         Assert.Equal({&H1800, &H50, &H12345678}, {56, 60, 64}.Select(Function(At) Word(File.ReadAllBytes(Meta), &H30 + At)))
     End Sub
 
+    ''' <summary>Building the map file from a folder (BuildMapFile) appends each file at the end, padded to 512, logs
+    ''' where, and writes the new length as the 4-byte word at 8; the word at 12 stays.</summary>
+    <Fact>
+    Sub BuildMapFileAppendsTheFilesAndWritesTheLength()
+        Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Halo2(), 12, &H5A5A)), Folder As String = NewFolder(), Log As String = Path.Combine(NewFolder(), "log.txt")
+        File.WriteAllBytes(Path.Combine(Folder, "model.raw"), New Byte(&H50) {})
+        Using Form As MapEditor.MainForm = Program.Start(MapPath)
+            Form.BuildMapFile(Folder, Log)
+        End Using
+        Dim After() As Byte = File.ReadAllBytes(MapPath)
+        Assert.Equal({&H1800, &H1800, &H5A5A}, {After.Length, Word(After, 8), Word(After, 12)})
+        Assert.Equal({"Submodel #0: 0x1600"}, File.ReadAllLines(Log))
+    End Sub
+
     <Fact>
     Sub DumpMemoryWritesTheLoadedArraysBesideTheProgram()
         Dim MapPath As String = TestMaps.WriteHalo1(), Dump As String = Path.Combine(Application.StartupPath, "Data", "Dump")
@@ -254,11 +268,13 @@ Public Class ToolsTests
     End Function
 
     ''' <summary>1.0 at +0x30, FFFE (a negative short, so no script) as the low half of +0x34 and the bitm's ID at +0x44;
-    ''' Hex Properties closed with no link leaves the text as it was.</summary>
+    ''' a value that is no tag's ID names no tag. Hex Properties closed with no link leaves the text as it was.</summary>
     <Theory>
     <InlineData("3F800000", "FloatTextBox", "1", "")>
     <InlineData("FFFE", "ShortTextBox", "-2", "Unavailable.")>
     <InlineData("E1750001", "TagComboBox", "textures\test\bitmap", "")>
+    <InlineData("3F800000", "TagComboBox", "Not Available", "")>
+    <InlineData("FFFE", "TagComboBox", "Not Available", "Unavailable.")>
     Sub InterpretShowsTheSelectedWordAsEachType(ByVal Word As String, ByVal Name As String, ByVal Expected As String, ByVal Script As String)
         Dim MapPath As String = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Patch(TestMaps.Halo2(), TestMaps.ScnrAt + &H30, &H3F800000), TestMaps.ScnrAt + &H34, &H9FFFE))
         Dim Shown As String = Nothing, ShownScript As String = Nothing
@@ -275,14 +291,19 @@ Public Class ToolsTests
     End Sub
 
     ''' <summary>A link's value replaces the selected word 000004D2 (+0x14) and closes Hex Properties: the Single's 32 bits,
-    ''' the letters' codes, the pointer word (magic 0x10000000 + meta 0x1000 + place).</summary>
+    ''' the letters' codes, the pointer word (magic 0x10000000 + meta 0x1000 + place), the short's 16 bits, the index of
+    ''' script s10 of the map's twelve (s0 to s11), all in hex.</summary>
     <Theory>
     <InlineData("FloatLink", "FloatTextBox", "1", "3F800000")>
     <InlineData("AsciiLink", "AsciiTextBox", "abcd", "61626364")>
     <InlineData("PointerLink", "PointerTextBox", "16", "10001010")>
+    <InlineData("ShortLink", "ShortTextBox", "-2", "FFFE")>
+    <InlineData("ScriptLink", "ScriptComboBox", "s10", "A")>
     Sub HexPropertiesLinksReplaceTheSelection(ByVal Link As String, ByVal Name As String, ByVal Typed As String, ByVal Expected As String)
         Dim Left As Boolean = True
-        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2()), Viewer As Form = OpenHexViewer(Form, 0)
+        Dim Bytes() As Byte = TestMaps.Patch(TestMaps.Halo2(), &H164, 12)
+        Text.Encoding.ASCII.GetBytes(String.Join(vbNullChar, Enumerable.Range(0, 12).Select(Function(i) "s" & i)) & vbNullChar).CopyTo(Bytes, &H800)
+        Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteBytes(Bytes)), Viewer As Form = OpenHexViewer(Form, 0)
             Dim Box As RichTextBox = Interpret(Viewer, "000004D2", Sub(Properties)
                                                                        Program.Item(Of Control)(Properties, Name).Text = Typed
                                                                        Dim Label As LinkLabel = Program.Item(Of LinkLabel)(Properties, Link)
@@ -310,13 +331,16 @@ Public Class ToolsTests
         End Using
     End Sub
 
-    ''' <summary>0x000004D2 is the 6th word: byte 0x14.</summary>
+    ''' <summary>0x000004D2 is the 6th word: byte 0x14; the selected word counts, not the first like it: the last of the
+    ''' 0x240 bytes' zero words is at 0x23C.</summary>
     <Fact>
     Sub ValueInformationShowsTheByteOffset()
         Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2()), Viewer As Form = OpenHexViewer(Form, 0)
             Dim Box As RichTextBox = Program.Item(Of RichTextBox)(Viewer, "HexBox")
             Box.Select(Box.Text.IndexOf("000004D2"), 8)
             Assert.Equal("Offset: 0x14", Program.Answer(Sub() Program.Item(Of MenuItem)(Viewer, "ValueInfoItem").PerformClick()))
+            Box.Select(Box.Text.LastIndexOf("00000000"), 8)
+            Assert.Equal("Offset: 0x23C", Program.Answer(Sub() Program.Item(Of MenuItem)(Viewer, "ValueInfoItem").PerformClick()))
         End Using
     End Sub
 End Class

@@ -29,7 +29,7 @@ Partial Public Class HexPropertiesForm
         HexValue = Hex(CInt(ByteTextBox.Text))
     End Sub
     Private Sub ShortLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ShortLink.LinkClicked
-        HexValue = Hex(CInt(ShortTextBox.Text))
+        HexValue = Hex(CShort(ShortTextBox.Text))
     End Sub
 
     Private Sub IntegerLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles IntegerLink.LinkClicked
@@ -65,10 +65,10 @@ Partial Public Class HexPropertiesForm
         Dim scriptIndex As Integer
         For scriptIndex = 0 To mapData.ScriptRefCount - 1
             If ScriptComboBox.Text = mapData.Scripts(scriptIndex) Then
-                ' Stores the index as decimal text, not hex, e.g. index 10 gives "10". The loop
-                ' never stops early, so the last matching name wins; no match leaves HexValue
+                ' Stores the index as hex text, as the other links do, e.g. index 10 gives "A". The
+                ' loop never stops early, so the last matching name wins; no match leaves HexValue
                 ' unchanged.
-                HexValue = scriptIndex
+                HexValue = Hex(scriptIndex)
             End If
         Next
     End Sub

@@ -1,7 +1,8 @@
 Public Class HexViewerForm
 
     ''' <summary>
-    ''' Holds every reading of one selection. Fields that a width does not set keep 0 or Nothing.
+    ''' Holds every reading of one selection. Fields that a width does not set keep 0 or Nothing;
+    ''' TagIndex is -1 unless the value is a tag's ID.
     ''' </summary>
     Public Structure ValueInfo
         Dim TagIndex As Integer 'An index to a tag
@@ -64,6 +65,7 @@ Public Class HexViewerForm
     Private Sub InterpretItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles InterpretItem.Click
         Dim bf As String = Me.HexBox.SelectedText
         Dim hex As New ValueInfo
+        hex.TagIndex = -1
 
         ' The number of hex digits picks the width. A selection that includes a space or line
         ' break has a different length.
@@ -129,7 +131,7 @@ Public Class HexViewerForm
         frm.PointerTextBox.Text = CStr(hex.MetaPosition)
         frm.ShortTextBox.Text = CStr(hex.ShortValue)
         frm.ScriptComboBox.Text = hex.ScriptName
-        frm.TagComboBox.Text = _map.Tags(hex.TagIndex).Filename
+        If hex.TagIndex <> -1 Then frm.TagComboBox.Text = _map.Tags(hex.TagIndex).Filename
         frm.ShowDialog()
 
         Me.HexBox.SelectedText = frm.HexValue
@@ -141,13 +143,13 @@ Public Class HexViewerForm
     End Sub
 
     Private Sub ValueInfoItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ValueInfoItem.Click
-        Dim orig As String = Me.HexBox.Text
+        Dim orig As String = Me.HexBox.Text.Substring(0, Me.HexBox.SelectionStart)
         orig = Replace(orig, " ", "")
         orig = Replace(orig, vbCrLf, "")
-        ' Spaces and line breaks are stripped first, so the index counts hex digits; halved, it
-        ' is the byte offset. It finds only the first match. A selection holding a space finds
-        ' none, and Hex(-1) shows FFFFFFFF.
-        MsgBox("Offset: 0x" & Hex(orig.IndexOf(Me.HexBox.SelectedText) >> 1), MsgBoxStyle.Information, "Information!")
+        orig = Replace(orig, vbLf, "")
+        ' Spaces and line breaks are stripped from the text before the selection, so its length
+        ' counts hex digits; halved, it is the byte offset.
+        MsgBox("Offset: 0x" & Hex(orig.Length >> 1), MsgBoxStyle.Information, "Information!")
     End Sub
 
     ''' <summary>

@@ -354,7 +354,7 @@ Partial Public Class MainForm
             w.BaseStream.SetLength(AlignTo512(CInt(w.BaseStream.Length)))
         Next
         w.BaseStream.Seek(&H8, IO.SeekOrigin.Begin)
-        w.Write(w.BaseStream.Length)
+        w.Write(CInt(w.BaseStream.Length))
 
         w.Close()
         w = Nothing

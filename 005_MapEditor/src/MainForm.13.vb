@@ -417,9 +417,9 @@ NextLine:
 
                 Case "TagReference", "Interflexive"
 
-                    'Check to see if the tag has been added
+                    'Check to see if the tag has been added (paths holds the collapsed form)
                     For i As Integer = 0 To count - 1
-                        If paths(i) = fields(4) Then
+                        If paths(i) = Replace(Replace(Replace(Replace(fields(4), "\\\\\", "\"), "\\\\", "\"), "\\\", "\"), "\\", "\") Then
                             GoTo NextLine
                         End If
                     Next

@@ -439,7 +439,7 @@ found:
     End Function
 
     Public Function ConcatStringArrays(ByRef first() As String, ByRef second() As String) As String()
-        Dim result(first.Length + second.Length - 2) As String
+        Dim result(first.Length + second.Length - 1) As String
         Dim i As Integer
         For i = 0 To result.Length - 1
             If i < first.Length Then
@@ -516,8 +516,9 @@ found:
                     If GetOptionTwo().Checked Then
                         If Not GetReferencedByOption().Checked Then
                             ' A Halo 2 tag reference is two words: the group code, then the
-                            ' id. An id of -1 means the reference is nulled out.
-                            If Map.IsTag(FormatTagId(values(x))) Then
+                            ' id. An id of -1 means the reference is nulled out. A group code in
+                            ' the last word has no id after it and is not listed.
+                            If Map.IsTag(FormatTagId(values(x))) And x < values.Length - 1 Then
                                 item = New ListViewItem
                                 If CDbl(values(x + 1)) = -1 Then
                                     item.Text = FormatTagId(values(x)) & " - Nulled Out"
@@ -534,10 +535,10 @@ found:
                         End If
                     ElseIf GetOptionOne().Checked Then 'Stringloaded
                         ' A word counts here when it equals an existing tag id and the word
-                        ' before it (three words back in Halo 1) is not a group code. That
-                        ' means the id appears outside a normal tag reference.
+                        ' before it (three words back in Halo 1) is not a group code or does
+                        ' not exist. That means the id appears outside a normal tag reference.
                         If HasTagId(CInt(values(x))) Then
-                            If Not Map.IsTag(FormatTagId(values(x - 1))) Then
+                            If x < 1 OrElse Not Map.IsTag(FormatTagId(values(x - 1))) Then
                                 item = New ListViewItem
                                 item.Text = Map.Tags(FindTagIndexById(values(x))).TagType & " - " & Map.Tags(FindTagIndexById(values(x))).Filename
                                 item.Tag = (x * 4) + Map.Tags(tagIndex).MetaOffset
@@ -574,11 +575,10 @@ found:
                             End If
                         End If
                     ElseIf GetStringRefOption().Checked Then
-                        ' The mask is bits 8 to 11 of the first IntSplit part, so it is 0 to
-                        ' 15. A word only counts as a string reference when the mask equals
-                        ' the length of the indexed script string, so strings longer than 15
-                        ' never match here.
-                        mask = (CLibrary.AdiHelpers.IntSplit(CInt(values(x)), 1) And &HF00) >> 8
+                        ' The mask is bits 8 to 15 of the first IntSplit part, so it is 0 to
+                        ' 255. A word only counts as a string reference when the mask equals
+                        ' the length of the indexed script string.
+                        mask = (CLibrary.AdiHelpers.IntSplit(CInt(values(x)), 1) And &HFF00) >> 8
                         reference = CLibrary.AdiHelpers.IntSplit(CInt(values(x)), 2)
                         If IsValidScriptRef(reference, mask) Then
                             item = New ListViewItem
@@ -598,7 +598,7 @@ found:
                 For x = 0 To values.Length - 1
                     If GetOptionTwo().Checked Then
                         If Not GetReferencedByOption().Checked Then
-                            If Map.IsTag(FormatTagId(values(x))) Then
+                            If Map.IsTag(FormatTagId(values(x))) And x < values.Length - 3 Then
                                 item = New ListViewItem
                                 ' In Halo 1 the id sits three words after the group code, so a
                                 ' reference spans four words.
@@ -615,7 +615,7 @@ found:
                         End If
                     ElseIf GetOptionOne().Checked Then 'Stringloaded
                         If HasTagId(CInt(values(x))) Then
-                            If Not Map.IsTag(FormatTagId(values(x - 3))) Then
+                            If x < 3 OrElse Not Map.IsTag(FormatTagId(values(x - 3))) Then
                                 item = New ListViewItem
                                 item.Text = Map.Tags(FindTagIndexById(values(x))).TagType & " - " & Map.Tags(FindTagIndexById(values(x))).Filename
                                 item.Tag = (x * 4) + Map.Tags(tagIndex).MetaOffset

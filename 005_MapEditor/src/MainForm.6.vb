@@ -176,12 +176,12 @@ Partial Public Class MainForm
                     ' Only pointers into this tag's own meta are kept, and they are stored
                     ' relative to the tag's start. The upper bound is inclusive.
                     If TheNumber >= Map.Tags(tagIndex).MetaOffset And TheNumber <= Map.Tags(tagIndex).MetaOffset + Map.Tags(tagIndex).MetaSize Then
-                        ' The fourth field is the word just before the pointer.
-                        Writer.WriteLine("Reflexive|" & (j * 4).ToString & "|" & (TheNumber - Map.Tags(tagIndex).MetaOffset).ToString & "|" & CInt(MetaValues(j - 1)).ToString)
+                        ' The fourth field is the word just before the pointer, 0 for the first word.
+                        Writer.WriteLine("Reflexive|" & (j * 4).ToString & "|" & (TheNumber - Map.Tags(tagIndex).MetaOffset).ToString & "|" & CInt(If(j >= 1, MetaValues(j - 1), 0)).ToString)
                     End If
                 End If
             ElseIf HasTagIdentifier(MetaValues(j)) = True Then 'Tag reference
-                Dim L As Integer = CType(IIf(j >= 1, MetaValues(j - 1), 0), Integer)
+                Dim L As Integer = CType(If(j >= 1, MetaValues(j - 1), 0), Integer)
                 SomeLong = CLng(MetaValues(j))
                 If includeFilename = True Then
                     ' With includeFilename set, the export path is added as a fifth field.
@@ -190,9 +190,9 @@ Partial Public Class MainForm
                     Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).TagType)
                 End If
             Else 'Doesn't exist, so it's a string reference
-                ' Length is taken from bits 8-11 of the first IntSplit half, so a half of 0x0A00
+                ' Length is taken from bits 8-15 of the first IntSplit half, so a half of 0x0A00
                 ' gives 10. InjectMetadata writes it back the same way with "<< 8".
-                Dim Length As Integer = (CLibrary.AdiHelpers.IntSplit(CInt(MetaValues(j)), 1) And &HF00) >> 8
+                Dim Length As Integer = (CLibrary.AdiHelpers.IntSplit(CInt(MetaValues(j)), 1) And &HFF00) >> 8
                 Dim Location As Integer = CLibrary.AdiHelpers.IntSplit(CInt(MetaValues(j)), 2)
                 If IsValidScriptRef(Location, Length) = True Then
                     Writer.WriteLine("StringReference|" & (j * 4).ToString & "|" & Map.Scripts(Location) & "|" & Length.ToString)
@@ -202,7 +202,7 @@ Partial Public Class MainForm
             ' produce two lines.
             If Map.Tags(tagIndex).TagType = "sbsp" Then
                 If IsInMapRangeAt(MapIndex, Map.Bsp(FindBspIndexByTag(tagIndex)).Magic) Then
-                    Writer.WriteLine("BspReflexive|" & (j * 4).ToString & "|" & (MapIndex - Map.Bsp(FindBspIndexByTag(tagIndex)).Magic).ToString & "|" & CInt(MetaValues(j - 1)))
+                    Writer.WriteLine("BspReflexive|" & (j * 4).ToString & "|" & (MapIndex - Map.Bsp(FindBspIndexByTag(tagIndex)).Magic).ToString & "|" & CInt(If(j >= 1, MetaValues(j - 1), 0)))
                 End If
             End If
         Next j
@@ -377,8 +377,9 @@ Partial Public Class MainForm
             If IsInMapMagicRange(values(j)) = True Then
                 Dim WhatSHouldBeOffset As Integer = CInt(values(j)) - Map.MapMagic
                 Dim k As Integer
-                ' A pointer is only followed when the word before it is at most 8192.
-                If CInt(values(j - 1)) <= 8192 Then
+                ' A pointer is only followed when the word before it (0 for the first word) is
+                ' at most 8192.
+                If CInt(If(j >= 1, values(j - 1), 0)) <= 8192 Then
                     For k = 0 To Map.TagCount - 1
                         ' The target must lie strictly after a tag's start and before its end, and
                         ' only the first matching tag is used.
@@ -399,9 +400,10 @@ Partial Public Class MainForm
                             If doneCheck = False Then
                                 Exit For
                             Else
-                                ' Otherwise the tag goes at the current end of values. For
-                                ' example, 50 words puts it at byte offset 200.
-                                dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & CStr(values.Length * 4))
+                                ' Otherwise the whole tag goes at the current end of values, and
+                                ' the pointer keeps its distance from the tag's start. For example,
+                                ' 50 words puts the tag at byte offset 200.
+                                dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & CStr(values.Length * 4 + (WhatSHouldBeOffset - Map.Tags(k).MetaOffset)))
                                 ReDim Preserve tagInfos(tagInfos.Length)
                                 tagInfos(tagInfos.Length - 1).MetaOffset = values.Length * 4
                                 tagInfos(tagInfos.Length - 1).MetaSize = Map.Tags(k).MetaSize
@@ -410,7 +412,7 @@ Partial Public Class MainForm
                                 tagInfos(tagInfos.Length - 1).BuildID = k
                                 Dim SomethingIsrael As Integer = CInt(Map.Tags(k).MetaSize)
                                 Dim m() As String
-                                ReadStringArray(WhatSHouldBeOffset, SomethingIsrael / 4, m, reader)
+                                ReadStringArray(Map.Tags(k).MetaOffset, SomethingIsrael / 4, m, reader)
                                 values = ConcatStringArrays(values, m)
                                 m = Nothing
                                 m = Nothing

@@ -97,13 +97,14 @@ Partial Public Class MainForm
                     ' sbsp tags record no reflexives.
                     If Map.Tags(tagIndex).TagType <> "sbsp" Then
                         ' Each Reflexive line holds the word's byte offset in the meta, the
-                        ' target's offset relative to the meta start, and the word before it.
-                        If (pointerOffset >= Map.Tags(tagIndex).MetaOffset And pointerOffset <= Map.Tags(tagIndex).MetaOffset + Map.Tags(tagIndex).MetaSize) Then dataWriter.WriteLine("Reflexive|" & (wordIndex * 4) & "|" & (pointerOffset - Map.Tags(tagIndex).MetaOffset) & "|" & words(wordIndex - 1))
+                        ' target's offset relative to the meta start, and the word before it
+                        ' (0 for the first word).
+                        If (pointerOffset >= Map.Tags(tagIndex).MetaOffset And pointerOffset <= Map.Tags(tagIndex).MetaOffset + Map.Tags(tagIndex).MetaSize) Then dataWriter.WriteLine("Reflexive|" & (wordIndex * 4) & "|" & (pointerOffset - Map.Tags(tagIndex).MetaOffset) & "|" & If(wordIndex >= 1, words(wordIndex - 1), 0))
                     End If
                 End If
             ElseIf Me.HasTagIdentifier(words(wordIndex)) Then
                 ' The first word has no predecessor, so previousValue is 0 there.
-                previousValue = IIf(wordIndex >= 1, words(wordIndex - 1), 0)
+                previousValue = If(wordIndex >= 1, words(wordIndex - 1), 0)
                 tagId = CLng(words(wordIndex))
                 ' Each TagReference line holds the byte offset, the referenced tag's filename
                 ' and type, and the path its own .meta gets in this folder.
@@ -114,9 +115,9 @@ Partial Public Class MainForm
                     Me.DumpTagMetadata(CInt(Me.FindTagIndexById(CInt(words(wordIndex)))), folder, reader, getDependencies)
                 End If
             Else
-                ' The length is bits 8 to 11 of the first IntSplit part; for example, a part
+                ' The length is bits 8 to 15 of the first IntSplit part; for example, a part
                 ' of &H0A00 gives 10.
-                scriptLength = (CLibrary.AdiHelpers.IntSplit(CInt(words(wordIndex)), 1) And &HF00) >> 8
+                scriptLength = (CLibrary.AdiHelpers.IntSplit(CInt(words(wordIndex)), 1) And &HFF00) >> 8
                 scriptIndex = CLibrary.AdiHelpers.IntSplit(CInt(words(wordIndex)), 2)
                 If Me.IsValidScriptRef(scriptIndex, scriptLength) Then dataWriter.WriteLine("StringReference|" & (wordIndex * 4) & "|" & Map.Scripts(scriptIndex) & "|" & scriptLength)
             End If

@@ -71,9 +71,11 @@ Partial Public Class MainForm
         ' loading blocks the UI thread.
         Cursor = Cursors.WaitCursor
         System.Windows.Forms.Application.DoEvents()
-        ' Under On Error Resume Next a failing load does not stop the title, menu and cursor
-        ' updates below.
+        ' Under On Error Resume Next a failing load goes on here: its error is shown, and it or a
+        ' rejected file leaves the window as Close does, without the title and menu updates below.
         LoadMap(item.Text, False)
+        If Err.Number <> 0 Then MsgBox(Err.Description, MsgBoxStyle.Critical)
+        If Err.Number <> 0 Or Map.MapFile = "" Then ResetMapView(Nothing, Nothing) : Cursor = Cursors.Default : Return
         Text = "ADI: " & Map.Title
         GetMapMenu.Visible = True
         If Not IsStringTableShifted() Then GetMenuShowHidden.Visible = True

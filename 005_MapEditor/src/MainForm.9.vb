@@ -419,10 +419,12 @@ Partial Public Class MainForm
             br.BaseStream.Seek(offsettobitmapblock + 28 + (116 * uncompressedbitmaps) + (4 * seclocation), SeekOrigin.Begin)
             readinteger = br.ReadInt32
             ' A -1 slot ends one bitmap's list. Setting seclocation to -1 means the increment
-            ' below restarts at slot 0 of the next bitmap.
+            ' below restarts at slot 0 of the next bitmap; the pass places no file, so it is
+            ' taken again.
             If readinteger = -1 Then
                 seclocation = -1
                 uncompressedbitmaps += 1
+                walker -= 1
             Else
                 bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * uncompressedbitmaps) + (4 * seclocation), SeekOrigin.Begin)
                 bw.Write(fileoffsets(subuncompressedbitmaps))
