@@ -14,12 +14,22 @@ Namespace Microsoft.DirectX
     Public Structure Matrix
         Public M11, M12, M13, M14, M21, M22, M23, M24, M31, M32, M33, M34, M41, M42, M43, M44 As Single
 
-        Public Shared Function Add(ByVal left As Matrix, ByVal right As Matrix) As Matrix
+        Public Shared Function Multiply(ByVal left As Matrix, ByVal right As Matrix) As Matrix
+            Dim a() As Single = {left.M11, left.M12, left.M13, left.M14, left.M21, left.M22, left.M23, left.M24, left.M31, left.M32, left.M33, left.M34, left.M41, left.M42, left.M43, left.M44}
+            Dim b() As Single = {right.M11, right.M12, right.M13, right.M14, right.M21, right.M22, right.M23, right.M24, right.M31, right.M32, right.M33, right.M34, right.M41, right.M42, right.M43, right.M44}
+            Dim c(15) As Single
+            For row As Integer = 0 To 3
+                For col As Integer = 0 To 3
+                    For k As Integer = 0 To 3
+                        c(row * 4 + col) += a(row * 4 + k) * b(k * 4 + col)
+                    Next
+                Next
+            Next
             Dim m As Matrix
-            m.M11 = left.M11 + right.M11 : m.M12 = left.M12 + right.M12 : m.M13 = left.M13 + right.M13 : m.M14 = left.M14 + right.M14
-            m.M21 = left.M21 + right.M21 : m.M22 = left.M22 + right.M22 : m.M23 = left.M23 + right.M23 : m.M24 = left.M24 + right.M24
-            m.M31 = left.M31 + right.M31 : m.M32 = left.M32 + right.M32 : m.M33 = left.M33 + right.M33 : m.M34 = left.M34 + right.M34
-            m.M41 = left.M41 + right.M41 : m.M42 = left.M42 + right.M42 : m.M43 = left.M43 + right.M43 : m.M44 = left.M44 + right.M44
+            m.M11 = c(0) : m.M12 = c(1) : m.M13 = c(2) : m.M14 = c(3)
+            m.M21 = c(4) : m.M22 = c(5) : m.M23 = c(6) : m.M24 = c(7)
+            m.M31 = c(8) : m.M32 = c(9) : m.M33 = c(10) : m.M34 = c(11)
+            m.M41 = c(12) : m.M42 = c(13) : m.M43 = c(14) : m.M44 = c(15)
             Return m
         End Function
 
@@ -163,18 +173,28 @@ Namespace Microsoft.DirectX.Direct3D
     Public Class IndexBuffer
         Public Sub New(ByVal device As Device, ByVal sizeOfBufferInBytes As Integer, ByVal usage As Usage, ByVal pool As Pool, ByVal sixteenBitIndices As Boolean)
         End Sub
+
+        ''' <summary>Holds no memory here, so there is nothing to release.</summary>
+        Public Sub Dispose()
+        End Sub
     End Class
 
-    ''' <summary>Every Lock hands out the same stream, so what was written can be read back.</summary>
+    ''' <summary>Every Lock hands out the same stream, so what was written can be read back, until Dispose.</summary>
     Public Class VertexBuffer
-        Private ReadOnly _stream As New GraphicsStream
+        Private _stream As New GraphicsStream
 
         Public Sub New(ByVal typeVertexType As Type, ByVal numVerts As Integer, ByVal device As Device, ByVal usage As Usage, ByVal vertexFormat As VertexFormats, ByVal pool As Pool)
         End Sub
 
         Public Function Lock(ByVal offsetToLock As Integer, ByVal sizeToLock As Integer, ByVal flags As LockFlags) As GraphicsStream
+            If _stream Is Nothing Then Throw New ObjectDisposedException("VertexBuffer")
             Return _stream
         End Function
+
+        ''' <summary>Releases the buffer's memory; a later Lock throws ObjectDisposedException.</summary>
+        Public Sub Dispose()
+            _stream = Nothing
+        End Sub
 
         Public Sub Unlock()
         End Sub

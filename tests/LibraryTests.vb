@@ -177,6 +177,22 @@ Public Class LibraryTests
                 ' The stand-in's vertex buffer keeps what Render streamed into it.
                 Dim Stream As Microsoft.DirectX.GraphicsStream = CType(GetType(Xapien.Xapien).GetField("vertices", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(View), Microsoft.DirectX.GraphicsStream)
                 Assert.Equal(TestMaps.Vertices, Stream.Values.Cast(Of Microsoft.DirectX.Direct3D.CustomVertex.TransformedColored).Select(Function(V) New Single() {V.X, V.Y, V.Z}))
+                ' The buffers of one frame are released when the next frame makes its own.
+                Dim Buffer As Microsoft.DirectX.Direct3D.VertexBuffer = CType(GetType(Xapien.Xapien).GetField("CollisionBspVertex", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(View), Microsoft.DirectX.Direct3D.VertexBuffer)
+                View.Render()
+                Assert.Throws(Of ObjectDisposedException)(Function() Buffer.Lock(0, 0, Microsoft.DirectX.Direct3D.LockFlags.None))
+                ' The device takes the points' own format; the world starts as the identity, a move
+                ' translates it and a middle-button drag of 90 pixels turns it by a quarter turn.
+                Dim Device As Microsoft.DirectX.Direct3D.Device = CType(GetType(Xapien.Xapien).GetField("_Device", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(View), Microsoft.DirectX.Direct3D.Device)
+                Assert.Equal(Microsoft.DirectX.Direct3D.CustomVertex.TransformedColored.Format, Device.VertexFormat)
+                Dim Cells As Func(Of Microsoft.DirectX.Matrix, Double()) = Function(M) New Single() {M.M11, M.M12, M.M13, M.M14, M.M21, M.M22, M.M23, M.M24, M.M31, M.M32, M.M33, M.M34, M.M41, M.M42, M.M43, M.M44}.Select(Function(C) Math.Round(C, 4)).ToArray
+                Assert.Equal({1.0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1}, Cells(Device.Transform.World))
+                View.MoveCamera(Xapien.Xapien.MoveDirection.Forward, 4)
+                Assert.Equal({1.0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 4, 4, 0, 1}, Cells(Device.Transform.World))
+                Dim MouseMove As Reflection.MethodInfo = GetType(Xapien.Xapien).GetMethod("Xapien_MouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                MouseMove.Invoke(View, {Nothing, New MouseEventArgs(MouseButtons.None, 0, 10, 20, 0)})
+                MouseMove.Invoke(View, {Nothing, New MouseEventArgs(MouseButtons.Middle, 0, 100, 20, 0)})
+                Assert.Equal({0.0, 0, -1, 0, 0, 1, 0, 0, 1, 0, 0, 0, 0, 4, -4, 1}, Cells(Device.Transform.World))
             End Using
         Finally
             If MadeDataDir Then Directory.Delete(DataDir, True)

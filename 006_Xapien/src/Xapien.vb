@@ -47,6 +47,7 @@ Public Class Xapien
     ''' changes it, so section 0 is the one shown.
     ''' </summary>
     Private VertexCount As Integer = 0
+    Private LastMouse As MousePos
 
 #End Region
 
@@ -100,10 +101,13 @@ Public Class Xapien
 
         'This is Collision
         Vertex = Nothing
+        ' The buffers of the previous call are released before new ones replace them.
+        If CollisionBspIndex IsNot Nothing Then CollisionBspIndex.Dispose()
+        If CollisionBspVertex IsNot Nothing Then CollisionBspVertex.Dispose()
         CollisionBspIndex = New IndexBuffer(Device, StructureBsp(VertexCount).CollisionVertexCount, Usage.None, Pool.Default, True)
         ' Vertex is a structure, so GetType still works after it is set to Nothing and gives the
         ' TransformedColored element type.
-        CollisionBspVertex = New VertexBuffer(Vertex.GetType, StructureBsp(VertexCount).CollisionVertexCount, Device, Usage.None, VertexFormats.Normal, Pool.Default)
+        CollisionBspVertex = New VertexBuffer(Vertex.GetType, StructureBsp(VertexCount).CollisionVertexCount, Device, Usage.None, CustomVertex.TransformedColored.Format, Pool.Default)
         ' Passing zero for both offset and size locks the whole buffer. The loop writes exactly
         ' CollisionVertexCount vertices, which fills it.
         vertices = CollisionBspVertex.Lock(0, 0, LockFlags.None)
@@ -139,22 +143,22 @@ Public Class Xapien
     Public Sub MoveCamera(ByVal Direction As MoveDirection, Optional ByVal Speed As Single = 1.0F)
         Select Case Direction
             Case MoveDirection.Forward
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.Translation(New Vector3(Speed, Speed, 0)))
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.Translation(New Vector3(Speed, Speed, 0)))
             Case MoveDirection.Backward
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.Translation(New Vector3(-Speed, -Speed, 0)))
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.Translation(New Vector3(-Speed, -Speed, 0)))
             Case MoveDirection.Up
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.Translation(New Vector3(0, 0, Speed)))
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.Translation(New Vector3(0, 0, Speed)))
             Case MoveDirection.Down
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.Translation(New Vector3(0, 0, -Speed)))
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.Translation(New Vector3(0, 0, -Speed)))
             Case MoveDirection.Left
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.Translation(New Vector3(Speed, -Speed, 0)))
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.Translation(New Vector3(Speed, -Speed, 0)))
             Case MoveDirection.Right
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.Translation(New Vector3(-Speed, Speed, 0)))
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.Translation(New Vector3(-Speed, Speed, 0)))
         End Select
     End Sub
 
     Public Sub RotateCamera(ByVal Yaw As Single, ByVal Pitch As Single, ByVal Roll As Single)
-        Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.RotationYawPitchRoll(Yaw, Pitch, Roll))
+        Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.RotationYawPitchRoll(Yaw, Pitch, Roll))
     End Sub
 
     ''' <summary>
@@ -188,9 +192,10 @@ Public Class Xapien
         Device.RenderState.Lighting = False
         Device.RenderState.CullMode = Cull.None
         Device.RenderState.FillMode = FillMode.WireFrame
-        Device.VertexFormat = VertexFormats.Normal
+        Device.VertexFormat = CustomVertex.TransformedColored.Format
 
-        Device.Transform.World = Matrix.LookAtLH(New Vector3(0, 0, 0), New Vector3(0, 0, 0), New Vector3(0, 0, 0))
+        ' Looking from the origin along +Z with +Y up gives the identity, so the world starts untransformed.
+        Device.Transform.World = Matrix.LookAtLH(New Vector3(0, 0, 0), New Vector3(0, 0, 1), New Vector3(0, 1, 0))
         Device.Clear(ClearFlags.Target, Color.MidnightBlue, 1.0F, 0)
         DFile("Create global Direct3D device succeded.")
     End Sub
@@ -279,12 +284,14 @@ Public Class Xapien
     Private Sub Xapien_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles GameView.MouseMove
         If e.Button = MouseButtons.Middle Then
             Try
-                ' Dragging with the middle button rotates by the raw mouse coordinates.
-                Device.Transform.World = Matrix.Add(Device.Transform.World, Matrix.RotationYawPitchRoll(e.X, e.Y / 2, e.Y / 2))
+                ' Dragging with the middle button rotates by the mouse's movement since the last move,
+                ' one degree a pixel.
+                Device.Transform.World = Matrix.Multiply(Device.Transform.World, Matrix.RotationYawPitchRoll((e.X - LastMouse.x) * Math.PI / 180, (e.Y - LastMouse.y) / 2 * Math.PI / 180, (e.Y - LastMouse.y) / 2 * Math.PI / 180))
             Catch ex As Exception
                 DFile("Handled exception on camera vector edit: " & ex.Message & "...Could not edit camera vector.")
             End Try
         End If
+        LastMouse.x = e.X : LastMouse.y = e.Y
 
         Try
             Render()
