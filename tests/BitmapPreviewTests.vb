@@ -114,6 +114,18 @@ Public Class BitmapPreviewTests
         Next
     End Sub
 
+    ''' <summary>Without mainmenu.map beside the map neither texture job can run, and each says why.</summary>
+    <Theory>
+    <InlineData("btnSaveTexture")>
+    <InlineData("btnInjectTexture")>
+    Sub TextureJobsReportAMissingSharedMap(ByVal Button As String)
+        Dim MapPath As String = WriteMap(11, 8, 4, TestMaps.RawBitmAt, Argb(8, 4, 7))
+        File.Delete(Path.Combine(Path.GetDirectoryName(MapPath), "mainmenu.map"))
+        Using Form As MapEditor.MainForm = OpenBitmap(MapPath)
+            Assert.Contains("mainmenu.map", Program.Answer(Sub() Program.Item(Of Button)(Form, Button).PerformClick()))
+        End Using
+    End Sub
+
     ''' <summary>Bit 31 of a chunk offset means the shared map, single_player_shared.map for a Campaign map (type
     ''' byte 0) and shared.map otherwise; bit 30 means mainmenu.map; neither, the map itself.</summary>
     <Theory>

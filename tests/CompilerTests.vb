@@ -13,9 +13,9 @@ Public Class CompilerTests
     End Function
 
     ''' <summary>Shifts the string table (when Shift), saves the scnr's meta with Recursive! into a new folder,
-    ''' changes its .data (ChangeData), then runs the compiler on it answering No / Yes / No; returns the
-    ''' message texts.</summary>
-    Private Function Compile(ByVal Form As MapEditor.MainForm, ByVal Shift As Boolean, Optional ByVal ChangeData As Func(Of String, String) = Nothing) As String
+    ''' changes its .data (ChangeData, given the .data and the meta's path), then runs the compiler on it
+    ''' answering No / Yes / No; returns the message texts.</summary>
+    Private Function Compile(ByVal Form As MapEditor.MainForm, ByVal Shift As Boolean, Optional ByVal ChangeData As Func(Of String, String, String) = Nothing) As String
         If Shift Then Program.Item(Of MenuItem)(Form, "mnuShiftStrings").PerformClick()
         Dim Tree As TreeView = Program.Item(Of TreeView)(Form, "trwTagViewer")
         Tree.SelectedNode = Tree.Nodes.Cast(Of TreeNode).SelectMany(Function(N) N.Nodes.Cast(Of TreeNode)).First(Function(N) CInt(N.Tag) = 0)
@@ -24,7 +24,7 @@ Public Class CompilerTests
         Dim Dump As String = Directory.CreateDirectory(Path.Combine(TestMaps.Folder, Guid.NewGuid.ToString("N"))).FullName
         Program.Answer(Sub() Program.Item(Of Button)(Form, "btnSaveMeta").PerformClick(), Dump)
         Dim Meta As String = Path.Combine(Dump, "scenarios/test/test[scnr].meta")
-        If ChangeData IsNot Nothing Then File.WriteAllText(Meta & ".data", ChangeData(File.ReadAllText(Meta & ".data")))
+        If ChangeData IsNot Nothing Then File.WriteAllText(Meta & ".data", ChangeData(File.ReadAllText(Meta & ".data"), Meta))
         Return Program.Answer(Sub() Program.Item(Of MenuItem)(Form, "mnuCompiler").PerformClick(), Meta, DialogResult.No, DialogResult.Yes, DialogResult.No)
     End Function
 
@@ -52,7 +52,7 @@ Public Class CompilerTests
     Sub CompilerAppendsAMissingString()
         Dim MapPath As String = WriteMap()
         Using Form As MapEditor.MainForm = Program.Start(MapPath)
-            Compile(Form, True, Function(Data) Data.Replace("StringReference|32|default|7", "StringReference|32|brand_new|9"))
+            Compile(Form, True, Function(Data, Meta) Data.Replace("StringReference|32|default|7", "StringReference|32|brand_new|9"))
             Assert.Equal({Nothing, "default", "beep_string", "brand_new"}, Form.Map.Scripts.Take(Form.Map.ScriptRefCount))
         End Using
         Assert.Equal((9 << 24) Or 3, BitConverter.ToInt32(File.ReadAllBytes(MapPath), NewScnr + &H20))
@@ -75,6 +75,20 @@ Public Class CompilerTests
             Dim Index As Integer = CInt(Form.Map.PointerToIndex)
             Form.ImportMapFolder(Meta)
             Assert.Equal({Index, Index + &H200}, {0, 1}.Select(Function(b) BitConverter.ToInt32(File.ReadAllBytes(Meta), &H80 + 116 * b + 28)))
+        End Using
+    End Sub
+
+    ''' <summary>The scnr, renamed "copy", refers to a new tag "other" that refers back to it: each is built once.</summary>
+    <Fact>
+    Sub CompilerBuildsATagReferredBackToOnce()
+        Using Form As MapEditor.MainForm = Program.Start(WriteMap())
+            Compile(Form, True, Function(Data, Meta)
+                                    Dim Other As String = Path.Combine(Path.GetDirectoryName(Meta), "other[scnr].meta")
+                                    File.Copy(Meta, Other)
+                                    File.WriteAllText(Other & ".data", "Filename|scenarios\test\other|" & Other & vbCrLf & "TagType|scnr" & vbCrLf & "TagReference|96|scenarios\test\copy|scnr|" & Meta & vbCrLf)
+                                    Return Data.Replace("Filename|scenarios\test\test|", "Filename|scenarios\test\copy|") & "TagReference|96|scenarios\test\other|scnr|" & Other & vbCrLf
+                                End Function)
+            Assert.Equal({"scenarios\test\test", "textures\test\bitmap", "scenarios\test\copy", "scenarios\test\other", "i've got a lovely bunch of coconuts"}, Form.Map.Tags.Take(Form.Map.TagCount).Select(Function(T) T.Filename))
         End Using
     End Sub
 

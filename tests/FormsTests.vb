@@ -233,4 +233,21 @@ Public Class FormsTests
         Assert.Equal({"tags\a", "tags\b", "tags\c"}, Labels)
         Assert.Equal(If(Diagnostic, {"", Dir & "\d.meta", Meta("e"), ""}, Nothing), Listed)
     End Sub
+
+    ''' <summary>A meta file picked without its .data report beside it is refused with a message; label and path stay.</summary>
+    <Theory>
+    <InlineData("lblScenario", "_scenarioPath")>
+    <InlineData("lblGlobals", "_globalsPath")>
+    <InlineData("lblSoul", "_soulPath")>
+    Sub RebuildDialogRefusesAMetaWithoutItsReport(ByVal Name As String, ByVal Field As String)
+        Dim Lone As String = Path.Combine(Directory.CreateDirectory(Path.Combine(TestMaps.Folder, Guid.NewGuid.ToString("N"))).FullName, "lone.meta")
+        File.WriteAllText(Lone, "")
+        Using Dialog As New MapEditor.RebuildDialog
+            Dialog.Show()
+            Dim Label As Label = Program.Item(Of Label)(Dialog, Name), Before As String = Label.Text
+            Dim Message As String = Program.Answer(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Label, {EventArgs.Empty}), Lone)
+            Assert.StartsWith("No report (" & Lone, Message)
+            Assert.Equal({Before, Nothing}, {Label.Text, Program.Item(Of String)(Dialog, Field)})
+        End Using
+    End Sub
 End Class

@@ -67,6 +67,21 @@ Public Class MetaScannerTests
         End Using
     End Sub
 
+    ''' <summary>An ID in the first words has no group code before it; a group code in the last words (one in Halo 2,
+    ''' three in Halo 1) has no ID after it in this tag. Halo 2 scnr: 0x1000 to 0x1240; Halo 1 bitm: 0x1200 to 0x1300.</summary>
+    <Theory>
+    <InlineData(2, TestMaps.ScnrAt, "radLoneID", "bitm - textures\test\bitmap")>
+    <InlineData(2, TestMaps.ScnrAt + &H23C, "radDependency", "bitm - textures\test\bitmap")>
+    <InlineData(1, &H1208, "radLoneID", "scnr - scenarios\test\test")>
+    <InlineData(1, &H12F8, "radDependency", Nothing)>
+    Sub WordsAtTheEdgesOfTheMetadataAreScanned(ByVal Version As Integer, ByVal Offset As Integer, ByVal Mode As String, ByVal Listed As String)
+        Dim Bytes() As Byte = If(Version = 2, TestMaps.Halo2(), TestMaps.Halo1())
+        Dim Value As Integer = If(Mode = "radLoneID", TestMaps.TagId(If(Version = 2, 1, 0)), Cls("mtib"))
+        Using Form As MapEditor.MainForm = Open(TestMaps.WriteBytes(TestMaps.Patch(Bytes, Offset, Value)), If(Version = 2, Scnr, Bitm), Mode)
+            Assert.Equal(If(Listed Is Nothing, New String() {}, {Listed}), Texts(Form))
+        End Using
+    End Sub
+
     <Fact>
     Sub LoneIdButtonIsNotCoveredByTheOtherModes()
         Using Form As MapEditor.MainForm = Open(TestMaps.WriteHalo2(), Scnr, "radLoneID")

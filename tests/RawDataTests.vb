@@ -135,9 +135,13 @@ Public Class RawDataTests
         End Using
     End Sub
 
+    ''' <summary>Each box is cleared first, as a user does before typing: an empty box writes nothing.</summary>
     <Fact>
     Sub EditingTheBspBoxesWritesTheBspTable()
         Using Form As MapEditor.MainForm = Opened(Sbsp)
+            For Each Box As String In {"txtBspMagic", "txtBspSize", "txtBspOffset"}
+                Program.Item(Of TextBox)(Form, Box).Text = ""
+            Next
             Program.Item(Of TextBox)(Form, "txtBspMagic").Text = CStr(TestMaps.BspMagic + &H1000)
             Program.Item(Of TextBox)(Form, "txtBspSize").Text = "300"
             Program.Item(Of TextBox)(Form, "txtBspOffset").Text = "1680"
@@ -189,6 +193,36 @@ Public Class RawDataTests
             Click(Form, "btnInjectRawModel", MetaPath)
             Assert.Equal(Section, MapBytes(Form, ModeAt + &H100, &H20))
             Assert.Equal(&H20, BitConverter.ToInt32(MapBytes(Form, ModeAt + &H30 + 60, 4), 0))
+        End Using
+    End Sub
+
+    ''' <summary>The section's offset keeps its kind flag (&amp;H80000000 Alternate, &amp;H40000000 Extended), and the
+    ''' table is found by a Structure|36 line as by Reflexive|40.</summary>
+    <Theory>
+    <InlineData(&H80000000, "Reflexive|40")>
+    <InlineData(&H40000000, "Reflexive|40")>
+    <InlineData(0, "Structure|36")>
+    Sub RawModelInjectKeepsTheOffsetsKindAndReadsEitherMarker(ByVal Flag As Integer, ByVal Marker As String)
+        Const ModeAt As Integer = TestMaps.BspAt + &H100  ' where ModelRaw puts the mode metadata of a map WithBsp
+        Dim Offset As Integer = (ModeAt + &H100) Or Flag
+        Dim Bytes() As Byte = TestMaps.Patch(TestMaps.Halo2(WithBsp:=True, WithModel:=True, ModelRaw:=True, TwoSoundChunks:=True), ModeAt + &H30 + 56, Offset)
+        Using Form As MapEditor.MainForm = Opened(Model, TestMaps.WriteBytes(Bytes))
+            Dim MetaPath As String = NewFile("model[mode].meta")
+            Click(Form, "btnSaveModel", MetaPath)
+            File.WriteAllText(MetaPath & ".data", File.ReadAllText(MetaPath & ".data").Replace("Reflexive|40|", Marker & "|"))
+            File.WriteAllBytes(Path.ChangeExtension(MetaPath, Nothing) & "/Model[0].raw", New Byte(&H1F) {})
+            Click(Form, "btnInjectRawModel", MetaPath)
+            Assert.Equal({Offset, &H20}, {0, 4}.Select(Function(At) BitConverter.ToInt32(MapBytes(Form, ModeAt + &H30 + 56 + At, 4), 0)))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SaveModelThatCannotWriteASectionSaysSo()
+        Using Form As MapEditor.MainForm = Opened(Model)
+            Dim MetaPath As String = NewFile("model[mode].meta")
+            ' A folder stands where the section's file goes, so the file can't be made.
+            Directory.CreateDirectory(Path.ChangeExtension(MetaPath, Nothing) & "/Model[0].raw")
+            Assert.StartsWith("The models could not be saved: ", Click(Form, "btnSaveModel", MetaPath))
         End Using
     End Sub
 

@@ -89,6 +89,7 @@ Public Class ToolsTests
     Sub LocationInformationNamesTheTagHoldingTheOffset()
         Using Form As MapEditor.MainForm = Program.Start(TestMaps.WriteHalo2())
             Assert.Equal("Tag: bitm -- textures\test\bitmap" & vbCrLf & "Offset: 0x10", Menu(Form, "mnuFindLocation", "1250"))
+            Assert.Null(Menu(Form, "mnuFindLocation", ""))
         End Using
     End Sub
 
@@ -136,6 +137,8 @@ Public Class ToolsTests
         File.WriteAllLines(Meta & ".data", {"Filename|objects\test\model", "TagType|mode", "Reflexive|40|48|1"})
         File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(Meta.Replace(".meta", "")).FullName, "model[0].raw"), Raw)
         Using Form As MapEditor.MainForm = Program.Start(MapPath)
+            Menu(Form, "mnuAddRawToEnd", "", Meta)
+            Assert.Equal(&H1800, New FileInfo(MapPath).Length)
             Menu(Form, "mnuAddRawToEnd", "1800", Meta)
         End Using
         Dim After() As Byte = File.ReadAllBytes(MapPath)
@@ -206,7 +209,7 @@ Public Class ToolsTests
                 Assert.Null(Root.OpenSubKey(".map"))
                 Assert.Equal("Are you sure you want to set ADI as your default map editor?", Menu(Form, "mnuDefaultEditor", Nothing, DialogResult.Yes))
             End Using
-            Assert.Equal({"ADI", "Halo Map File", Application.ExecutablePath & " %1", Application.ExecutablePath & ",0"},
+            Assert.Equal({"ADI", "Halo Map File", """" & Application.ExecutablePath & """ ""%1""", Application.ExecutablePath & ",0"},
                          {".map", "ADI", "ADI\shell\open\command", "ADI\DefaultIcon"}.Select(Function(Key) CStr(Root.OpenSubKey(Key).GetValue(""))))
         Finally
             If Root.OpenSubKey("ADI") IsNot Nothing Then Root.DeleteSubKeyTree("ADI")

@@ -19,7 +19,7 @@ Partial Public Class MainForm
 
         Try
             ' All four map files are opened up front because TexturePopulate is handed each of
-            ' them. If any one is missing, the empty Catch ends the operation without a message.
+            ' them. If any one is missing, the Catch ends the operation with a message.
             MapStream = New FileStream(Map.MapFile, IO.FileMode.Open)
             MainMenuMap = New FileStream(Map.MapDir & "\" & "mainmenu.map", IO.FileMode.Open)
             SinglePlayerSharedMap = New FileStream(Map.MapDir & "\" & "single_player_shared.map", IO.FileMode.Open)
@@ -39,7 +39,8 @@ Partial Public Class MainForm
                 Writer.Close()
                 Writer = Nothing
             End If
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
 
         Try
@@ -106,7 +107,10 @@ Partial Public Class MainForm
                 Reader.Close()
                 Reader = Nothing
             End If
-        Catch
+        Catch ex As Exception
+            ' A missing map file or a failed write stops the job with a message; bytes written
+            ' before the failure stay.
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
 
         Try

@@ -93,8 +93,10 @@ Partial Public Class MainForm
         Dim TotalChange As Integer = 0
 
         ' The answer is parsed as hex, e.g. "1A00" becomes 6656. Input that isn't hex throws here,
-        ' before any file is opened.
-        insertPoint = CInt("&H" & InputBox("Where should the models be injected?"))
+        ' before the map is opened. Cancel or an empty box gives "", and nothing is injected.
+        Dim insertText As String = InputBox("Where should the models be injected?")
+        If insertText = "" Then DataReader.Close() : Exit Sub
+        insertPoint = CInt("&H" & insertText)
 
         'Get original reflexive count
         Do
@@ -260,12 +262,14 @@ Partial Public Class MainForm
                 w.Close()
                 w = Nothing
             Next
-        Catch
-            w.Close()
+        Catch ex As Exception
+            ' w is unset when the file could not be created.
+            If Not w Is Nothing Then w.Close()
             w = Nothing
             ' On any failure the whole output folder is deleted, including models already written
-            ' and anything else in it.
-            IO.Directory.Delete(val, True)
+            ' and anything else in it, and the user is told why.
+            If IO.Directory.Exists(val) Then IO.Directory.Delete(val, True)
+            MsgBox("The models could not be saved: " & ex.Message, MsgBoxStyle.Critical, "Save Model")
         Finally
             w = Nothing
         End Try
@@ -298,9 +302,8 @@ Partial Public Class MainForm
 
         'Find the submodel
         Chunks = Split(Reader2.ReadLine, "|")
-        ' Only a Reflexive marker at 40 is matched here, unlike InjectModels, which also accepts
-        ' Structure at 36.
-        While Not (Chunks(1) = "40" And Chunks(0) = "Reflexive")
+        ' Either marker gives the table pointer (field 2), as in InjectModels.
+        While Not (Chunks(1) = "40" And Chunks(0) = "Reflexive") And Not (Chunks(1) = "36" And Chunks(0) = "Structure")
             Chunks = Split(Reader2.ReadLine, "|")
         End While
         ReflexivePoint = Chunks(2)
@@ -308,9 +311,10 @@ Partial Public Class MainForm
 
         'Now let's go ahead and write the information
         For i = 0 To (Data.Header.Count - 1)
-            ' Byte 56 of each 92-byte entry gets the model's offset, and byte 60 gets its length.
+            ' Byte 56 of each 92-byte entry gets the model's offset with its kind flag put back
+            ' (offset &H1200 of kind Alternate is &H80001200), and byte 60 gets its length.
             Writer.BaseStream.Seek(ReflexivePoint + 56 + (92 * i), IO.SeekOrigin.Begin)
-            Writer.Write(CInt(Data.Images(i).Timestamp))
+            Writer.Write(CUInt(Data.Images(i).Timestamp + IIf(Data.Images(i).Format = ElementKind.Alternate, &H80000000L, IIf(Data.Images(i).Format = ElementKind.Extended, &H40000000L, 0L))))
             Writer.Write(Data.Images(i).Id)
         Next i
 
@@ -385,6 +389,7 @@ Partial Public Class MainForm
 
             data.Images(s).Timestamp = CurrentMetaInfo.Images(s).Timestamp
             data.Images(s).Id = CurrentMetaInfo.Images(s).Id
+            data.Images(s).Format = CurrentMetaInfo.Images(s).Format
 
             ' Each model is written over its old offset in the map. Nothing checks the new length
             ' against the space the old model used.
@@ -465,6 +470,8 @@ Partial Public Class MainForm
             If IO.Directory.Exists(waxdir) = False Then IO.Directory.CreateDirectory(waxdir)
 
             For i As Integer = 0 To (_animationCollection.Header.Count - 1)
+                ' An Alternate or Extended surface was not read, so it gets no file.
+                If _animationCollection.Surfaces(i).Bytes Is Nothing Then Continue For
                 Dim h As New System.IO.BinaryWriter(New IO.FileStream(waxdir & "\Animation[" & i.ToString & "].raw", IO.FileMode.Create))
 
                 h.Write(_animationCollection.Surfaces(i).Bytes)
@@ -659,6 +666,8 @@ Good:
 
 
     Private Sub OnBspMagicChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtBspMagic.TextChanged
+        ' Text that is no number yet, e.g. a cleared box, writes nothing.
+        If Not IsNumeric(GetSearchTextBox().Text) Then Exit Sub
         Dim w As New IO.BinaryWriter(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
         ' BSP table entries are 68 bytes apart, with Magic at byte 8.
         w.BaseStream.Seek(Map.BspOffset + 8 + (_currentBspIndex * 68), IO.SeekOrigin.Begin)

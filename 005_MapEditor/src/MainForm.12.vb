@@ -6,6 +6,8 @@ Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
     Private Sub SaveBspSize(ByVal sender As Object, ByVal e As EventArgs) Handles txtBspSize.TextChanged
+        ' Text that is no number yet, e.g. a cleared box, writes nothing.
+        If Not IsNumeric(GetValueTextBox().Text) Then Exit Sub
 
         Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 
@@ -23,6 +25,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub SaveBspOffset(ByVal sender As Object, ByVal e As EventArgs) Handles txtBspOffset.TextChanged
+        If Not IsNumeric("&h" & GetNameTextBox().Text) Then Exit Sub
 
         Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 

@@ -279,16 +279,16 @@ Partial Public Class MainForm
         ' IIf evaluates both arguments, so the prompt always shows. Its answer only counts
         ' before the form is initialized; otherwise the interflexive format is used.
         Dim twoolFormat As Boolean = CBool(IIf(_isInitialized, False, MsgBox("Are the tags being built of twool format?", 4, "Format") = 6))
-        ' Slot 0 is kept for the root tag, so collection starts at count 1 and the root is
-        ' stored afterwards.
+        ' Slot 0 holds the root tag, so collection starts at count 1 and a reference back to
+        ' the root is not collected again.
         Dim paths(1) As String
         Dim count As Integer = 1
+        paths(0) = tagPath
         If twoolFormat = True Then
             CollectTagReferences(tagPath, paths, count, buildRawFiles)
         Else
             CollectInterflexiveReferences(tagPath, paths, count, buildRawFiles)
         End If
-        paths(0) = tagPath
 
         ' LoadTagInfos reads the Coconuts.meta that this writes.
         BackupTagData()
@@ -307,12 +307,12 @@ Partial Public Class MainForm
         'Build the requested tag
         Dim buildPaths(1) As String
         count = 1
+        buildPaths(0) = tagPath
         If twoolFormat = True Then
             CollectTagReferences(tagPath, buildPaths, count, buildRawFiles)
         Else
             CollectInterflexiveReferences(tagPath, buildPaths, count, buildRawFiles)
         End If
-        buildPaths(0) = tagPath
         ' The net gain is the collected count. The first built tag reuses the map's last slot,
         ' and LoadTagInfos appends a new placeholder after the built tags.
         AdjustInt32AtOffset(Map.MapFile, Map.PointerToIndex + 24, count)

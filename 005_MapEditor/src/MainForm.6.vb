@@ -74,11 +74,12 @@ Partial Public Class MainForm
                 'Lets get this party started!
                 Dim RegistryStuff As Microsoft.Win32.RegistryKey
                 ' This creates an "ADI" file type with an open command and an icon, then points
-                ' the ".map" extension at it.
+                ' the ".map" extension at it. The command quotes the program and the map, so a
+                ' path with spaces stays one argument.
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI")
                 RegistryStuff.SetValue("", "Halo Map File")
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\shell\open\command")
-                RegistryStuff.SetValue("", Application.ExecutablePath & " %1")
+                RegistryStuff.SetValue("", """" & Application.ExecutablePath & """ ""%1""")
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\DefaultIcon")
                 RegistryStuff.SetValue("", Application.ExecutablePath & ",0")
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".map")
@@ -124,7 +125,10 @@ Partial Public Class MainForm
 
     Private Sub OnFindLocationClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFindLocation.Click
         ' The input is read as hex, so "800" means 0x800; text that is not hex makes CInt throw.
-        Dim SomethingStupid As Integer = CInt("&H" & InputBox("Where is the location (in hex) to decypher?", "Location Finder", "800"))
+        ' Cancel or an empty box gives "", and nothing is looked up.
+        Dim LocationText As String = InputBox("Where is the location (in hex) to decypher?", "Location Finder", "800")
+        If LocationText = "" Then Exit Sub
+        Dim SomethingStupid As Integer = CInt("&H" & LocationText)
         Dim j As Integer
         For j = 0 To Map.TagCount - 1
             ' The range is half-open, and every tag whose meta contains the location gets its own

@@ -28,6 +28,8 @@ Public Class RebuildDialog
         OpenFileDialog.FileName = "*.meta"
         OpenFileDialog.Filter = "Scenario File (*.meta)|*[scnr].meta|All Files (*.*)|*.*"
         If OpenFileDialog.ShowDialog = DialogResult.OK Then
+            ' A meta file without its report beside it is refused, and the path stays as it was.
+            If Not File.Exists(OpenFileDialog.FileName & ".data") Then MsgBox("No report (" & OpenFileDialog.FileName & ".data) was found for this file.", MsgBoxStyle.Exclamation, "Rebuild a Halo Map") : Exit Sub
             _scenarioPath = OpenFileDialog.FileName
 
             ' Read info report
@@ -48,6 +50,8 @@ Public Class RebuildDialog
         OpenFileDialog.FileName = "*.meta"
         OpenFileDialog.Filter = "Globals File (*.meta)|*[matg].meta|All Files (*.*)|*.*"
         If OpenFileDialog.ShowDialog = DialogResult.OK Then
+            ' A meta file without its report beside it is refused, and the path stays as it was.
+            If Not File.Exists(OpenFileDialog.FileName & ".data") Then MsgBox("No report (" & OpenFileDialog.FileName & ".data) was found for this file.", MsgBoxStyle.Exclamation, "Rebuild a Halo Map") : Exit Sub
             _globalsPath = OpenFileDialog.FileName
 
             ' Read info report
@@ -67,6 +71,8 @@ Public Class RebuildDialog
         OpenFileDialog.FileName = "*.meta"
         OpenFileDialog.Filter = "Widget Collection File (*.meta)|*[Soul].meta|All Files (*.*)|*.*"
         If OpenFileDialog.ShowDialog = DialogResult.OK Then
+            ' A meta file without its report beside it is refused, and the path stays as it was.
+            If Not File.Exists(OpenFileDialog.FileName & ".data") Then MsgBox("No report (" & OpenFileDialog.FileName & ".data) was found for this file.", MsgBoxStyle.Exclamation, "Rebuild a Halo Map") : Exit Sub
             _soulPath = OpenFileDialog.FileName
 
             ' Read info report
