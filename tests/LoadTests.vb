@@ -42,6 +42,17 @@ Public Class LoadTests
         Assert.Equal(&H100, Map.Tags(1).Metadata.Length)
     End Sub
 
+    ''' <summary>Halo 1 with snd! made a final sbsp ("psbs" reversed): the bitm before it measures to EndOfFile.</summary>
+    <Fact>
+    Sub MeasuresTheTagBeforeAFinalSbspToTheEnd()
+        Dim Map As New HaloMapStruct
+        Map.MapFile = TestMaps.WriteBytes(TestMaps.Patch(TestMaps.Halo1(), &HA28 + 32 * 2, &H73627370))
+        Map.Load()
+        Map.LoadMapArrays()
+        Assert.Equal({"scnr", "bitm", "sbsp"}, Map.Tags.Take(3).Select(Function(T) T.TagType))
+        Assert.Equal(&H1400 - &H1200, Map.Tags(1).Metadata.Length)
+    End Sub
+
     ''' <summary>Expected is the message Load shows, or the exception Load or LoadMapArrays throws.</summary>
     <Theory>
     <InlineData("empty", "File is empty.", True)>

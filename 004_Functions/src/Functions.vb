@@ -85,7 +85,7 @@ Public Class Functions
             TrueCombinedSize = 0
             MapName = ""
             MapLength = BR.BaseStream.Length
-            If MapLength = 0 Then MsgBox("File is empty.") : MapFile = "" : Exit Sub
+            If MapLength = 0 Then BR.Close() : stream.Close() : MsgBox("File is empty.") : MapFile = "" : Exit Sub
             BR.BaseStream.Seek(0, SeekOrigin.Begin)
             Dim strHead As Object = Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte)
             ' The header tag is stored byte-reversed, so the four bytes are flipped before
@@ -93,6 +93,8 @@ Public Class Functions
             If StrReverse(strHead) = "head" Then
 
             Else
+                BR.Close()
+                stream.Close()
                 MsgBox("Invalid map.")
                 MapFile = ""
                 Exit Sub
@@ -339,6 +341,8 @@ Public Class Functions
                         LoadTreeviewHalo1()
 
                     Else
+                        BR.Close()
+                        stream.Close()
                         MsgBox("Map is compressed.")
                     End If
                 Case Else
@@ -540,7 +544,9 @@ Public Class Functions
         Private Sub LoadHalo2BspInfo()
             Dim stream As New System.IO.FileStream(MapFile, System.IO.FileMode.Open)
             Dim BR As New System.IO.BinaryReader(stream)
-            ' If ScenarioIdent matches no tag, LocateByID returns -1 and indexing Tags throws.
+            ' If ScenarioIdent matches no tag, LocateByID returns -1 and indexing Tags would throw, so
+            ' the reader and stream are closed and the same exception is thrown here.
+            If LocateByID(ScenarioIdent) = -1 Then BR.Close() : stream.Close() : Throw New IndexOutOfRangeException("No tag has the scenario ID.")
             BR.BaseStream.Seek(Tags(LocateByID(ScenarioIdent)).MetaOffset + 528, SeekOrigin.Begin)
             BspCount = BR.ReadInt32
             BspOffset = BR.ReadInt32 - MapMagic
@@ -887,14 +893,15 @@ Public Class Functions
 
         ''' <summary>
         ''' A tag's size is the distance to the next tag's metadata. If the next tag is sbsp, the
-        ''' size is measured to the tag after it instead. The last tag measures to EndOfFile.
+        ''' size is measured to the tag after it instead, or to EndOfFile when that sbsp is the last
+        ''' tag. The last tag measures to EndOfFile.
         ''' Example: offsets 1000 and 1600 give 600. Any other case returns 0.
         ''' </summary>
         Private Function GetMetaSize(ByVal TagNumber As Integer) As Long
             If TagNumber < TagCount - 1 Then
                 If Tags(TagNumber + 1).TagType <> "sbsp" Then
                     Return Tags(TagNumber + 1).MetaOffset - Tags(TagNumber).MetaOffset
-                ElseIf TagNumber = TagCount - 1 Then
+                ElseIf TagNumber = TagCount - 2 Then
                     Return EndOfFile - Tags(TagNumber).MetaOffset
                 Else
                     Return Tags(TagNumber + 2).MetaOffset - Tags(TagNumber).MetaOffset
