@@ -31,13 +31,12 @@ Partial Public Class MainForm
             GetSaveDialog().FileName = Map.Tags(SelectedTagIndex).Filename.Substring(Map.Tags(SelectedTagIndex).Filename.LastIndexOf("\") + 1) & "[" & ChunkNumber.ToString & "].dds"
             GetSaveDialog().Filter = "DDS Texture (*.dds)|*.dds|All Files|*.*"
             If GetSaveDialog().ShowDialog = DialogResult.OK Then
-                Dim Writer As New BinaryWriter(New FileStream(GetSaveDialog().FileName, IO.FileMode.Create))
+                Using Writer As New BinaryWriter(New FileStream(GetSaveDialog().FileName, IO.FileMode.Create))
 
-                Stuff.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
-                Stuff.ExtractTextureChunk(Writer, SelectedParentTag)
+                    Stuff.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
+                    Stuff.ExtractTextureChunk(Writer, SelectedParentTag)
 
-                Writer.Close()
-                Writer = Nothing
+                End Using
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")

@@ -9,18 +9,17 @@ Partial Public Class MainForm
         ' Text that is no number yet, e.g. a cleared box, writes nothing.
         If Not IsNumeric(GetValueTextBox().Text) Then Exit Sub
 
-        Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
+        Using writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 
-        ' Each BSP entry is &H44 bytes, with the offset first and the size 4 bytes after it. For
-        ' example, index 2 writes at BspOffset + &H88 + 4.
-        writer.BaseStream.Seek(Map.BspOffset + 4 + (_currentBspIndex * &H44), SeekOrigin.Begin)
-        writer.Write(CInt(GetValueTextBox().Text))
+            ' Each BSP entry is &H44 bytes, with the offset first and the size 4 bytes after it. For
+            ' example, index 2 writes at BspOffset + &H88 + 4.
+            writer.BaseStream.Seek(Map.BspOffset + 4 + (_currentBspIndex * &H44), SeekOrigin.Begin)
+            writer.Write(CInt(GetValueTextBox().Text))
 
-        ' The in-memory BSP is kept in step with what was written.
-        Map.Bsp(_currentBspIndex).Size = GetValueTextBox().Text
+            ' The in-memory BSP is kept in step with what was written.
+            Map.Bsp(_currentBspIndex).Size = GetValueTextBox().Text
 
-        writer.Close()
-        writer = Nothing
+        End Using
 
     End Sub
 

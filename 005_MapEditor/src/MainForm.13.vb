@@ -77,6 +77,8 @@ Partial Public Class MainForm
                 Return OperationResult.Default
             End If
         End If
+        tagReader.Close()
+        tagStream.Close()
     End Function
 
     ''' <summary>
@@ -187,6 +189,8 @@ Partial Public Class MainForm
                     Return newTag.Identifier
                 End If
             End If
+            tagReader.Close()
+            tagStream.Close()
         Else
             MsgBox("You must shift the string table (aka the string index) before adding a tag." & vbCrLf & "You may choose to do this under the 'Tools' menu.", 48, "Map Builder")
         End If

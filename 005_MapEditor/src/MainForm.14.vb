@@ -369,6 +369,7 @@ Partial Public Class MainForm
             End If
             tmp = sr.ReadLine
         Loop
+        sr.Close()
     End Sub
 
     Public Sub ResolveLibraryNames()
@@ -510,6 +511,7 @@ Partial Public Class MainForm
             End Select
 
         End If
+        frmImportRMD.Dispose()
         frmImportRMD = Nothing
     End Sub
 

@@ -498,7 +498,7 @@ Partial Public Class MainForm
             If (IsNumeric(GetTagTree().SelectedNode.Tag)) Then
                 Try
                     ' e.Label is Nothing when the edit is cancelled. The Length call then throws,
-                    ' and the empty catch leaves the file and the name unchanged.
+                    ' and the Catch leaves the file, the name and the node's label unchanged.
                     If e.Label.Length > Me.Map.Tags(CInt(GetTagTree().SelectedNode.Tag)).Filename.Length Then
                         newLabel = e.Label.Substring(0, Me.Map.Tags(CInt(GetTagTree().SelectedNode.Tag)).Filename.Length)
                     End If
@@ -507,6 +507,8 @@ Partial Public Class MainForm
                     ' error.
                     Me.Map.Tags(CInt(GetTagTree().SelectedNode.Tag)).Filename = newLabel
                 Catch
+                    ' A failed write, e.g. a map that cannot be opened, keeps the old label too.
+                    e.CancelEdit = True
                 End Try
             End If
         End If

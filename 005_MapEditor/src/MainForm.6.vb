@@ -78,10 +78,13 @@ Partial Public Class MainForm
                 ' path with spaces stays one argument.
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI")
                 RegistryStuff.SetValue("", "Halo Map File")
+                RegistryStuff.Close()
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\shell\open\command")
                 RegistryStuff.SetValue("", """" & Application.ExecutablePath & """ ""%1""")
+                RegistryStuff.Close()
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\DefaultIcon")
                 RegistryStuff.SetValue("", Application.ExecutablePath & ",0")
+                RegistryStuff.Close()
                 RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".map")
                 RegistryStuff.SetValue("", "ADI")
                 RegistryStuff.Close()
