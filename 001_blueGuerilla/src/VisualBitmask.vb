@@ -121,20 +121,18 @@ Partial Public Class VisualBitmask
                 ' designer's 40 to 72.
                 Me.Height += 16
 
-                'The place we need to modify.
-                Dim iMembers As Integer = i
-                m_Members(iMembers).Container = New CheckBox
-                m_Members(iMembers).Container.BackColor = Color.LightBlue
-                m_Members(iMembers).Container.FlatStyle = FlatStyle.Popup
-                m_Members(iMembers).Container.Size = New Size(494, 16)
-                m_Members(iMembers).Container.Location = New Point(8, yPos)
-                m_Members(iMembers).Container.Text = m_Members(iMembers).Name
-                m_Members(iMembers).Container.Tag = m_Members(iMembers).Value
-                oToolTip.SetToolTip(m_Members(iMembers).Container, IIf(m_Members(iMembers).Description = "", "No Description Available.", m_Members(iMembers).Description))
+                m_Members(i).Container = New CheckBox
+                m_Members(i).Container.BackColor = Color.LightBlue
+                m_Members(i).Container.FlatStyle = FlatStyle.Popup
+                m_Members(i).Container.Size = New Size(494, 16)
+                m_Members(i).Container.Location = New Point(8, yPos)
+                m_Members(i).Container.Text = m_Members(i).Name
+                m_Members(i).Container.Tag = m_Members(i).Value
+                oToolTip.SetToolTip(m_Members(i).Container, IIf(m_Members(i).Description = "", "No Description Available.", m_Members(i).Description))
                 'It's time to add some event handlers.
-                AddHandler m_Members(iMembers).Container.CheckedChanged, AddressOf BitChange
+                AddHandler m_Members(i).Container.CheckedChanged, AddressOf BitChange
                 'Now we can add the control.
-                Me.grpBitmask.Controls.Add(m_Members(iMembers).Container)
+                Me.grpBitmask.Controls.Add(m_Members(i).Container)
             End If
         Next
         ' With no named bits the control ends 16 shorter than it began.

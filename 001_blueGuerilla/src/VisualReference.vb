@@ -31,17 +31,17 @@ Partial Public Class VisualReference
     End Property
 
     'This property provides  access to the value.
-    Private stuff As Functions.Functions.HaloMapStruct 'We have to know these things for error testing.
+    Private m_Map As Functions.Functions.HaloMapStruct 'We have to know these things for error testing.
     Property Value() As Integer
         Get
             Select Case m_format
                 Case Format.TagReference
                     ' An unknown class and filename pair reads as -1; a match gives the tag's
                     ' Identifier, not its index.
-                    Return If(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text) = -1, -1, stuff.Tags(stuff.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text)).Identifier)
+                    Return If(m_Map.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text) = -1, -1, m_Map.Tags(m_Map.LocateByTagClassAndFilename(cmbAux.Text, cmbReference.Text)).Identifier)
                 Case Format.StringReference
                     ' An unknown string reads as 0, unlike -1 for tags.
-                    Return IIf(stuff.FindString(cmbReference.Text) = -1, 0, stuff.FindString(cmbReference.Text))
+                    Return IIf(m_Map.FindString(cmbReference.Text) = -1, 0, m_Map.FindString(cmbReference.Text))
             End Select
         End Get
         Set(ByVal Value As Integer)
@@ -50,12 +50,12 @@ Partial Public Class VisualReference
                     Try
                         ' With no class given to InitialCall, the class comes from the tag found
                         ' by ID.
-                        If type_txt1 = "" Then
-                            cmbAux.Text = stuff.Tags(stuff.LocateByID(Value)).TagType
+                        If m_Class = "" Then
+                            cmbAux.Text = m_Map.Tags(m_Map.LocateByID(Value)).TagType
                         Else
-                            cmbAux.Text = type_txt1
+                            cmbAux.Text = m_Class
                         End If
-                        cmbReference.Text = stuff.Tags(stuff.LocateByID(Value)).Filename
+                        cmbReference.Text = m_Map.Tags(m_Map.LocateByID(Value)).Filename
                     Catch
                         'This is of "no class" and has no tagtype.
                         cmbAux.Text = ""
@@ -65,22 +65,22 @@ Partial Public Class VisualReference
                     If cmbReference.Items.Count = 0 Then
                         ' Filled once, with the class in cmbAux at the first write; a later class
                         ' change keeps the old entries.
-                        For i = 0 To stuff.TagCount - 1
-                            If stuff.Tags(i).TagType = cmbAux.Text Then
-                                cmbReference.Items.Add(stuff.Tags(i).Filename)
+                        For i = 0 To m_Map.TagCount - 1
+                            If m_Map.Tags(i).TagType = cmbAux.Text Then
+                                cmbReference.Items.Add(m_Map.Tags(i).Filename)
                             End If
                         Next
                     End If
                 Case Format.StringReference
                     ' Value is an index into Scripts; the side box shows the string's length. The
                     ' empty string 0 is loaded as Nothing, so Len gives its length 0.
-                    cmbReference.Text = stuff.Scripts(Value)
-                    cmbAux.Text = Len(stuff.Scripts(Value))
+                    cmbReference.Text = m_Map.Scripts(Value)
+                    cmbAux.Text = Len(m_Map.Scripts(Value))
             End Select
         End Set
     End Property
 
-    Dim type_txt1 As String
+    Dim m_Class As String
     ''' <summary>
     ''' Call after Type is set, since the list setup branches on it.
     ''' </summary>
@@ -88,18 +88,18 @@ Partial Public Class VisualReference
                     Optional ByVal [Class] As String = "")
         'We do need to make the map global to this control to perform lookups and
         'stuff.
-        stuff = iMap
-        type_txt1 = [Class]
+        m_Map = iMap
+        m_Class = [Class]
         lblName.Text = Name
         oToolTip.SetToolTip(lblName, IIf(Description = "", "No Description Available.", Description))
         Select Case m_format
             Case Format.StringReference
                 cmbReference.Sorted = False 'Can't sort strings!
-                For i = 0 To stuff.ScriptRefCount - 1
+                For i = 0 To m_Map.ScriptRefCount - 1
                     ' Empty entries are skipped, so a list position need not equal the Scripts
                     ' index.
-                    If stuff.Scripts(i) <> "" Then
-                        cmbReference.Items.Add(stuff.Scripts(i))
+                    If m_Map.Scripts(i) <> "" Then
+                        cmbReference.Items.Add(m_Map.Scripts(i))
                     End If
                 Next
             Case Format.TagReference
@@ -114,7 +114,7 @@ Partial Public Class VisualReference
         'Check for errors again
         Select Case m_format
             Case Format.StringReference
-                If stuff.IsStringInIndex(cmbReference.Text) Then
+                If m_Map.IsStringInIndex(cmbReference.Text) Then
                     cmbReference.ForeColor = Color.Black
                     cmbAux.Text = cmbReference.Text.Length.ToString
                     RaiseEvent NewReference(Me, e)
@@ -122,7 +122,7 @@ Partial Public Class VisualReference
                     cmbReference.ForeColor = Color.Red
                 End If
             Case Format.TagReference
-                If stuff.IsTagName(cmbReference.Text, cmbAux.Text) Then
+                If m_Map.IsTagName(cmbReference.Text, cmbAux.Text) Then
                     cmbReference.ForeColor = Color.Black
                     RaiseEvent NewReference(Me, e)
                 Else

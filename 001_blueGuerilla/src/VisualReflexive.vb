@@ -21,9 +21,9 @@ Public Class VisualReflexive
     Private ipCurrentTagType As Integer              'Current tag type, metas are different, as they have no type.
     Private ipCurrentMap As Functions.Functions.HaloMapStruct 'Current map structure.
 
-    Private ixmlAttributes As XmlNodeList            'XmlNodeList to read the XML.
+    Private ixmlChildNodes As XmlNodeList            'XmlNodeList to read the XML.
     Private ipFileLoc As Integer                     'Holds the pointer position for us changing at will in the bin file.
-    Private ipFileSize As Integer                    'Holds the total size of the item we are reading (slight modification for repeating fields).
+    Private ipBlockSize As Integer                   'Holds the total size of the item we are reading (slight modification for repeating fields).
     Private ipNumber As Integer                      'Holds the total number of blocks that belong to our structure.
     Private ipParentSize As Integer                  'Stores the total size of the parent, for calculating repeating fields and lengths.
     Private ipParentOffset As Integer                'Holds the parent offset, for relative loc calc.
@@ -113,7 +113,7 @@ Public Class VisualReflexive
         ipCurrentTagType = iTag                                     'Sets the current tag type.
         ipCurrentMap = iMap                                         'Sets the current map.
         mFirst = iRoot                                              'Sets the first bool.
-        ixmlAttributes = iNode.ChildNodes                           'Sets the current nodes known selves.
+        ixmlChildNodes = iNode.ChildNodes                           'Sets the current nodes known selves.
         ipParentOffset = iParentOffset                              'Sets the parent offset value.
         ' The parameter shadows the field, so Me. is needed here; everywhere else in this method,
         ' mMagic is the parameter.
@@ -135,7 +135,7 @@ Public Class VisualReflexive
         ' Entries are indexed by XML child position, so a control's Tag leads straight back to its
         ' entry. The extra slot and any child that is neither struct nor value keep an entry with
         ' no Type, which every Select Case skips.
-        ReDim mItems(ixmlAttributes.Count)                          'Redimension the size of the dim'd variable. +1 for extra values.
+        ReDim mItems(ixmlChildNodes.Count)                          'Redimension the size of the dim'd variable. +1 for extra values.
         mXmlAtt = iNode.Attributes                                  'Collects the XML attributes.
         For i As Integer = 0 To mXmlAtt.Count - 1                   'Loop through the XML attributes.
             Select Case mXmlAtt.Item(i).Name                        'Select the name of the attribute, they effect different things.
@@ -165,7 +165,7 @@ Public Class VisualReflexive
                         ' this field's own offset.
                         BR.BaseStream.Seek(ipCurrentMap.Tags(ipCurrentTagType).MetaOffset + ipParentOffset + ipFileLoc, SeekOrigin.Begin) 'Seeks to the beginning of this block.
                         iFirstStruct.Location = CInt(BR.BaseStream.Position)
-                        ' The bound check uses ipFileSize as it stands now. It uses this block's
+                        ' The bound check uses ipBlockSize as it stands now. It uses this block's
                         ' own size only when the size attribute comes before offset in the XML;
                         ' otherwise it uses the value from an earlier call, or zero.
                         iFirstStruct.Count = CheckedCount(BR.ReadInt32(), BR.BaseStream.Length) 'Takes the count for the reflexive.
@@ -187,22 +187,22 @@ Public Class VisualReflexive
                 Case "size"
                     Try
                         If mXmlAtt.Item(i).InnerText.Substring(0, 2) = "0x" Then
-                            ipFileSize = Convert.ToInt32(mXmlAtt.Item(i).InnerText.Substring(2), 16)
+                            ipBlockSize = Convert.ToInt32(mXmlAtt.Item(i).InnerText.Substring(2), 16)
                         Else
-                            ipFileSize = Convert.ToInt32(mXmlAtt.Item(i).InnerText, 10) 'Converts to int (base 10)
+                            ipBlockSize = Convert.ToInt32(mXmlAtt.Item(i).InnerText, 10) 'Converts to int (base 10)
                         End If
                     Catch
                         Try
-                            ipFileSize = Convert.ToInt32(mXmlAtt.Item(i).InnerText, 10)
+                            ipBlockSize = Convert.ToInt32(mXmlAtt.Item(i).InnerText, 10)
                         Catch Ex As Exception
                             MsgBox("Sort of handled exception: " & Ex.Message, MsgBoxStyle.OKOnly Or MsgBoxStyle.Critical, "Exc3ption!")
                         End Try
                     End Try
-                    iFirstStruct.Size = ipFileSize
+                    iFirstStruct.Size = ipBlockSize
             End Select
         Next
-        For i As Integer = 0 To ixmlAttributes.Count - 1 'Counts all attributes that need to be added.
-            Select Case ixmlAttributes.Item(i).Name
+        For i As Integer = 0 To ixmlChildNodes.Count - 1 'Counts all attributes that need to be added.
+            Select Case ixmlChildNodes.Item(i).Name
                 Case "struct" 'If "struct" is found, do the following...
                     mItems(i).Type = "struct"
                     Dim Curr As VisualReflexive                                                 'Creates a temp für use.
@@ -212,14 +212,14 @@ Public Class VisualReflexive
                     If mFirst Then
                         ' The root passes no parent offset, so the child's header is read at
                         ' MetaOffset plus its own offset.
-                        Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes(i), ipFileSize, mMagic)
+                        Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlChildNodes(i), ipBlockSize, mMagic)
                     Else 'This is called if it is not the root reflexive.
                         ' The child's parent offset is made relative to the tag's meta, because
                         ' the child's InitialCall adds MetaOffset back when it seeks. Offset is
                         ' already a map position, so this reflexive's own parent offset is not
                         ' added. With Offset 0x5000, MetaOffset 0x4000, repeat 2 and size 0x30,
                         ' this gives 0x1000 + 0x60 = 0x1060. sbsp offsets are passed unchanged.
-                        Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize) 'calculates the actual offset on the fly... large equation for large cases, messy yet flexible.
+                        Curr.InitialCall(ipCurrentMap, ipCurrentTagType, ixmlChildNodes(i), ipBlockSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipBlockSize) 'calculates the actual offset on the fly... large equation for large cases, messy yet flexible.
                     End If
                     ' mCurrent and Me.Height grow together. Each control is stacked below the last
                     ' with an 8-pixel gap, and single-row controls take 32 pixels.
@@ -227,7 +227,7 @@ Public Class VisualReflexive
                     Me.Height = Me.Height + Curr.Height + 8 'Increases the total height of the current block.
                     pnlMain.Controls.Add(Curr) 'Adds the control to the panel which contains everything in this block.
                 Case "value"
-                    mItems(i).LoadStruct(ixmlAttributes(i)) 'Loads the structure in the current place in the array.
+                    mItems(i).LoadStruct(ixmlChildNodes(i)) 'Loads the structure in the current place in the array.
                     Select Case mItems(i).Type 'Selects what type the current structure is (previously loaded)
                         Case "integer", "string32", "short", "float", "real" 'If integer, string32, short, float or real
                             mItems(i).Container = New TextBox
@@ -257,7 +257,7 @@ Public Class VisualReflexive
                         Case "bitmask16", "bitmask32"
                             mItems(i).Container = New VisualBitmask
                             With CType(mItems(i).Container, VisualBitmask)
-                                Dim ChildX As XmlNodeList = ixmlAttributes(i).ChildNodes
+                                Dim ChildX As XmlNodeList = ixmlChildNodes(i).ChildNodes
                                 ' Sized for all child nodes and filled by child position; children
                                 ' other than bit are left as default entries.
                                 Dim BitArr(ChildX.Count - 1) As VisualBitmask.Bit
@@ -285,7 +285,7 @@ Public Class VisualReflexive
                             mItems(i).Container = New VisualEnumerator
                             With CType(mItems(i).Container, VisualEnumerator)
 
-                                Dim SubChild As XmlNodeList = ixmlAttributes(i).ChildNodes
+                                Dim SubChild As XmlNodeList = ixmlChildNodes(i).ChildNodes
                                 ' Cleared so that options from an earlier enum in this block are
                                 ' not carried over.
                                 mOptions = Nothing
@@ -372,10 +372,8 @@ Public Class VisualReflexive
                         mBlocks(0).Items(i).Value = BR.ReadChars(32)
                         mItems(i).Container.Text = mBlocks(0).Items(i).Value
                     Case "stringref"
-                        Dim yizz As Integer = BR.ReadInt32
-                        Dim iColor As Integer = (IntSplit(yizz, 1) And &HF00) >> 8
-                        Dim InUse As Short = IntSplit(yizz, 2)
-                        mBlocks(0).Items(i).Value = InUse
+                        Dim StringIndex As Short = IntSplit(BR.ReadInt32, 2)
+                        mBlocks(0).Items(i).Value = StringIndex
                         CType(mItems(i).Container, VisualReference).Value = mBlocks(0).Items(i).Value
                     Case "bitmask16"
                         mBlocks(0).Items(i).Value = BR.ReadInt16()
@@ -434,7 +432,7 @@ Public Class VisualReflexive
         For i As Integer = 0 To ipNumber - 1 ' Loop through each block.
             ' Each block gets as many entries as mItems (one per XML child plus one), so item j
             ' lines up with mItems(j).
-            ReDim mBlocks(i).Items(ixmlAttributes.Count)    'For each block, loop through all items. Size is equal to the total # of items in the XML struct.
+            ReDim mBlocks(i).Items(ixmlChildNodes.Count)    'For each block, loop through all items. Size is equal to the total # of items in the XML struct.
         Next
 
         For i As Integer = 0 To ipNumber - 1                       'The first loop is for each of the blocks.
@@ -442,12 +440,12 @@ Public Class VisualReflexive
                 ' For sbsp tags the corrected pointer is relative to MetaOffset, so it is added
                 ' back; for other tags it is already a map position. With Offset 0x2000, size
                 ' 0x20, repeat 3 and item offset 0x8, this gives 0x2068.
-                BR.BaseStream.Seek(iFirstStruct.Offset + (i * ipFileSize) + mItems(j).Location + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)), SeekOrigin.Begin)
+                BR.BaseStream.Seek(iFirstStruct.Offset + (i * ipBlockSize) + mItems(j).Location + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)), SeekOrigin.Begin)
 
                 mBlocks(i).Items(j).Type = mItems(j).Type
                 ' This must stay the same sum as the seek above, because WriteValues writes back
                 ' to exactly this position.
-                mBlocks(i).Items(j).Location = CInt(iFirstStruct.Offset + (i * ipFileSize) + mItems(j).Location + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)))
+                mBlocks(i).Items(j).Location = CInt(iFirstStruct.Offset + (i * ipBlockSize) + mItems(j).Location + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)))
                 mBlocks(i).Items(j).Name = mItems(j).Name
                 mBlocks(i).Items(j).Description = mItems(j).Description
                 mBlocks(i).Items(j).Size = mItems(j).Size
@@ -465,13 +463,10 @@ Public Class VisualReflexive
                         mBlocks(i).Items(j).Value = BR.ReadChars(32)
                     Case "dependency"
                         BR.BaseStream.Seek(4, SeekOrigin.Current)
-                        Dim rabbet As String = CStr(BR.ReadInt32())
-                        mBlocks(i).Items(j).Value = CInt(rabbet)
+                        mBlocks(i).Items(j).Value = BR.ReadInt32()
                     Case "stringref"
-                        Dim yizz As Integer = BR.ReadInt32
-                        Dim iColor As Integer = (IntSplit(yizz, 1) And &HF00) >> 8
-                        Dim InUse As Short = IntSplit(yizz, 2)
-                        mBlocks(i).Items(j).Value = InUse
+                        Dim StringIndex As Short = IntSplit(BR.ReadInt32, 2)
+                        mBlocks(i).Items(j).Value = StringIndex
                 End Select
             Next
         Next
@@ -534,9 +529,9 @@ Public Class VisualReflexive
                     Case "stringref"
                         Try
                             BW.Write(CShort(mBlocks(j).Items(i).Value))
-                            BW.Write(CShort(CShort(Len(ipCurrentMap.Scripts(CInt(mBlocks(j).Items(i).Value)))) << 8))
+                            BW.Write(CShort(Len(ipCurrentMap.Scripts(CInt(mBlocks(j).Items(i).Value)))) << 8)
                         Catch ex As Exception
-                            BW.Write(CShort(CShort(ipCurrentMap.Scripts(1).Length) << 8))
+                            BW.Write(CShort(ipCurrentMap.Scripts(1).Length) << 8)
                             BW.Write(CShort(1))
                         End Try
                 End Select
@@ -579,9 +574,9 @@ Public Class VisualReflexive
                     Case "stringref"
                         Try
                             BW.Write(CShort(mBlocks(0).Items(i).Value))
-                            BW.Write(CShort(CShort(Len(ipCurrentMap.Scripts(CInt(mBlocks(0).Items(i).Value)))) << 8))
+                            BW.Write(CShort(Len(ipCurrentMap.Scripts(CInt(mBlocks(0).Items(i).Value)))) << 8)
                         Catch ex As Exception
-                            BW.Write(CShort(CShort(ipCurrentMap.Scripts(1).Length) << 8))
+                            BW.Write(CShort(ipCurrentMap.Scripts(1).Length) << 8)
                             BW.Write(CShort(1))
                         End Try
                 End Select
@@ -591,8 +586,8 @@ Public Class VisualReflexive
         End If
         For i As Integer = 0 To mItems.Length - 1
             If mItems(i).Type = "struct" Then
-                Dim mC As VisualReflexive = mItems(i).Container
-                mC.Save(BW)
+                Dim Child As VisualReflexive = mItems(i).Container
+                Child.Save(BW)
             End If
         Next
 
@@ -608,12 +603,12 @@ Public Class VisualReflexive
         ipParentBlock = iParentBlock 'Makes global so as to avoid passing it everywhere.
         For i As Integer = 0 To mItems.Length - 1
             If mItems(i).Type = "struct" Then
-                Dim mC As VisualReflexive = mItems(i).Container
-                With mC
+                Dim Child As VisualReflexive = mItems(i).Container
+                With Child
                     ' Only touched when the child has repeats, because its list is empty
                     ' otherwise.
                     If .pnlMain.Enabled Then .cmbBlock.SelectedIndex = 0
-                    .InitialCall(ipCurrentMap, ipCurrentTagType, ixmlAttributes.Item(i), ipFileSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipFileSize)
+                    .InitialCall(ipCurrentMap, ipCurrentTagType, ixmlChildNodes.Item(i), ipBlockSize, mMagic, CInt(iFirstStruct.Offset - CInt(IIf(Not ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0))) + CInt(IIf(cmbBlock.Text = "", 0, cmbBlock.Text)) * ipBlockSize)
                     If .pnlMain.Enabled Then .cmbBlock.SelectedIndex = 0
                     If .pnlMain.Enabled Then .ShowValues(0)
                 End With
@@ -629,14 +624,14 @@ Public Class VisualReflexive
         If cmbBlock.Text = "Main" Then
             BR.BaseStream.Seek(ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, SeekOrigin.Begin)
         Else
-            BR.BaseStream.Seek(iFirstStruct.Offset + (CInt(cmbBlock.Text) * ipFileSize) + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)), SeekOrigin.Begin)
+            BR.BaseStream.Seek(iFirstStruct.Offset + (CInt(cmbBlock.Text) * ipBlockSize) + CInt(IIf(ipCurrentMap.Tags(ipCurrentTagType).TagType = "sbsp", ipCurrentMap.Tags(ipCurrentTagType).MetaOffset, 0)), SeekOrigin.Begin)
         End If
         hexa.rtbHex.Text = ""
-        For i As Integer = 1 To ipFileSize / 4
+        For i As Integer = 1 To ipBlockSize / 4
             ' Hex drops leading zeros and the word was read little-endian, so the padding and pair
             ' swap show the bytes in file order. Bytes 01 02 03 04 read as &H04030201 and print as
             ' "01020304".
-            hexa.rtbHex.Text &= (Endian(ReverseFix(Hex(BR.ReadInt32))) & " ")
+            hexa.rtbHex.Text &= (Endian(PadHex(Hex(BR.ReadInt32))) & " ")
         Next
         BR.Close()
         BR = Nothing
@@ -700,13 +695,13 @@ Public Class VisualReflexive
         ' Rejects a negative count, or one whose blocks could not fit in the file. With 64-byte
         ' blocks, a count of 1000 needs 64000 bytes and is refused for a 50000-byte map. A size of
         ' zero is treated as one byte per block.
-        If Count < 0 OrElse CLng(Count) * Math.Max(ipFileSize, 1) > StreamLength Then Return 0
+        If Count < 0 OrElse CLng(Count) * Math.Max(ipBlockSize, 1) > StreamLength Then Return 0
         Return Count
     End Function
-    Public Function ReverseFix(ByVal Str As String, Optional ByVal ToL As Integer = 8) As String
-        For i As Integer = 1 To ToL - Str.Length
-            ' Left-pads with zeros to ToL characters, so "1A" becomes "0000001A". Longer strings
-            ' are returned unchanged.
+    Public Function PadHex(ByVal Str As String, Optional ByVal Length As Integer = 8) As String
+        For i As Integer = 1 To Length - Str.Length
+            ' Left-pads with zeros to Length characters, so "1A" becomes "0000001A". Longer
+            ' strings are returned unchanged.
             Str = 0 & Str
         Next
         Return Str
