@@ -182,29 +182,29 @@ Public Class Functions
                     ' The tag type table, made of 12-byte records, lies between the index header
                     ' and the 16-byte tag entries.
                     TagsStart = PointerToIndex + IndexLen + (TagTypeCount * 12)
-                    For TagCount2 = 0 To TagCount - 1
-                        GetTagInfo(TagCount2, BR)
+                    For TagIndex = 0 To TagCount - 1
+                        GetTagInfo(TagIndex, BR)
                     Next
 
-                    Dim oki As Char
-                    Dim oki2 As Boolean
+                    Dim NameChar As Char
+                    Dim NameEnded As Boolean
                     ' Names are read one after another from StringOffset, one per tag in index
                     ' order. No per-tag pointer is used, so a missing or extra name shifts every
                     ' later tag's name.
                     BR.BaseStream.Seek(StringOffset, SeekOrigin.Begin)
                     For i = 0 To TagCount - 1
-                        oki = "1"
-                        oki2 = False
+                        NameChar = "1"
+                        NameEnded = False
                         Tags(i).FilenameOffset = BR.BaseStream.Position
                         Do
-                            oki = BR.ReadChar
-                            If oki = Nothing Then oki2 = True
+                            NameChar = BR.ReadChar
+                            If NameChar = Nothing Then NameEnded = True
                             ' After a terminator, any further nulls are padding and are skipped.
                             ' The first non-null character is pushed back one byte so it starts
                             ' the next name. A name that begins with a null collects nothing, and
                             ' its Filename stays Nothing.
-                            If oki2 = True And oki <> Nothing Then BR.BaseStream.Seek(-1, SeekOrigin.Current) : Exit Do
-                            If oki <> Nothing Then Tags(i).Filename += oki
+                            If NameEnded = True And NameChar <> Nothing Then BR.BaseStream.Seek(-1, SeekOrigin.Current) : Exit Do
+                            If NameChar <> Nothing Then Tags(i).Filename += NameChar
                         Loop
                     Next
 
@@ -290,33 +290,33 @@ Public Class Functions
                         If MapVersionNum <> 5 Then IndicesStart.Offset = IndicesStart.Offset + MapMagic
                         If MapVersionNum <> 5 Then VerticesStart.Offset = VerticesStart.Offset + MapMagic
 
-                        Dim aaa As Byte = 1
+                        Dim NameByte As Byte = 1
 
                         'Read Tag Names
 
                         'Read the offsets
-                        For TagCount2 = 0 To TagCount - 1
+                        For TagIndex = 0 To TagCount - 1
                             ' The seek is repeated for each entry because reading the filename
                             ' moves the stream elsewhere.
-                            BR.BaseStream.Seek(PointerToIndex + IndexLen + (32 * TagCount2), SeekOrigin.Begin)
+                            BR.BaseStream.Seek(PointerToIndex + IndexLen + (32 * TagIndex), SeekOrigin.Begin)
                             ' Class codes are stored byte-reversed, so each one is read as four
                             ' characters and flipped.
-                            Tags(TagCount2).TagType = StrReverse(Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte))
-                            Tags(TagCount2).TagTypeParent = StrReverse(Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte))
-                            Tags(TagCount2).TagTypeOverlord = StrReverse(Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte))
-                            Tags(TagCount2).Identifier = BR.ReadInt32
-                            Tags(TagCount2).FilenameOffset = BR.ReadInt32 - MapMagic
-                            Tags(TagCount2).MetaOffset = BR.ReadInt32 - MapMagic
-                            BR.BaseStream.Seek(Tags(TagCount2).FilenameOffset, SeekOrigin.Begin)
-                            aaa = 1
+                            Tags(TagIndex).TagType = StrReverse(Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte))
+                            Tags(TagIndex).TagTypeParent = StrReverse(Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte))
+                            Tags(TagIndex).TagTypeOverlord = StrReverse(Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte) + Chr(BR.ReadByte))
+                            Tags(TagIndex).Identifier = BR.ReadInt32
+                            Tags(TagIndex).FilenameOffset = BR.ReadInt32 - MapMagic
+                            Tags(TagIndex).MetaOffset = BR.ReadInt32 - MapMagic
+                            BR.BaseStream.Seek(Tags(TagIndex).FilenameOffset, SeekOrigin.Begin)
+                            NameByte = 1
                             Dim NewStr As String = ""
-                            While aaa <> 0
+                            While NameByte <> 0
                                 ' The name is read one byte per character through Chr until a zero
                                 ' byte ends it.
-                                aaa = BR.ReadByte
-                                If aaa <> 0 Then NewStr = NewStr & Chr(aaa)
+                                NameByte = BR.ReadByte
+                                If NameByte <> 0 Then NewStr = NewStr & Chr(NameByte)
                             End While
-                            Tags(TagCount2).Filename = NewStr
+                            Tags(TagIndex).Filename = NewStr
                         Next
 
                         ' Each size is taken from a neighbouring tag's offset, so every MetaOffset
@@ -480,17 +480,17 @@ Public Class Functions
             ReDim Scripts(ScriptRefCount)
             ReDim ScriptOffsets(ScriptRefCount)
             BR.BaseStream.Seek(ScriptRefOffset, SeekOrigin.Begin)
-            Dim oki As Char
-            Dim oki2 As Boolean
+            Dim StringChar As Char
+            Dim StringEnded As Boolean
             For i = 0 To ScriptRefCount - 1
-                oki = "1"
-                oki2 = False
+                StringChar = "1"
+                StringEnded = False
                 ScriptOffsets(i) = BR.BaseStream.Position
                 Do
-                    oki = BR.ReadChar
-                    If oki = Nothing Then oki2 = True
-                    If oki2 = True And oki <> Nothing Then BR.BaseStream.Seek(-1, SeekOrigin.Current) : Exit Do
-                    If oki <> Nothing Then Scripts(i) += oki
+                    StringChar = BR.ReadChar
+                    If StringChar = Nothing Then StringEnded = True
+                    If StringEnded = True And StringChar <> Nothing Then BR.BaseStream.Seek(-1, SeekOrigin.Current) : Exit Do
+                    If StringChar <> Nothing Then Scripts(i) += StringChar
                 Loop
             Next
             BR.Close()
@@ -632,12 +632,12 @@ Public Class Functions
             For i = 0 To TagCount - 1
                 Dim Master As New TreeNode
                 Master.Tag = Tags(i).TagType
-                Dim x As Boolean = False
+                Dim Found As Boolean = False
                 For X2 = 0 To Tree.GetNodeCount(False) - 1
-                    If Tree.Nodes.Item(X2).Tag = Master.Tag Then x = True
-                    If x = True Then Exit For
+                    If Tree.Nodes.Item(X2).Tag = Master.Tag Then Found = True
+                    If Found = True Then Exit For
                 Next
-                If x = False Then
+                If Found = False Then
                     TagTypeCount = 0
                     For i2 = 0 To TagCount - 1
                         If Tags(i2).TagType = Tags(i).TagType Then
@@ -668,12 +668,12 @@ Public Class Functions
             For i = 0 To TagCount - 1
                 Dim Master As New TreeNode
                 Master.Tag = Tags(i).TagType
-                Dim x As Boolean = False
+                Dim Found As Boolean = False
                 For X2 = 0 To Tree.GetNodeCount(False) - 1
-                    If Tree.Nodes.Item(X2).Tag = Master.Tag Then x = True
-                    If x = True Then Exit For
+                    If Tree.Nodes.Item(X2).Tag = Master.Tag Then Found = True
+                    If Found = True Then Exit For
                 Next
-                If x = False Then
+                If Found = False Then
                     TagTypeCount = 0
                     For i2 = 0 To TagCount - 1
                         If Tags(i2).TagType = Tags(i).TagType Then
