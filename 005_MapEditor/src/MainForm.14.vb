@@ -345,111 +345,111 @@ Partial Public Class MainForm
 
     Public Sub LoadLibraryList()
         Dim sr As System.IO.StreamReader
-        Dim tmp As String
+        Dim line As String
 
         _libraryCount = 0
         If Not Directory.Exists(Application.StartupPath & "\Libraries\") Then Directory.CreateDirectory(Application.StartupPath & "\Libraries\")
         ' List.ini must already exist; creating the folder does not create it, and opening a
         ' missing file throws.
         sr = New StreamReader(Application.StartupPath & "\Libraries\List.ini")
-        tmp = sr.ReadLine
+        line = sr.ReadLine
         ' ReadLine gives Nothing at end of file, which equals "" here, so reading stops at the end
         ' or at the first blank line; later lines are ignored.
-        Do While tmp <> ""
+        Do While line <> ""
             ' Lines starting with # are skipped; every other line is a file name relative to the
             ' Libraries folder.
-            If tmp.Chars(0) <> "#" Then
+            If line.Chars(0) <> "#" Then
                 ' The array keeps one spare slot past the last entry, so every loop must run to
                 ' _libraryCount, never to the array length.
                 ReDim Preserve _libraries(_libraryCount + 1)
                 _libraries(_libraryCount) = New LibraryEntry
                 ' A file that cannot be loaded throws here and ends the whole list.
-                _libraries(_libraryCount).Assembly = Reflection.Assembly.LoadFrom(Application.StartupPath & "\Libraries\" & tmp)
+                _libraries(_libraryCount).Assembly = Reflection.Assembly.LoadFrom(Application.StartupPath & "\Libraries\" & line)
                 _libraryCount = _libraryCount + 1
             End If
-            tmp = sr.ReadLine
+            line = sr.ReadLine
         Loop
         sr.Close()
     End Sub
 
     Public Sub ResolveLibraryNames()
-        Dim tmp As Integer
-        For tmp = 0 To _libraryCount - 1
-            _libraries(tmp).AssemblyName = _libraries(tmp).Assembly.GetName
+        Dim i As Integer
+        For i = 0 To _libraryCount - 1
+            _libraries(i).AssemblyName = _libraries(i).Assembly.GetName
             ' The type looked up is the assembly name with spaces turned into underscores plus
             ' ".DefaultControl", e.g. "Tag Tools" gives "Tag_Tools.DefaultControl". If no such
             ' type exists ControlType stays Nothing and CreateLibraryInstances fails on it.
-            _libraries(tmp).ControlType = _libraries(tmp).Assembly.GetType(Replace(_libraries(tmp).AssemblyName.Name, " ", "_") & ".DefaultControl")
-        Next tmp
+            _libraries(i).ControlType = _libraries(i).Assembly.GetType(Replace(_libraries(i).AssemblyName.Name, " ", "_") & ".DefaultControl")
+        Next i
     End Sub
 
     Public Sub CreateLibraryInstances()
-        Dim tmp As Integer
-        For tmp = 0 To _libraryCount - 1
+        Dim i As Integer
+        For i = 0 To _libraryCount - 1
             ' The control type needs a public parameterless constructor.
-            _libraries(tmp).ControlInstance = Activator.CreateInstance(_libraries(tmp).ControlType)
-        Next tmp
+            _libraries(i).ControlInstance = Activator.CreateInstance(_libraries(i).ControlType)
+        Next i
     End Sub
 
     Public Sub BuildNavigationPanes()
-        Dim tmp As Integer
+        Dim i As Integer
         ' One spare pane slot, as with _libraries.
         ReDim _libraryPanes(_libraryCount)
-        For tmp = 0 To _libraryCount - 1
-            _libraryPanes(tmp) = New NavigationPane
-            _libraryPanes(tmp).BackColor = Color.Transparent
+        For i = 0 To _libraryCount - 1
+            _libraryPanes(i) = New NavigationPane
+            _libraryPanes(i).BackColor = Color.Transparent
             ' ControlInstance is late bound, so it must be a Control for Add to accept it.
-            _libraryPanes(tmp).Controls.Add(_libraries(tmp).ControlInstance)
-            _libraryPanes(tmp).Location = New System.Drawing.Point(1, 26)
-            _libraryPanes(tmp).Name = "pan" & _libraries(tmp).AssemblyName.Name
-            _libraryPanes(tmp).Size = New System.Drawing.Size(392, 488)
-            _libraryPanes(tmp).TabIndex = 2
-            _libraryPanes(tmp).Text = _libraries(tmp).AssemblyName.Name
+            _libraryPanes(i).Controls.Add(_libraries(i).ControlInstance)
+            _libraryPanes(i).Location = New System.Drawing.Point(1, 26)
+            _libraryPanes(i).Name = "pan" & _libraries(i).AssemblyName.Name
+            _libraryPanes(i).Size = New System.Drawing.Size(392, 488)
+            _libraryPanes(i).TabIndex = 2
+            _libraryPanes(i).Text = _libraries(i).AssemblyName.Name
             ' All panes share one location and start hidden.
-            _libraryPanes(tmp).Visible = False
-            pnlDisplay.Controls.Add(_libraryPanes(tmp))
-        Next tmp
+            _libraryPanes(i).Visible = False
+            GetRightNavigationBar.Controls.Add(_libraryPanes(i))
+        Next i
     End Sub
 
     Public Sub NotifyTagChanged()
-        Dim tmp As Integer
-        For tmp = 0 To _libraryCount - 1
+        Dim i As Integer
+        For i = 0 To _libraryCount - 1
             Try
                 ' These members are late bound; a library that lacks them or throws is reported by
                 ' its 1-based number and the loop goes on with the next one.
-                _libraries(tmp).ControlInstance.TagChanged(SelectedTagIndex)
+                _libraries(i).ControlInstance.TagChanged(SelectedTagIndex)
                 ' The pane is enabled only while the library reports IsVisible.
-                _libraryPanes(tmp).Enabled = _libraries(tmp).ControlInstance.IsVisible
+                _libraryPanes(i).Enabled = _libraries(i).ControlInstance.IsVisible
             Catch
-                MsgBox("Library number " & tmp + 1 & " is fucked up.", MsgBoxStyle.Critical, "Check Your Pants")
+                MsgBox("Library number " & i + 1 & " is fucked up.", MsgBoxStyle.Critical, "Check Your Pants")
             End Try
-        Next tmp
+        Next i
     End Sub
 
     'Call libraries LibraryLoad
     Public Sub LoadLibraryPictures()
-        Dim tmp As Integer
-        For tmp = 0 To _libraryCount - 1
+        Dim i As Integer
+        For i = 0 To _libraryCount - 1
             ' LibraryLoad is outside the Try, so an exception here stops the remaining libraries
             ' and skips ApplyPanelSizes.
-            _libraries(tmp).ControlInstance.LibraryLoad(Map)
+            _libraries(i).ControlInstance.LibraryLoad(Map)
 
             Try
                 ' Picture is optional; a missing member or a value that is not an Image leaves the
                 ' pane's image unchanged.
-                _libraryPanes(tmp).LargeImage = CType(_libraries(tmp).ControlInstance.Picture, Image)
+                _libraryPanes(i).LargeImage = CType(_libraries(i).ControlInstance.Picture, Image)
             Catch
             End Try
-        Next tmp
+        Next i
         ApplyPanelSizes()
     End Sub
 
     Public Sub ApplyPanelSizes()
-        Dim tmp As Integer
-        For tmp = 0 To _libraryCount - 1
-            _libraries(tmp).ControlInstance.Width = _libraryPanes(tmp).Width
-            _libraries(tmp).ControlInstance.Height = _libraryPanes(tmp).Height
-        Next tmp
+        Dim i As Integer
+        For i = 0 To _libraryCount - 1
+            _libraries(i).ControlInstance.Width = _libraryPanes(i).Width
+            _libraries(i).ControlInstance.Height = _libraryPanes(i).Height
+        Next i
     End Sub
 
     Private Sub OnShowViewerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuVE.Click
@@ -464,13 +464,13 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Must run before LoadMeshFile, which creates its device on ViewState.PreviewBox.
+    ''' Must run before LoadMeshFile, which creates its device on PreviewForm.PreviewBox.
     ''' </summary>
     Public Sub ShowPreview()
-        ViewState = New BitmapPreviewForm
-        ViewState.PreviewBox.SizeMode = PictureBoxSizeMode.Normal
+        PreviewForm = New BitmapPreviewForm
+        PreviewForm.PreviewBox.SizeMode = PictureBoxSizeMode.Normal
         ' Normal size mode draws the image unscaled from the top-left corner.
-        ViewState.PreviewBox.Size = New System.Drawing.Size(768, 768)
+        PreviewForm.PreviewBox.Size = New System.Drawing.Size(768, 768)
     End Sub
 
     Public Sub LoadMeshFile(ByVal sMeshPath As String)
@@ -486,7 +486,7 @@ Partial Public Class MainForm
 
         ' Software vertex processing means the adapter need not support hardware vertex
         ' processing.
-        d3dDevice = New Device(0, DeviceType.Hardware, ViewState.PreviewBox, CreateFlags.SoftwareVertexProcessing, _
+        d3dDevice = New Device(0, DeviceType.Hardware, PreviewForm.PreviewBox, CreateFlags.SoftwareVertexProcessing, _
             New PresentParameters() {presentParams})
 
         ' With culling off, triangles draw whichever way they wind.
@@ -515,9 +515,9 @@ Partial Public Class MainForm
         frmImportRMD = Nothing
     End Sub
 
-    Public Sub BuildMap(ByVal sMapPath As String, ByVal sMapPath2 As String, ByVal sRMDPath As String, ByVal sNewName As String, Optional ByVal bIsDebug As Boolean = False)
-        Dim tmpLong As Integer
-        Dim tmpListArray() As String
+    Public Sub BuildMap(ByVal scenarioPath As String, ByVal globalsPath As String, ByVal soulPath As String, ByVal sNewName As String, Optional ByVal bIsDebug As Boolean = False)
+        Dim count As Integer
+        Dim paths() As String
         Dim frmListSourceMaps As New ListForm
         Dim i As Integer
 
@@ -525,16 +525,16 @@ Partial Public Class MainForm
 
         ' The list starts with two slots and the counter at 1; all three files share the same list
         ' and counter, in this fixed order.
-        tmpLong = 1
-        ReDim tmpListArray(1)
-        CollectInterflexiveReferences(sMapPath, tmpListArray, tmpLong, True)
-        CollectInterflexiveReferences(sMapPath2, tmpListArray, tmpLong, True)
-        CollectInterflexiveReferences(sRMDPath, tmpListArray, tmpLong, True)
+        count = 1
+        ReDim paths(1)
+        CollectInterflexiveReferences(scenarioPath, paths, count, True)
+        CollectInterflexiveReferences(globalsPath, paths, count, True)
+        CollectInterflexiveReferences(soulPath, paths, count, True)
 
         ' The list form blocks until closed and shows every array slot.
         If bIsDebug = True Then
-            For i = 0 To (tmpListArray.Length - 1)
-                frmListSourceMaps.ListTree.Nodes.Add(tmpListArray(i))
+            For i = 0 To (paths.Length - 1)
+                frmListSourceMaps.ListTree.Nodes.Add(paths(i))
             Next i
             frmListSourceMaps.ShowDialog()
         End If

@@ -15,55 +15,55 @@ Partial Public Class MainForm
     Private Function GetTagTextBox() As TextBox
         Return txtFilename
     End Function
-    Private Function GetFilterTextBox() As TextBox
+    Private Function GetMetaOffsetTextBox() As TextBox
         Return txtMO
     End Function
     Private Function GetCommentTextBox2() As TextBox
         Return txtMS
     End Function
-    Private Function GetAuthorTextBox() As TextBox
+    Private Function GetIdentifierTextBox() As TextBox
         Return txtTI
     End Function
     Private Function GetTagComboBox() As ComboBox
         Return cmbInfoTagType
     End Function
-    Private Function GetTagInfoPanel() As GroupBox
+    Private Function GetPluginPanel() As GroupBox
         Return grpPlugin
     End Function
-    Private Function GetTagCountLabel() As Label
+    Private Function GetMapMagicLabel() As Label
         Return lblMM
     End Function
-    Private Function GetAuthorLabel() As Label
+    Private Function GetChecksumLabel() As Label
         Return lblTTC
     End Function
-    Private Function GetFormatLabel() As Label
+    Private Function GetHashLabel() As Label
         Return lblCRC
     End Function
-    Private Function GetCommentLabel() As Label
+    Private Function GetStringIndexOffsetLabel() As Label
         Return lblSIO
     End Function
-    Private Function GetTagLabel() As Label
+    Private Function GetMapNameLabel() As Label
         Return lblMN
     End Function
-    Private Function GetProgressLabel() As Label
+    Private Function GetTagCountLabel() As Label
         Return lblTC
     End Function
-    Private Function GetTotalLabel() As Label
+    Private Function GetTagIndexOffsetLabel() As Label
         Return lblIO
     End Function
-    Private Function GetLengthLabel() As Label
+    Private Function GetMetadataOffsetLabel() As Label
         Return lblMDO
     End Function
-    Private Function GetMainXPander() As XPanderControl.XPander
+    Private Function GetHalo1DataXPander() As XPanderControl.XPander
         Return xpcHaloData
     End Function
-    Private Function GetDetailXPander() As XPanderControl.XPander
+    Private Function GetHalo2DataXPander() As XPanderControl.XPander
         Return xpcRawData
     End Function
     Private Function GetItemsListView() As ListView
         Return lstDependency
     End Function
-    Private Function GetLayoutComboBox() As ComboBox
+    Private Function GetSwapTagComboBox() As ComboBox
         Return cmbSwapTag
     End Function
     Private Function GetStyleComboBox() As ComboBox
@@ -75,10 +75,10 @@ Partial Public Class MainForm
     Private Function GetResizeXPander() As XPanderControl.XPander
         Return xpcMetaScanner
     End Function
-    Private Function GetOptionTwo() As RadioButton
+    Private Function GetDependencyOption() As RadioButton
         Return radDependency
     End Function
-    Private Function GetOptionOne() As RadioButton
+    Private Function GetLoneIdOption() As RadioButton
         Return radLoneID
     End Function
     Private Function GetReflexiveOption() As RadioButton
@@ -114,34 +114,34 @@ Partial Public Class MainForm
     Private Function GetMapMenu() As MenuItem
         Return mnuTools
     End Function
-    Private Function I4() As MenuItem
+    Private Function GetToolsMenuItem() As MenuItem
         Return mnuTools
     End Function
     Private Function GetMenuShowHidden() As MenuItem
         Return mnuShiftStrings
     End Function
-    Private Function GetMenuFind() As MenuItem
+    Private Function GetMenuCompiler() As MenuItem
         Return mnuCompiler
     End Function
-    Private Function F5() As MenuItem
+    Private Function GetBlueGuerillaMenuItem() As MenuItem
         Return mnuBlueGuerilla
     End Function
-    Private Function GetMenuSwaps() As MenuItem
+    Private Function GetMenuBlueGuerilla() As MenuItem
         Return mnuBlueGuerilla
     End Function
-    Private Function GetMenuFullScreen() As MenuItem
+    Private Function GetMenuBetaStuff() As MenuItem
         Return mnuBetaStuff
     End Function
-    Private Function GetMenuRebuild() As MenuItem
+    Private Function GetMenuTechnicalStuff() As MenuItem
         Return mnuMicrosoft
     End Function
-    Private Function X4() As MenuItem
+    Private Function GetTechnicalStuffMenuItem() As MenuItem
         Return mnuMicrosoft
     End Function
-    Private Function GetMenuStrings() As MenuItem
+    Private Function GetMenuDebugStuff() As MenuItem
         Return mnuDebug
     End Function
-    Private Function E5() As MenuItem
+    Private Function GetDebugStuffMenuItem() As MenuItem
         Return mnuDebug
     End Function
     Private Function GetSortMenuItem() As MenuItem
@@ -381,10 +381,10 @@ Partial Public Class MainForm
     Private Function GetRenderHost() As TD.Eyefinder.NavigationPane
         Return panInformation
     End Function
-    Private Function z3() As TD.Eyefinder.NavigationBar
+    Private Function GetNavigationBar() As TD.Eyefinder.NavigationBar
         Return navRight
     End Function
-    Private Function pnlDisplay() As TD.Eyefinder.NavigationBar
+    Private Function GetRightNavigationBar() As TD.Eyefinder.NavigationBar
         Return navRight
     End Function
 

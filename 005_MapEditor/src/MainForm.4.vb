@@ -105,44 +105,42 @@ Partial Public Class MainForm
         ' Adding 2^32 shows a negative magic as its unsigned 32-bit value, so -1 shows as
         ' FFFFFFFF.
         If Map.MapMagic < 0 Then
-            GetTagCountLabel().Text = "Map Magic - " & Hex(Map.MapMagic + 4294967296)
+            GetMapMagicLabel().Text = "Map Magic - " & Hex(Map.MapMagic + 4294967296)
         Else
-            GetTagCountLabel().Text = "Map Magic - " & Hex(Map.MapMagic)
+            GetMapMagicLabel().Text = "Map Magic - " & Hex(Map.MapMagic)
         End If
         Application.DoEvents()
-        ' The author, format and comment labels are reused here for checksum, hash and
-        ' string-offset text. Halo 1 takes the string offset from the first tag's filename
-        ' offset.
+        ' Halo 1 takes the string offset from the first tag's filename offset.
         If Map.Format = Functions.Functions.HaloMapStruct.HaloFormat.Halo1 Then
-            GetAuthorLabel().Text = "Checksum - Not Applicable"
-            GetFormatLabel().Text = "Hash - Not Applicable"
-            GetCommentLabel().Text = "String Index Offset - 0x" & Hex(Map.Tags(0).FilenameOffset)
+            GetChecksumLabel().Text = "Checksum - Not Applicable"
+            GetHashLabel().Text = "Hash - Not Applicable"
+            GetStringIndexOffsetLabel().Text = "String Index Offset - 0x" & Hex(Map.Tags(0).FilenameOffset)
         Else
-            GetCommentLabel().Text = "String Index Offset - 0x" & Hex(Map.StringOffset)
-            GetFormatLabel().Text = "Hash - 0x" & Hex(Map.Hash)
+            GetStringIndexOffsetLabel().Text = "String Index Offset - 0x" & Hex(Map.StringOffset)
+            GetHashLabel().Text = "Hash - 0x" & Hex(Map.Hash)
             ' The checksum is only computed on request. Opening from the dialog never passes
             ' True, so the label reads Unknown there.
             If doChecksum Then
                 ComputeChecksum()
-                GetAuthorLabel().Text = "Checksum - 0x" & Hex(Map.Checksum)
+                GetChecksumLabel().Text = "Checksum - 0x" & Hex(Map.Checksum)
             Else
-                GetAuthorLabel().Text = "Checksum - Unknown"
+                GetChecksumLabel().Text = "Checksum - Unknown"
             End If
         End If
 
         If Map.Format = Functions.Functions.HaloMapStruct.HaloFormat.Halo1 Then
-            GetDetailXPander().Visible = False
-            GetMainXPander().Visible = True
+            GetHalo2DataXPander().Visible = False
+            GetHalo1DataXPander().Visible = True
         Else
-            GetDetailXPander().Visible = True
-            GetMainXPander().Visible = False
+            GetHalo2DataXPander().Visible = True
+            GetHalo1DataXPander().Visible = False
         End If
-        GetTagLabel().Text = "Map Name - " & Map.MapName
-        GetProgressLabel().Text = "Tag Count - " & Map.TagCount.ToString
-        GetTotalLabel().Text = "Tag Index Offset - 0x" & Hex(Map.PointerToIndex)
-        GetLengthLabel().Text = "Metadata Offset - 0x" & Hex(Map.Tags(0).MetaOffset)
+        GetMapNameLabel().Text = "Map Name - " & Map.MapName
+        GetTagCountLabel().Text = "Tag Count - " & Map.TagCount.ToString
+        GetTagIndexOffsetLabel().Text = "Tag Index Offset - 0x" & Hex(Map.PointerToIndex)
+        GetMetadataOffsetLabel().Text = "Metadata Offset - 0x" & Hex(Map.Tags(0).MetaOffset)
         FillComboWithExistingTags(GetTagComboBox())
-        FillComboWithExistingTags(GetLayoutComboBox())
+        FillComboWithExistingTags(GetSwapTagComboBox())
         ' The file is saved before the rebuild so that the newly opened file appears in the
         ' recent list.
         RecentFiles.SaveItem(Map.MapFile)
@@ -187,18 +185,18 @@ Partial Public Class MainForm
                 If Not IsStringTableShifted() Then
                     GetMenuShowHidden().Visible = True
                 End If
-                GetMenuFind().Visible = True
-                GetMenuSwaps().Visible = True
-                GetMenuFullScreen().Visible = True
-                GetMenuRebuild().Visible = True
-                GetMenuStrings().Visible = True
+                GetMenuCompiler().Visible = True
+                GetMenuBlueGuerilla().Visible = True
+                GetMenuBetaStuff().Visible = True
+                GetMenuTechnicalStuff().Visible = True
+                GetMenuDebugStuff().Visible = True
             Else
                 GetMenuShowHidden().Visible = False
-                GetMenuFind().Visible = False
-                GetMenuSwaps().Visible = False
-                GetMenuFullScreen().Visible = False
-                GetMenuRebuild().Visible = False
-                GetMenuStrings().Visible = False
+                GetMenuCompiler().Visible = False
+                GetMenuBlueGuerilla().Visible = False
+                GetMenuBetaStuff().Visible = False
+                GetMenuTechnicalStuff().Visible = False
+                GetMenuDebugStuff().Visible = False
             End If
         End If
         Me.Cursor = Cursors.Default
@@ -513,7 +511,7 @@ found:
         Select Case Map.Format
             Case Functions.Functions.HaloMapStruct.HaloFormat.Halo2
                 For x = 0 To values.Length - 1
-                    If GetOptionTwo().Checked Then
+                    If GetDependencyOption().Checked Then
                         If Not GetReferencedByOption().Checked Then
                             ' A Halo 2 tag reference is two words: the group code, then the
                             ' id. An id of -1 means the reference is nulled out. A group code in
@@ -533,7 +531,7 @@ found:
                                 GetItemsListView().Items.Add(item)
                             End If
                         End If
-                    ElseIf GetOptionOne().Checked Then 'Stringloaded
+                    ElseIf GetLoneIdOption().Checked Then 'Stringloaded
                         ' A word counts here when it equals an existing tag id and the word
                         ' before it (three words back in Halo 1) is not a group code or does
                         ' not exist. That means the id appears outside a normal tag reference.
@@ -596,7 +594,7 @@ found:
                 Next
             Case Functions.Functions.HaloMapStruct.HaloFormat.Halo1
                 For x = 0 To values.Length - 1
-                    If GetOptionTwo().Checked Then
+                    If GetDependencyOption().Checked Then
                         If Not GetReferencedByOption().Checked Then
                             If Map.IsTag(FormatTagId(values(x))) And x < values.Length - 3 Then
                                 item = New ListViewItem
@@ -613,7 +611,7 @@ found:
                                 GetItemsListView().Items.Add(item)
                             End If
                         End If
-                    ElseIf GetOptionOne().Checked Then 'Stringloaded
+                    ElseIf GetLoneIdOption().Checked Then 'Stringloaded
                         If HasTagId(CInt(values(x))) Then
                             If x < 3 OrElse Not Map.IsTag(FormatTagId(values(x - 3))) Then
                                 item = New ListViewItem

@@ -15,21 +15,21 @@ Partial Public Class MainForm
         Dim itemIndex As Integer
         Dim found As Object
         Dim scriptIndex As Integer
-        If GetOptionOne().Checked Or GetOptionTwo().Checked Then
+        If GetLoneIdOption().Checked Or GetDependencyOption().Checked Then
             Select Case Map.Format
                 Case HaloMapStruct.HaloFormat.Halo2
                     For itemIndex = 0 To GetItemsListView().Items.Count - 1
                         If GetItemsListView().Items(itemIndex).Selected Then
                             writer.BaseStream.Seek(CLng(Val(GetItemsListView().Items(itemIndex).Tag)), SeekOrigin.Begin)
-                            If GetOptionTwo().Checked Then
+                            If GetDependencyOption().Checked Then
                                 ' Types are stored byte-reversed, as in WriteTagType, so "bitm" is
                                 ' written as "mtib". This runs only when the reference includes
                                 ' its type field, so the identifier lands right after it.
-                                WriteStringBytes(StrReverse(GetLayoutComboBox().Text), writer)
+                                WriteStringBytes(StrReverse(GetSwapTagComboBox().Text), writer)
                             End If
                             If GetStyleComboBox().Text <> "Nulled Out" Then
-                                writer.Write(CInt(Map.Tags(FindTagIndex(GetLayoutComboBox().Text, GetStyleComboBox().Text)).Identifier))
-                                GetItemsListView().Items(itemIndex).Text = GetLayoutComboBox().Text + " - " + GetStyleComboBox().Text
+                                writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetStyleComboBox().Text)).Identifier))
+                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - " + GetStyleComboBox().Text
                             Else
                                 ' Four 0xFF bytes form the Int32 -1, which marks the reference as
                                 ' pointing at no tag.
@@ -37,7 +37,7 @@ Partial Public Class MainForm
                                 writer.Write(CByte(255))
                                 writer.Write(CByte(255))
                                 writer.Write(CByte(255))
-                                GetItemsListView().Items(itemIndex).Text = GetLayoutComboBox().Text + " - Nulled Out"
+                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - Nulled Out"
                             End If
                         End If
                     Next itemIndex
@@ -45,29 +45,29 @@ Partial Public Class MainForm
                     For itemIndex = 0 To GetItemsListView().Items.Count - 1
                         If GetItemsListView().Items(itemIndex).Selected Then
                             writer.BaseStream.Seek(CLng(Val(GetItemsListView().Items(itemIndex).Tag)), SeekOrigin.Begin)
-                            If GetOptionTwo().Checked Then
-                                WriteStringBytes(StrReverse(GetLayoutComboBox().Text), writer)
+                            If GetDependencyOption().Checked Then
+                                WriteStringBytes(StrReverse(GetSwapTagComboBox().Text), writer)
                                 If GetStyleComboBox().Text <> "Nulled Out" Then
                                     ' Halo 1 references written with their type also hold a name
                                     ' pointer and a zero word before the identifier. The layout is
                                     ' type, FilenameOffset + MapMagic, 0, identifier, 16 bytes in
                                     ' all. The writer advances after each write, so this order
                                     ' must match the file layout.
-                                    writer.Write(CInt(Map.Tags(FindTagIndex(GetLayoutComboBox().Text, GetStyleComboBox().Text)).FilenameOffset + Map.MapMagic))
+                                    writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetStyleComboBox().Text)).FilenameOffset + Map.MapMagic))
                                 Else
                                     writer.Write(0)
                                 End If
                                 writer.Write(0)
                             End If
                             If GetStyleComboBox().Text <> "Nulled Out" Then
-                                writer.Write(CInt(Map.Tags(FindTagIndex(GetLayoutComboBox().Text, GetStyleComboBox().Text)).Identifier))
-                                GetItemsListView().Items(itemIndex).Text = GetLayoutComboBox().Text + " - " + GetStyleComboBox().Text
+                                writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetStyleComboBox().Text)).Identifier))
+                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - " + GetStyleComboBox().Text
                             Else
                                 writer.Write(CByte(255))
                                 writer.Write(CByte(255))
                                 writer.Write(CByte(255))
                                 writer.Write(CByte(255))
-                                GetItemsListView().Items(itemIndex).Text = GetLayoutComboBox().Text + " - Nulled Out"
+                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - Nulled Out"
                             End If
                         End If
                     Next itemIndex
@@ -75,12 +75,12 @@ Partial Public Class MainForm
             MsgBox("Reference swap complete!", MsgBoxStyle.Information, "Meta Scanner")
         ElseIf GetReflexiveOption().Checked Then
             writer.BaseStream.Seek(CLng(GetItemsListView().FocusedItem.Tag.Location), SeekOrigin.Begin)
-            writer.Write(CInt(GetLayoutComboBox().Text))
+            writer.Write(CInt(GetSwapTagComboBox().Text))
             ' The combo holds a hex file offset: "1A0" parses to 416, and MapMagic is added to
             ' store it in pointer form. The count is written first because it comes before the
             ' pointer.
             writer.Write(CInt(Convert.ToInt32(GetStyleComboBox().Text, 16) + Map.MapMagic))
-            GetItemsListView().FocusedItem.Text = "Count: " & GetLayoutComboBox().Text & " Points To: 0x" & GetStyleComboBox().Text & " At: 0x" & Hex(GetItemsListView().FocusedItem.Tag.Location)
+            GetItemsListView().FocusedItem.Text = "Count: " & GetSwapTagComboBox().Text & " Points To: 0x" & GetStyleComboBox().Text & " At: 0x" & Hex(GetItemsListView().FocusedItem.Tag.Location)
         ElseIf GetScriptOption().Checked Then
             found = -1
             For scriptIndex = 0 To Map.ScriptRefCount
@@ -98,7 +98,7 @@ Partial Public Class MainForm
                 ' The length goes in the high byte of a 16-bit value, so a 5-character string
                 ' gives 0x0500.
                 writer.Write(CShort(Map.Scripts(CInt(found)).Length) << 8)
-                GetLayoutComboBox().Text = Map.Scripts(CInt(found)).Length.ToString()
+                GetSwapTagComboBox().Text = Map.Scripts(CInt(found)).Length.ToString()
                 GetItemsListView().FocusedItem.Text = "0x" & Hex(GetItemsListView().FocusedItem.Tag.Location) & ": " & found
             End If
         End If
@@ -112,33 +112,33 @@ Partial Public Class MainForm
         ' combos are left as far as they were filled.
         On Error Resume Next
         If GetItemsListView().Items.Count <> 0 Then
-            If GetOptionOne().Checked Or GetOptionTwo().Checked Then
+            If GetLoneIdOption().Checked Or GetDependencyOption().Checked Then
                 Dim itemText As String = GetItemsListView().FocusedItem.Text
                 ' FindString matches by prefix and gives -1 when nothing matches, which clears the
                 ' selection.
-                GetLayoutComboBox().SelectedIndex = GetLayoutComboBox().FindString(Split(itemText, " - ")(0))
+                GetSwapTagComboBox().SelectedIndex = GetSwapTagComboBox().FindString(Split(itemText, " - ")(0))
                 GetStyleComboBox().SelectedIndex = GetStyleComboBox().FindString(Split(itemText, " - ")(1))
             ElseIf GetReflexiveOption().Checked Then
-                GetLayoutComboBox().Text = CStr(GetItemsListView().FocusedItem.Tag.Count)
+                GetSwapTagComboBox().Text = CStr(GetItemsListView().FocusedItem.Tag.Count)
                 GetStyleComboBox().Text = Hex(GetItemsListView().FocusedItem.Tag.Offset)
             ElseIf GetScriptOption().Checked Then
-                GetLayoutComboBox().Text = GetItemsListView().FocusedItem.Tag.Mask.ToString()
+                GetSwapTagComboBox().Text = GetItemsListView().FocusedItem.Tag.Mask.ToString()
                 GetStyleComboBox().Text = Map.Scripts(CInt(GetItemsListView().FocusedItem.Tag.Reference))
             End If
         End If
     End Sub
-    Private Sub ApplyFieldEdit(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSwapTag.SelectedIndexChanged
+    Private Sub RefillSwapNames(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSwapTag.SelectedIndexChanged
         ' Refills the name combo with tags of the type now chosen.
-        FillComboByTagType(GetStyleComboBox(), GetLayoutComboBox().Text)
+        FillComboByTagType(GetStyleComboBox(), GetSwapTagComboBox().Text)
     End Sub
     Private Sub EnableDependencyMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radDependency.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = True
         GetCancelButton().Text = "Swap Dependency"
         GetResizeXPander().CaptionText = "Dependency Swapper"
-        GetLayoutComboBox().Enabled = True
-        FillComboWithExistingTags(GetLayoutComboBox())
-        FillComboByTagType(GetStyleComboBox(), GetLayoutComboBox().Text)
+        GetSwapTagComboBox().Enabled = True
+        FillComboWithExistingTags(GetSwapTagComboBox())
+        FillComboByTagType(GetStyleComboBox(), GetSwapTagComboBox().Text)
         ReloadMetadata()
     End Sub
     Private Sub EnableLoneIdMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radLoneID.Click
@@ -146,9 +146,9 @@ Partial Public Class MainForm
         GetItemsListView().MultiSelect = True
         GetCancelButton().Text = "Swap LoneID"
         GetResizeXPander().CaptionText = "Resource Repredictor"
-        GetLayoutComboBox().Enabled = True
-        FillComboWithExistingTags(GetLayoutComboBox())
-        FillComboByTagType(GetStyleComboBox(), GetLayoutComboBox().Text)
+        GetSwapTagComboBox().Enabled = True
+        FillComboWithExistingTags(GetSwapTagComboBox())
+        FillComboByTagType(GetStyleComboBox(), GetSwapTagComboBox().Text)
         ReloadMetadata()
     End Sub
     Private Sub EnableReflexiveMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radReflexive.Click
@@ -158,7 +158,7 @@ Partial Public Class MainForm
         GetItemsListView().MultiSelect = False
         GetCancelButton().Text = "Update Reflexive"
         GetResizeXPander().CaptionText = "Reflexive Editor"
-        GetLayoutComboBox().Enabled = True
+        GetSwapTagComboBox().Enabled = True
         ReloadMetadata()
     End Sub
     Private Sub EnableReferenceSwapMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radScriptReference.Click
@@ -166,11 +166,11 @@ Partial Public Class MainForm
         GetItemsListView().MultiSelect = False
         GetCancelButton().Text = "Swap Reference"
         GetResizeXPander().CaptionText = "Map Fucker-Upper"
-        GetLayoutComboBox().Enabled = False
+        GetSwapTagComboBox().Enabled = False
         ReloadMetadata()
     End Sub
     Private Sub SetEditorVisible(Optional ByVal isVisible As Boolean = True)
-        GetLayoutComboBox().Visible = isVisible
+        GetSwapTagComboBox().Visible = isVisible
         GetStyleComboBox().Visible = isVisible
         GetItemsListView().Visible = isVisible
         GetCancelButton().Visible = isVisible
@@ -185,7 +185,7 @@ Partial Public Class MainForm
                 For itemIndex = 0 To GetItemsListView().Items.Count - 1
                     If GetItemsListView().Items(itemIndex).Selected Then
                         writer.BaseStream.Seek(CLng(Val(GetItemsListView().Items(itemIndex).Tag)), SeekOrigin.Begin)
-                        If GetOptionTwo().Checked Then
+                        If GetDependencyOption().Checked Then
                             ' Skips the 4-byte type so only the identifier is overwritten and the
                             ' type stays.
                             writer.BaseStream.Seek(4, SeekOrigin.Current)
@@ -194,14 +194,14 @@ Partial Public Class MainForm
                         writer.Write(CByte(255))
                         writer.Write(CByte(255))
                         writer.Write(CByte(255))
-                        GetItemsListView().Items(itemIndex).Text = GetLayoutComboBox().Text + " - Nulled Out"
+                        GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - Nulled Out"
                     End If
                 Next itemIndex
             Case HaloMapStruct.HaloFormat.Halo1
                 For itemIndex = 0 To GetItemsListView().Items.Count - 1
                     If GetItemsListView().Items(itemIndex).Selected Then
                         writer.BaseStream.Seek(CLng(Val(GetItemsListView().Items(itemIndex).Tag)), SeekOrigin.Begin)
-                        If GetOptionTwo().Checked Then
+                        If GetDependencyOption().Checked Then
                             ' Keeps the type and zeroes the name pointer and the word after it.
                             ' The identifier below then becomes -1.
                             writer.BaseStream.Seek(4, SeekOrigin.Current)
@@ -212,7 +212,7 @@ Partial Public Class MainForm
                         writer.Write(CByte(255))
                         writer.Write(CByte(255))
                         writer.Write(CByte(255))
-                        GetItemsListView().Items(itemIndex).Text = GetLayoutComboBox().Text + " - Nulled Out"
+                        GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - Nulled Out"
                     End If
                 Next itemIndex
         End Select
@@ -285,9 +285,9 @@ Partial Public Class MainForm
         GetItemsListView().Clear()
         GetTagTree().Nodes.Clear()
         Me.Text = "ADI"
-        GetTagInfoPanel().Visible = False
-        GetMainXPander().Visible = False
-        GetDetailXPander().Visible = False
+        GetPluginPanel().Visible = False
+        GetHalo1DataXPander().Visible = False
+        GetHalo2DataXPander().Visible = False
     End Sub
     Private Sub ExitApplication(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFileExit.Click
         System.Windows.Forms.Application.DoEvents()
@@ -397,9 +397,9 @@ Partial Public Class MainForm
             Me.GetTagTextBox().SelectionStart = 0
         Catch
         End Try
-        Me.GetFilterTextBox().Text = Hex(Me.Map.Tags(index).MetaOffset)
+        Me.GetMetaOffsetTextBox().Text = Hex(Me.Map.Tags(index).MetaOffset)
         Me.GetCommentTextBox2().Text = CStr(Me.Map.Tags(index).MetaSize)
-        Me.GetAuthorTextBox().Text = Hex(Me.Map.Tags(index).Identifier)
+        Me.GetIdentifierTextBox().Text = Hex(Me.Map.Tags(index).Identifier)
         ' FindStringExact returns -1 for a type not in the list, which clears the selection.
         Me.GetTagComboBox().SelectedIndex = Me.GetTagComboBox().FindStringExact(Me.Map.Tags(index).TagType)
     End Sub
@@ -486,7 +486,7 @@ Partial Public Class MainForm
         System.Windows.Forms.Application.DoEvents()
         WriteTagType(SelectedTagIndex, GetTagComboBox().Text)
         WriteTagFilename(SelectedTagIndex, GetTagTextBox().Text)
-        WriteTagIdentifier(SelectedTagIndex, GetFilterTextBox().Text)
+        WriteTagIdentifier(SelectedTagIndex, GetMetaOffsetTextBox().Text)
         WriteTagSizeField(SelectedTagIndex, GetCommentTextBox2().Text)
         ' Reloading rebuilds Map from the file, so the tree and tag data show the bytes just
         ' written.
@@ -518,9 +518,9 @@ Partial Public Class MainForm
         ' Hash is copied from Checksum first, so the label and message show the value just
         ' computed.
         Me.Map.Hash = Me.Map.Checksum
-        GetAuthorLabel().Text = "Checksum - 0x" + Hex(Me.Map.Checksum)
+        GetChecksumLabel().Text = "Checksum - 0x" + Hex(Me.Map.Checksum)
         WriteChecksum()
-        GetFormatLabel().Text = "Hash - 0x" + Hex(Me.Map.Hash)
+        GetHashLabel().Text = "Hash - 0x" + Hex(Me.Map.Hash)
         MsgBox("Wrote checksum 0x" + Hex(Me.Map.Hash), MsgBoxStyle.Information, "Checksum Recalculator")
     End Sub
 End Class

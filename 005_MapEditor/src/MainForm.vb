@@ -89,7 +89,7 @@ Partial Public Class MainForm
     Friend WithEvents btnSavePlugin As Button
     Friend WithEvents sldBitmapLod As TrackBar
     Private WithEvents MapBrowser As StatusPanel
-    Private WithEvents ViewState As BitmapPreviewForm
+    Private WithEvents PreviewForm As BitmapPreviewForm
     Friend WithEvents trwTagViewer As TreeView
     Friend WithEvents lblMN As Label
     Friend WithEvents lblMM As Label
@@ -237,29 +237,28 @@ Partial Public Class MainForm
 
         ' This runs after InitializeComponent, because it uses designer-created controls that do
         ' not exist before that call.
-        Dim a As New TD.Eyefinder.Office2003Renderer
-        ' CType throws InvalidCastException if the renderer is not an Office2003Renderer. The
-        ' instance created on the line above is discarded and never used.
-        a = CType(z3().Renderer, TD.Eyefinder.Office2003Renderer)
-        a.ColorScheme = CType(2, TD.Eyefinder.Office2003Renderer.Office2003ColorScheme)
-        z3().Invalidate(True)
+        Dim renderer As TD.Eyefinder.Office2003Renderer
+        ' CType throws InvalidCastException if the renderer is not an Office2003Renderer.
+        renderer = CType(GetNavigationBar().Renderer, TD.Eyefinder.Office2003Renderer)
+        renderer.ColorScheme = TD.Eyefinder.Office2003Renderer.Office2003ColorScheme.Silver
+        GetNavigationBar().Invalidate(True)
         ' This is read only after ColorScheme is assigned, so it takes its value under the scheme
         ' set above.
-        z3().BackColor = a.PaneBackgroundColor1
+        GetNavigationBar().BackColor = renderer.PaneBackgroundColor1
 
-        Dim b As New ImageList()
+        Dim images As New ImageList()
 
         ' Paths are built from Application.StartupPath, not the current directory. A missing or
         ' unreadable file makes the Bitmap constructor throw, and construction of the form fails.
-        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/folder.ico"))
-        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/pgear.ico"))
-        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/pcd.ico"))
-        b.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/ppencil.ico"))
+        images.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/folder.ico"))
+        images.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/pgear.ico"))
+        images.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/pcd.ico"))
+        images.Images.Add(New Bitmap(Application.StartupPath + "/Data/Images/ppencil.ico"))
 
         ' Each image's position in the list is the ImageIndex a node uses for it: folder 0, pgear
         ' 1, pcd 2, ppencil 3. Appending keeps these indices, while inserting or reordering shifts
         ' them.
-        trwTagViewer.ImageList = b
+        trwTagViewer.ImageList = images
 
         LoadLibraryList()
         ResolveLibraryNames()
@@ -293,7 +292,7 @@ Partial Public Class MainForm
             Text = "ADI: " + Map.Title
             ' This is shown for every format once a map is loaded from the command line. It is
             ' shown first: on Mono, showing a menu shows all its items too.
-            I4().Visible = True
+            GetToolsMenuItem().Visible = True
 
             ' Both branches set every item explicitly, so visibility never depends on designer
             ' defaults or on a previous map.
@@ -304,18 +303,18 @@ Partial Public Class MainForm
                     mnuShiftStrings.Visible = True
                 End If
                 mnuCompiler.Visible = True
-                F5().Visible = True
+                GetBlueGuerillaMenuItem().Visible = True
                 mnuBetaStuff.Visible = True
-                X4().Visible = True
-                E5().Visible = True
+                GetTechnicalStuffMenuItem().Visible = True
+                GetDebugStuffMenuItem().Visible = True
 
             Else
                 mnuShiftStrings.Visible = False
                 mnuCompiler.Visible = False
-                F5().Visible = False
+                GetBlueGuerillaMenuItem().Visible = False
                 mnuBetaStuff.Visible = False
-                X4().Visible = False
-                E5().Visible = False
+                GetTechnicalStuffMenuItem().Visible = False
+                GetDebugStuffMenuItem().Visible = False
             End If
 
             Cursor = Cursors.Default
