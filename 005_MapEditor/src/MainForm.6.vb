@@ -8,16 +8,15 @@ Partial Public Class MainForm
 
 #Region " Events "
     Private Sub OnCompileClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCompiler.Click
-        With CType(GetOpenDialog(), FileDialog)
+        With GetOpenDialog()
             .Title = "Select the high-level file to compile."
             .Filter = "Binary Metadata|*.meta|All Files|*.*"
             .FileName = "*.meta"
             If .ShowDialog = DialogResult.OK Then
                 ' A compile is refused until the string table has been shifted.
                 If IsStringTableShifted() = True Then
-                    Dim ShorthandFilename As String = .FileName
                     Dim compileStart As DateTime = Date.Now
-                    BuildMap(ShorthandFilename)
+                    BuildMap(.FileName)
                     ' The map is reloaded after the build so the tree shows the compiled result.
                     LoadMap(Map.MapFile, True)
                     MsgBox("Start Time: " & compileStart.ToString & vbCrLf & "Finish Time: " & Date.Now.ToString, MsgBoxStyle.Information, "Ya-Hoo!")
@@ -69,32 +68,31 @@ Partial Public Class MainForm
 
     Private Sub OnSetDefaultEditorClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDefaultEditor.Click
         Select Case MsgBox("Are you sure you want to set ADI as your default map editor?", MsgBoxStyle.YesNo, "ADI")
-            ' 6 is the value MsgBox returns for Yes.
-            Case Is = 6
+            Case Is = MsgBoxResult.Yes
                 'Lets get this party started!
-                Dim RegistryStuff As Microsoft.Win32.RegistryKey
+                Dim Key As Microsoft.Win32.RegistryKey
                 ' This creates an "ADI" file type with an open command and an icon, then points
                 ' the ".map" extension at it. The command quotes the program and the map, so a
                 ' path with spaces stays one argument.
-                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI")
-                RegistryStuff.SetValue("", "Halo Map File")
-                RegistryStuff.Close()
-                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\shell\open\command")
-                RegistryStuff.SetValue("", """" & Application.ExecutablePath & """ ""%1""")
-                RegistryStuff.Close()
-                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\DefaultIcon")
-                RegistryStuff.SetValue("", Application.ExecutablePath & ",0")
-                RegistryStuff.Close()
-                RegistryStuff = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".map")
-                RegistryStuff.SetValue("", "ADI")
-                RegistryStuff.Close()
+                Key = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI")
+                Key.SetValue("", "Halo Map File")
+                Key.Close()
+                Key = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\shell\open\command")
+                Key.SetValue("", """" & Application.ExecutablePath & """ ""%1""")
+                Key.Close()
+                Key = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("ADI\DefaultIcon")
+                Key.SetValue("", Application.ExecutablePath & ",0")
+                Key.Close()
+                Key = Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(".map")
+                Key.SetValue("", "ADI")
+                Key.Close()
         End Select
     End Sub
 
     Private Sub OnOpenMapInfoClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSSE.Click
-        Dim Check As New MapInfoForm(Map)
-        Check.Show()
-        Check = Nothing
+        Dim InfoForm As New MapInfoForm(Map)
+        InfoForm.Show()
+        InfoForm = Nothing
     End Sub
 
     Private Sub OnReloadClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuZeroPad.Click
@@ -102,23 +100,23 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub OnOpenXapienClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuXapien.Click
-        Dim StupidString As Object = Me.Text
+        Dim SavedTitle As String = Me.Text
         ' The title is saved and restored around the modal Xapien dialog while this form is
         ' hidden.
         Me.Text = "Boogasdga"
         Me.Hide()
 
-        Dim CRITICAL_HIT As New Xapien.Xapien
-        CRITICAL_HIT.MapStruct = Map
-        CRITICAL_HIT.ShowDialog()
-        CRITICAL_HIT = Nothing
+        Dim Viewer As New Xapien.Xapien
+        Viewer.MapStruct = Map
+        Viewer.ShowDialog()
+        Viewer = Nothing
 
         Me.Show()
-        Me.Text = StupidString
+        Me.Text = SavedTitle
     End Sub
 
     Private Sub OnLoadMapClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddRawToEnd.Click
-        With CType(GetOpenDialog(), FileDialog)
+        With GetOpenDialog()
             .Filter = "Binary Metadata|*.meta"
             If .ShowDialog = DialogResult.OK Then
                 InjectModels(.FileName)
@@ -131,13 +129,13 @@ Partial Public Class MainForm
         ' Cancel or an empty box gives "", and nothing is looked up.
         Dim LocationText As String = InputBox("Where is the location (in hex) to decypher?", "Location Finder", "800")
         If LocationText = "" Then Exit Sub
-        Dim SomethingStupid As Integer = CInt("&H" & LocationText)
+        Dim FileOffset As Integer = CInt("&H" & LocationText)
         Dim j As Integer
         For j = 0 To Map.TagCount - 1
             ' The range is half-open, and every tag whose meta contains the location gets its own
             ' message.
-            If SomethingStupid >= Map.Tags(j).MetaOffset And SomethingStupid < Map.Tags(j).MetaOffset + Map.Tags(j).MetaSize Then
-                MsgBox("Tag: " & Map.Tags(j).TagType & " -- " & Map.Tags(j).Filename & vbCrLf & "Offset: " & "0x" & Hex(SomethingStupid - Map.Tags(j).MetaOffset), vbOKOnly Or MsgBoxStyle.Information, "Location Data")
+            If FileOffset >= Map.Tags(j).MetaOffset And FileOffset < Map.Tags(j).MetaOffset + Map.Tags(j).MetaSize Then
+                MsgBox("Tag: " & Map.Tags(j).TagType & " -- " & Map.Tags(j).Filename & vbCrLf & "Offset: " & "0x" & Hex(FileOffset - Map.Tags(j).MetaOffset), vbOKOnly Or MsgBoxStyle.Information, "Location Data")
             End If
         Next j
     End Sub
@@ -150,10 +148,9 @@ Partial Public Class MainForm
     ''' </summary>
     Public Sub ExportTagData(ByVal tagIndex As Integer, ByVal outputPath As String, ByVal reader As BinaryReader, Optional ByVal includeFilename As Boolean = False)
         Dim MetaValues() As String
-        Dim Filename As String = outputPath
         ' MetaSize is in bytes and is read as 4-byte words, so a MetaSize of 0x40 gives 16 values.
         ReadStringArray(Map.Tags(tagIndex).MetaOffset, Map.Tags(tagIndex).MetaSize / 4, MetaValues, reader)
-        Dim BinWriter As New BinaryWriter(New FileStream(Filename, FileMode.Create))
+        Dim BinWriter As New BinaryWriter(New FileStream(outputPath, FileMode.Create))
         Dim k As Integer
         For k = 0 To MetaValues.Length - 1
             BinWriter.Write(CInt(MetaValues(k)))
@@ -161,40 +158,39 @@ Partial Public Class MainForm
         BinWriter.Close()
         BinWriter = Nothing
         '---Write data file...
-        Dim Writer As New StreamWriter(Filename + ".data")
+        Dim Writer As New StreamWriter(outputPath + ".data")
         Writer.AutoFlush = True
         Writer.WriteLine("Filename|" & Map.Tags(tagIndex).Filename)
         ' A type of four 0xFF characters is written as "null".
         Writer.WriteLine("TagType|" & IIf(Map.Tags(tagIndex).TagType = Chr(255) & Chr(255) & Chr(255) & Chr(255), "null", Map.Tags(tagIndex).TagType))
-        Dim MapIndex As Integer
-        Dim SomeLong As Long
+        Dim Word As Integer
+        Dim TagId As Long
         Dim j As Integer
-        Dim TheNumber As Long
+        Dim PointerOffset As Long
         For j = 0 To MetaValues.Length - 1
-            MapIndex = MetaValues(j)
+            Word = MetaValues(j)
             ' Zero, -1 and this fixed value are never classified as reflexives, tag references or
             ' string references.
-            If MapIndex = 0 Or MapIndex = -1 Or MapIndex = -1162167622 Then Continue For
+            If Word = 0 Or Word = -1 Or Word = -1162167622 Then Continue For
             ' A pointer minus the map magic gives a file offset, so a value of 0x1800 with a magic
             ' of 0x800 gives 0x1000.
-            TheNumber = MapIndex - Map.MapMagic
-            If IsInMapMagicRange(MapIndex) = True Then 'Reflexive!
+            PointerOffset = Word - Map.MapMagic
+            If IsInMapMagicRange(Word) = True Then 'Reflexive!
                 If Map.Tags(tagIndex).TagType <> "sbsp" Then
                     ' Only pointers into this tag's own meta are kept, and they are stored
                     ' relative to the tag's start. The upper bound is inclusive.
-                    If TheNumber >= Map.Tags(tagIndex).MetaOffset And TheNumber <= Map.Tags(tagIndex).MetaOffset + Map.Tags(tagIndex).MetaSize Then
+                    If PointerOffset >= Map.Tags(tagIndex).MetaOffset And PointerOffset <= Map.Tags(tagIndex).MetaOffset + Map.Tags(tagIndex).MetaSize Then
                         ' The fourth field is the word just before the pointer, 0 for the first word.
-                        Writer.WriteLine("Reflexive|" & (j * 4).ToString & "|" & (TheNumber - Map.Tags(tagIndex).MetaOffset).ToString & "|" & CInt(If(j >= 1, MetaValues(j - 1), 0)).ToString)
+                        Writer.WriteLine("Reflexive|" & (j * 4).ToString & "|" & (PointerOffset - Map.Tags(tagIndex).MetaOffset).ToString & "|" & CInt(If(j >= 1, MetaValues(j - 1), 0)).ToString)
                     End If
                 End If
             ElseIf HasTagIdentifier(MetaValues(j)) = True Then 'Tag reference
-                Dim L As Integer = CType(If(j >= 1, MetaValues(j - 1), 0), Integer)
-                SomeLong = CLng(MetaValues(j))
+                TagId = CLng(MetaValues(j))
                 If includeFilename = True Then
                     ' With includeFilename set, the export path is added as a fifth field.
-                    Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).TagType & "|" & Filename)
+                    Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(TagId)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(TagId)))).TagType & "|" & outputPath)
                 Else
-                    Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(SomeLong)))).TagType)
+                    Writer.WriteLine("TagReference|" & (j * 4).ToString & "|" & Map.Tags(CInt(FindTagIndexById(CInt(TagId)))).Filename & "|" & Map.Tags(CInt(FindTagIndexById(CInt(TagId)))).TagType)
                 End If
             Else 'Doesn't exist, so it's a string reference
                 ' Length is taken from bits 8-15 of the first IntSplit half, so a half of 0x0A00
@@ -208,8 +204,8 @@ Partial Public Class MainForm
             ' This check runs after the classification above for every word, so one word can
             ' produce two lines.
             If Map.Tags(tagIndex).TagType = "sbsp" Then
-                If IsInMapRangeAt(MapIndex, Map.Bsp(FindBspIndexByTag(tagIndex)).Magic) Then
-                    Writer.WriteLine("BspReflexive|" & (j * 4).ToString & "|" & (MapIndex - Map.Bsp(FindBspIndexByTag(tagIndex)).Magic).ToString & "|" & CInt(If(j >= 1, MetaValues(j - 1), 0)))
+                If IsInMapRangeAt(Word, Map.Bsp(FindBspIndexByTag(tagIndex)).Magic) Then
+                    Writer.WriteLine("BspReflexive|" & (j * 4).ToString & "|" & (Word - Map.Bsp(FindBspIndexByTag(tagIndex)).Magic).ToString & "|" & CInt(If(j >= 1, MetaValues(j - 1), 0)))
                 End If
             End If
         Next j
@@ -219,10 +215,10 @@ Partial Public Class MainForm
         If Map.Tags(tagIndex).TagType = "sbsp" Then
             ' The output path must contain a \ or /, because the folder is everything before
             ' the last one.
-            If Not Directory.Exists(Filename.Substring(0, Filename.LastIndexOfAny("\/".ToCharArray))) Then
-                Directory.CreateDirectory(Filename.Substring(0, Filename.LastIndexOfAny("\/".ToCharArray)))
+            If Not Directory.Exists(outputPath.Substring(0, outputPath.LastIndexOfAny("\/".ToCharArray))) Then
+                Directory.CreateDirectory(outputPath.Substring(0, outputPath.LastIndexOfAny("\/".ToCharArray)))
             End If
-            ExportBspMeshes(Filename.Substring(0, Filename.LastIndexOfAny("\/".ToCharArray)))
+            ExportBspMeshes(outputPath.Substring(0, outputPath.LastIndexOfAny("\/".ToCharArray)))
         End If
     End Sub
 
@@ -235,39 +231,39 @@ Partial Public Class MainForm
         Dim Reader As New StreamReader(dataFile)
         Dim Writer As New BinaryWriter(stream)
         Dim Information As New BoundsInts
-        Dim M() As String = Split(Reader.ReadLine, "|")
-        Dim L() As String = Split(Reader.ReadLine, "|")
-        Dim TheReflexive() As String = Split(Reader.ReadLine, "|")
+        Dim FilenameFields() As String = Split(Reader.ReadLine, "|")
+        Dim TagTypeFields() As String = Split(Reader.ReadLine, "|")
+        Dim Fields() As String = Split(Reader.ReadLine, "|")
         ' A "Magic" line can change MapMagic for the lines that follow it, so the original value
         ' is kept here and restored after the loop.
-        Dim JustASimpleVariable As Long = Map.MapMagic
+        Dim SavedMagic As Long = Map.MapMagic
         Dim MetaOffset As Long
         If tags Is Nothing Then MetaOffset = Map.Tags(tagIndex).MetaOffset Else MetaOffset = tags(tagIndex).MetaOffset
-        Do While (Not TheReflexive(0) = "")
+        Do While (Not Fields(0) = "")
             ' Every line except "Magic" must carry an integer byte offset in field 1, because the
             ' write position is set before the kind is known.
-            If Not TheReflexive(0) = "Magic" Then Writer.BaseStream.Seek(MetaOffset + CInt(TheReflexive(1)), SeekOrigin.Begin)
-            Select Case TheReflexive(0)
+            If Not Fields(0) = "Magic" Then Writer.BaseStream.Seek(MetaOffset + CInt(Fields(1)), SeekOrigin.Begin)
+            Select Case Fields(0)
                 Case Is = "Magic"
-                    If L(1) = "sbsp" Then
+                    If TagTypeFields(1) = "sbsp" Then
                         ' The new magic is the given value minus the tag's meta offset. For
                         ' example, 0x5000 with a MetaOffset of 0x1000 gives 0x4000.
-                        Map.MapMagic = CType(CLng(TheReflexive(1)) - MetaOffset, Long)
+                        Map.MapMagic = CLng(Fields(1)) - MetaOffset
                         'Now we need to change the Bsp magic for that tag.
-                        MsgBox("Don't forget to change the Bsp magic for this tag! It should now be " & TheReflexive(1) & ".", MsgBoxStyle.Information, "Bsp Magic")
+                        MsgBox("Don't forget to change the Bsp magic for this tag! It should now be " & Fields(1) & ".", MsgBoxStyle.Information, "Bsp Magic")
                     End If
                 Case Is = "Reflexive"
                     ' Each MinX, MinY or MinZ field counts the lines seen, and each MaxX, MaxY or
                     ' MaxZ field counts the lines written successfully. The report compares each
                     ' pair.
                     Information.MinY += 1
-                    Writer.Write(CType(Map.MapMagic + MetaOffset + CInt(TheReflexive(2)), Integer))
+                    Writer.Write(CType(Map.MapMagic + MetaOffset + CInt(Fields(2)), Integer))
                     Information.MaxY += 1
                 Case Is = "Structure"
                     Information.MinY += 1
                     ' A "Structure" pointer is written 4 bytes past the recorded offset.
                     Writer.BaseStream.Seek(4, SeekOrigin.Current)
-                    Writer.Write(CType(Map.MapMagic + MetaOffset + CInt(TheReflexive(2)), Integer))
+                    Writer.Write(CType(Map.MapMagic + MetaOffset + CInt(Fields(2)), Integer))
                     Information.MaxY += 1
                 Case Is = "BspReflexive"
                     ' Nothing is written and MaxY is not raised, so any "BspReflexive" line makes
@@ -281,14 +277,14 @@ Partial Public Class MainForm
                         ' The loop does not stop at the first match, so the last matching script
                         ' index wins.
                         For i = 0 To Map.ScriptRefCount
-                            If Map.Scripts(i) = TheReflexive(2) Then StringLibraryLocation = i
+                            If Map.Scripts(i) = Fields(2) Then StringLibraryLocation = i
                         Next
-                        If StringLibraryLocation = -1 And buildStringReferences Then StringLibraryLocation = AppendScript(TheReflexive(2), Writer)
+                        If StringLibraryLocation = -1 And buildStringReferences Then StringLibraryLocation = AppendScript(Fields(2), Writer)
                         If Not StringLibraryLocation = -1 Then
                             Writer.Write(CShort(StringLibraryLocation))
                             ' The length goes in the high byte of the second short. For example, a
                             ' length of 10 is written as 0x0A00.
-                            Writer.Write(CType(CShort(TheReflexive(3)) << 8, Short))
+                            Writer.Write(CShort(Fields(3)) << 8)
                             Information.MaxZ += 1
                         Else
                             ' When no string matches, the reference is pointed at script 1 with
@@ -303,17 +299,17 @@ Partial Public Class MainForm
                     Information.MinX += 1
                     Try
                         'Lets fix this
-                        Writer.Write(CInt(If(FindIdentifier(TheReflexive(2), TheReflexive(3), tags, count), Map.Tags(FindTagIndex(TheReflexive(3), TheReflexive(2))).Identifier)))
+                        Writer.Write(CInt(If(FindIdentifier(Fields(2), Fields(3), tags, count), Map.Tags(FindTagIndex(Fields(3), Fields(2))).Identifier)))
                         Information.MaxX += 1
                     Catch
-                        If TheReflexive(3) = "bitm" Or TheReflexive(3) = "snd!" Or TheReflexive(3) = "mode" Or TheReflexive(3) = "PMOD" Or nullMissingRefs = True Then
+                        If Fields(3) = "bitm" Or Fields(3) = "snd!" Or Fields(3) = "mode" Or Fields(3) = "PMOD" Or nullMissingRefs = True Then
                             ' These four bytes read back as the integer -1.
                             Writer.Write(CType(255, Byte))
                             Writer.Write(CType(255, Byte))
                             Writer.Write(CType(255, Byte))
                             Writer.Write(CType(255, Byte))
                         Else
-                            Writer.Write(CInt(GetIdentifierByTagType(TheReflexive(3))))
+                            Writer.Write(CInt(GetIdentifierByTagType(Fields(3))))
                         End If
                     End Try
                 Case Is = "Interflexive"
@@ -322,19 +318,19 @@ Partial Public Class MainForm
                     Information.MinY += 1
                     Dim TargetOffset As Long = -1
                     For k As Integer = 0 To count - 1
-                        If TargetOffset = -1 And tags(k).Filename = TheReflexive(5) And tags(k).TagType = TheReflexive(3) Then TargetOffset = tags(k).MetaOffset
+                        If TargetOffset = -1 And tags(k).Filename = Fields(5) And tags(k).TagType = Fields(3) Then TargetOffset = tags(k).MetaOffset
                     Next
-                    If TargetOffset = -1 And FindTagIndex(TheReflexive(3), TheReflexive(5)) <> -1 Then TargetOffset = Map.Tags(FindTagIndex(TheReflexive(3), TheReflexive(5))).MetaOffset
+                    If TargetOffset = -1 And FindTagIndex(Fields(3), Fields(5)) <> -1 Then TargetOffset = Map.Tags(FindTagIndex(Fields(3), Fields(5))).MetaOffset
                     If Not TargetOffset = -1 Then
-                        Writer.Write(CType(Map.MapMagic + TargetOffset + CInt(TheReflexive(2)), Integer))
+                        Writer.Write(CType(Map.MapMagic + TargetOffset + CInt(Fields(2)), Integer))
                         Information.MaxY += 1
                     End If
                 Case Else
-                    MsgBox("There was a weird string in your metadata structure file: " & TheReflexive(0) & vbCrLf & "Skipping line...", MsgBoxStyle.Exclamation, "Inject Metadata")
+                    MsgBox("There was a weird string in your metadata structure file: " & Fields(0) & vbCrLf & "Skipping line...", MsgBoxStyle.Exclamation, "Inject Metadata")
             End Select
-            TheReflexive = Split(Reader.ReadLine, "|")
+            Fields = Split(Reader.ReadLine, "|")
         Loop
-        Map.MapMagic = JustASimpleVariable
+        Map.MapMagic = SavedMagic
         ' Closing the BinaryWriter also closes the stream passed in, so the caller cannot use it
         ' afterwards.
         Writer.Close()
@@ -342,18 +338,18 @@ Partial Public Class MainForm
         Writer = Nothing
         Reader = Nothing
         If showReport = True Then
-            Dim Something As String = "Total Reflexives: " & Information.MinY.ToString & vbCrLf
-            Something &= "Reflexives Fixed: " & Information.MaxY.ToString & vbCrLf
-            Something &= "Total Tag References: " & Information.MinX.ToString & vbCrLf
-            Something &= "Tag References Fixed: " & Information.MaxX.ToString & vbCrLf
-            Something &= "Total String References: " & Information.MinZ.ToString & vbCrLf
-            Something &= "String References Fixed: " & Information.MaxZ.ToString & vbCrLf & vbCrLf
+            Dim Report As String = "Total Reflexives: " & Information.MinY.ToString & vbCrLf
+            Report &= "Reflexives Fixed: " & Information.MaxY.ToString & vbCrLf
+            Report &= "Total Tag References: " & Information.MinX.ToString & vbCrLf
+            Report &= "Tag References Fixed: " & Information.MaxX.ToString & vbCrLf
+            Report &= "Total String References: " & Information.MinZ.ToString & vbCrLf
+            Report &= "String References Fixed: " & Information.MaxZ.ToString & vbCrLf & vbCrLf
             If Not (Information.MinY = Information.MaxY) Or Not (Information.MinZ = Information.MaxZ) Or Not (Information.MinX = Information.MaxX) Then
-                Something &= "Not all inconsistancies could be fixed. Review the data and fix the problem manually."
-                MsgBox(Something, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Inconsistancy Report")
+                Report &= "Not all inconsistancies could be fixed. Review the data and fix the problem manually."
+                MsgBox(Report, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Inconsistancy Report")
             Else
-                Something &= "Operation completed successfully."
-                MsgBox(Something, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "Inconsistancy Report")
+                Report &= "Operation completed successfully."
+                MsgBox(Report, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "Inconsistancy Report")
             End If
         End If
         Information = Nothing
@@ -382,7 +378,7 @@ Partial Public Class MainForm
         For j = 0 To Integer.MaxValue - 1
             If j >= values.Length Then Exit For
             If IsInMapMagicRange(values(j)) = True Then
-                Dim WhatSHouldBeOffset As Integer = CInt(values(j)) - Map.MapMagic
+                Dim PointerOffset As Integer = CInt(values(j)) - Map.MapMagic
                 Dim k As Integer
                 ' A pointer is only followed when the word before it (0 for the first word) is
                 ' at most 8192.
@@ -390,38 +386,37 @@ Partial Public Class MainForm
                     For k = 0 To Map.TagCount - 1
                         ' The target must lie strictly after a tag's start and before its end, and
                         ' only the first matching tag is used.
-                        If WhatSHouldBeOffset - Map.Tags(k).MetaOffset < Map.Tags(k).MetaSize And WhatSHouldBeOffset - Map.Tags(k).MetaOffset > 0 Then
+                        If PointerOffset - Map.Tags(k).MetaOffset < Map.Tags(k).MetaSize And PointerOffset - Map.Tags(k).MetaOffset > 0 Then
                             ReDim Preserve reflexives(reflexives.Length)
                             reflexives(reflexives.Length - 1).Location = j * 4
-                            Dim doneCheck As Boolean = True
+                            Dim isNewTag As Boolean = True
                             Dim n As Integer
                             For n = 0 To tagInfos.Length - 1
                                 If tagInfos(n).Filename = Map.Tags(k).Filename And tagInfos(n).TagType = Map.Tags(k).TagType Then
                                     ' A tag that was already appended is reused: its new offset
                                     ' plus the pointer's distance from the tag's original start.
-                                    dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & tagInfos(n).MetaOffset + (WhatSHouldBeOffset - Map.Tags(CInt(tagInfos(n).BuildID)).MetaOffset))
-                                    doneCheck = False
+                                    dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & tagInfos(n).MetaOffset + (PointerOffset - Map.Tags(CInt(tagInfos(n).BuildID)).MetaOffset))
+                                    isNewTag = False
                                     Exit For
                                 End If
                             Next n
-                            If doneCheck = False Then
+                            If isNewTag = False Then
                                 Exit For
                             Else
                                 ' Otherwise the whole tag goes at the current end of values, and
                                 ' the pointer keeps its distance from the tag's start. For example,
                                 ' 50 words puts the tag at byte offset 200.
-                                dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & CStr(values.Length * 4 + (WhatSHouldBeOffset - Map.Tags(k).MetaOffset)))
+                                dataWriter.WriteLine("Reflexive|" & CStr(j * 4) & "|" & CStr(values.Length * 4 + (PointerOffset - Map.Tags(k).MetaOffset)))
                                 ReDim Preserve tagInfos(tagInfos.Length)
                                 tagInfos(tagInfos.Length - 1).MetaOffset = values.Length * 4
                                 tagInfos(tagInfos.Length - 1).MetaSize = Map.Tags(k).MetaSize
                                 tagInfos(tagInfos.Length - 1).Filename = Map.Tags(k).Filename
                                 tagInfos(tagInfos.Length - 1).TagType = Map.Tags(k).TagType
                                 tagInfos(tagInfos.Length - 1).BuildID = k
-                                Dim SomethingIsrael As Integer = CInt(Map.Tags(k).MetaSize)
+                                Dim TagSize As Integer = CInt(Map.Tags(k).MetaSize)
                                 Dim m() As String
-                                ReadStringArray(Map.Tags(k).MetaOffset, SomethingIsrael / 4, m, reader)
+                                ReadStringArray(Map.Tags(k).MetaOffset, TagSize / 4, m, reader)
                                 values = ConcatStringArrays(values, m)
-                                m = Nothing
                                 m = Nothing
                                 'A new reflexive has been created so you don't really need to déjà vu!
                                 Exit For 'Doot! >_<

@@ -19,7 +19,7 @@ Imports System.Runtime.InteropServices.Marshal
 Imports System.IO.Directory
 Imports System.Globalization.CultureInfo
 Imports System.IO.Path
-Imports Eyefinder
+Imports TD.Eyefinder
 
 Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
@@ -38,8 +38,7 @@ Partial Public Class MainForm
         For i As Integer = 0 To recentTable.Rows.Count - 1
             RecentMenuItems(i) = New MenuItem
             RecentMenuItems(i).Index = i
-            Dim test As String = recentTable.Rows(i).Item(0)
-            RecentMenuItems(i).Text = test
+            RecentMenuItems(i).Text = recentTable.Rows(i).Item(0)
         Next
         ' Keeps File as the first top-level menu.
         GetFileMenu.Index = 0
@@ -107,9 +106,7 @@ Partial Public Class MainForm
         If value > Fix(value) Then value = Fix(value) + 1
 
         ' Returned boxed as a Double; callers multiply it and narrow the product back to Integer.
-        Dim result As Object = value
-
-        Return result
+        Return value
     End Function
 
     ''' <summary>
@@ -145,7 +142,7 @@ Partial Public Class MainForm
         Dim writer As New BinaryWriter(stream)
 
         ' Seek to the correct offset and write the new int
-        writer.BaseStream.Seek(offset, 1)
+        writer.BaseStream.Seek(offset, Current)
         ' BinaryWriter writes the Int32 little-endian, the same layout ReadInt32 read. With VB
         ' overflow checking, a sum outside the Int32 range throws here and nothing is written.
         writer.Write(value + amount)
@@ -187,7 +184,7 @@ Partial Public Class MainForm
         Dim writer As New BinaryWriter(stream)
 
         ' Seek to the correct offset
-        writer.BaseStream.Seek(offset, 0)
+        writer.BaseStream.Seek(offset, Begin)
         Dim index As Integer
         ' A count of zero or less writes no padding and puts the tail back where it was.
         For index = 0 To count - 1
@@ -215,7 +212,7 @@ Partial Public Class MainForm
         ' The caller opens and closes both.
         Dim data() As Byte = reader.ReadBytes(reader.BaseStream.Length - offset)
 
-        writer.BaseStream.Seek(offset, 0)
+        writer.BaseStream.Seek(offset, Begin)
         Dim index As Integer
         For index = 0 To count - 1
             writer.Write(Chr(0))

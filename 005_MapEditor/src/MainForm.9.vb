@@ -8,7 +8,6 @@ Partial Public Class MainForm
         Dim mapReader As New BinaryReader(fs)
 
         Sounds = New BspCollection
-        Sounds = Nothing
         Sounds.Count = tagIndex
         ' The bitmap reflexive's count and pointer sit 68 bytes into the tag's meta, and each
         ' bitmap entry is 116 bytes long.
@@ -34,118 +33,114 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' Reads the Header.Count entries of Header.Size bytes from Header.Offset into Sounds.Entries.
+    ''' Reads the Header.Count entries of Header.Size bytes from Header.Offset into bitmaps.Entries.
     ''' TagWriter reads the bitmap entries with it too.
     ''' </summary>
-    Public Shared Sub ReadBitmapEntries(ByVal mapReader As BinaryReader, ByRef Sounds As BspCollection)
-        Dim mapnumbitmaps As Integer
-        Dim sectioncount As Integer
+    Public Shared Sub ReadBitmapEntries(ByVal mapReader As BinaryReader, ByRef bitmaps As BspCollection)
+        Dim bitmapIndex As Integer
+        Dim chunkIndex As Integer
         Dim maplocation As UInt32
-        Dim mapinternalcount As Integer
+        Dim chunkCount As Integer
 
         ' ReDim takes an upper bound, so the array has Count + 1 slots, and only slots 0 to Count
         ' - 1 are filled below.
-        ReDim Sounds.Entries(Sounds.Header.Count)
-        For mapnumbitmaps = 0 To Sounds.Header.Count - 1
-            mapReader.BaseStream.Seek(Sounds.Header.Offset + Sounds.Header.Size * mapnumbitmaps, SeekOrigin.Begin)
-            Sounds.Entries(mapnumbitmaps).Name = New String(mapReader.ReadChars(4))
-            Sounds.Entries(mapnumbitmaps).PartCount = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).LodCount = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).ShaderCount = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).MarkerCount = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).Width = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).Height = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).Depth = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).Layers = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).Frames = mapReader.ReadInt16()
-            Sounds.Entries(mapnumbitmaps).Rate = mapReader.ReadInt16()
+        ReDim bitmaps.Entries(bitmaps.Header.Count)
+        For bitmapIndex = 0 To bitmaps.Header.Count - 1
+            mapReader.BaseStream.Seek(bitmaps.Header.Offset + bitmaps.Header.Size * bitmapIndex, SeekOrigin.Begin)
+            bitmaps.Entries(bitmapIndex).Name = New String(mapReader.ReadChars(4))
+            bitmaps.Entries(bitmapIndex).PartCount = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).LodCount = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).ShaderCount = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).MarkerCount = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).Width = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).Height = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).Depth = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).Layers = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).Frames = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).Rate = mapReader.ReadInt16()
             ' The name and ten shorts take 24 bytes, and skipping 4 more puts the reader at byte
             ' 28 of the entry, where the chunk offset list starts. ImportMapFolder and SaveMap use
             ' the same +28.
             mapReader.BaseStream.Seek(4, SeekOrigin.Current)
 
-            mapinternalcount = 0
+            chunkCount = 0
             maplocation = 0
             ' The offset list has no count. It ends at the first 0xFFFFFFFF value.
             Do Until maplocation = &HFFFFFFFFL
                 maplocation = mapReader.ReadUInt32
                 If maplocation = &HFFFFFFFFL Then Exit Do
-                mapinternalcount += 1
+                chunkCount += 1
 
-                ' The arrays grow to an upper bound of mapinternalcount, so they always hold one
+                ' The arrays grow to an upper bound of chunkCount, so they always hold one
                 ' slot past the last chunk read.
-                ReDim Preserve Sounds.Entries(mapnumbitmaps).Offsets(mapinternalcount)
-                ReDim Preserve Sounds.Entries(mapnumbitmaps).Sizes(mapinternalcount)
-                ReDim Preserve Sounds.Entries(mapnumbitmaps).Names(mapinternalcount)
-                ReDim Preserve Sounds.Entries(mapnumbitmaps).Indexes.DataPositions(mapinternalcount)
-                ReDim Preserve Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(mapinternalcount)
+                ReDim Preserve bitmaps.Entries(bitmapIndex).Offsets(chunkCount)
+                ReDim Preserve bitmaps.Entries(bitmapIndex).Sizes(chunkCount)
+                ReDim Preserve bitmaps.Entries(bitmapIndex).Names(chunkCount)
+                ReDim Preserve bitmaps.Entries(bitmapIndex).Indexes.DataPositions(chunkCount)
+                ReDim Preserve bitmaps.Entries(bitmapIndex).Indexes.RawPositions(chunkCount)
                 ' This is the file position of the offset just read. WriteBitmapOffsets uses it to
                 ' rewrite the offset in place.
-                Sounds.Entries(mapnumbitmaps).Indexes.DataPositions(mapinternalcount - 1) = mapReader.BaseStream.Position - 4
+                bitmaps.Entries(bitmapIndex).Indexes.DataPositions(chunkCount - 1) = mapReader.BaseStream.Position - 4
 
                 ' The top bits choose the source map, and bit 31 is tested first. For example,
                 ' 0x80001000 becomes offset 0x1000 in the shared map, and 0x40002000 becomes
                 ' 0x2000 in mainmenu.map.
                 If maplocation >= &H80000000L Then
                     maplocation -= &H80000000L
-                    Sounds.Entries(mapnumbitmaps).Names(mapinternalcount - 1) = "External Shared"
+                    bitmaps.Entries(bitmapIndex).Names(chunkCount - 1) = "External Shared"
                 ElseIf maplocation >= &H40000000L Then
                     maplocation -= &H40000000L
-                    Sounds.Entries(mapnumbitmaps).Names(mapinternalcount - 1) = "External Main Menu"
+                    bitmaps.Entries(bitmapIndex).Names(chunkCount - 1) = "External Main Menu"
                 Else
-                    Sounds.Entries(mapnumbitmaps).Names(mapinternalcount - 1) = "Internal"
+                    bitmaps.Entries(bitmapIndex).Names(chunkCount - 1) = "Internal"
                 End If
 
-                Sounds.Entries(mapnumbitmaps).Offsets(mapinternalcount - 1) = maplocation
+                bitmaps.Entries(bitmapIndex).Offsets(chunkCount - 1) = maplocation
             Loop
             ' Chunk sizes start at byte 52 of the entry, one Int32 per offset counted above, so
             ' each size lines up with its offset by index.
-            mapReader.BaseStream.Seek(Sounds.Header.Offset + Sounds.Header.Size * mapnumbitmaps + 52L, SeekOrigin.Begin)
-            For sectioncount = 0 To mapinternalcount - 1
-                Sounds.Entries(mapnumbitmaps).Indexes.RawPositions(sectioncount) = mapReader.BaseStream.Position
-                Sounds.Entries(mapnumbitmaps).Sizes(sectioncount) = mapReader.ReadInt32()
+            mapReader.BaseStream.Seek(bitmaps.Header.Offset + bitmaps.Header.Size * bitmapIndex + 52L, SeekOrigin.Begin)
+            For chunkIndex = 0 To chunkCount - 1
+                bitmaps.Entries(bitmapIndex).Indexes.RawPositions(chunkIndex) = mapReader.BaseStream.Position
+                bitmaps.Entries(bitmapIndex).Sizes(chunkIndex) = mapReader.ReadInt32()
             Next
-            Sounds.Entries(mapnumbitmaps).Columns = mapinternalcount
+            bitmaps.Entries(bitmapIndex).Columns = chunkCount
         Next
     End Sub
 
     Private Sub ReadBitmapChunks(ByVal fs As FileStream, ByVal mapReader As BinaryReader, ByVal refreshTree As Boolean)
-        Dim mapnumsubmaps As Integer
-        Dim ms As BinaryReader = Nothing
-        Dim mp As BinaryReader = Nothing
-        Dim me2 As BinaryReader = Nothing
-        Dim mapstring As String
-        Dim mapstring2 As String
-        Dim submapcount As Integer
+        Dim bitmapIndex As Integer
+        Dim singlePlayerSharedReader As BinaryReader = Nothing
+        Dim sharedReader As BinaryReader = Nothing
+        Dim mainMenuReader As BinaryReader = Nothing
+        Dim submapIndex As Integer
 
-        For mapnumsubmaps = 0 To Sounds.Header.Count - 1
-            ReDim Sounds.Entries(mapnumsubmaps).Blocks(Sounds.Entries(mapnumsubmaps).Columns)
+        For bitmapIndex = 0 To Sounds.Header.Count - 1
+            ReDim Sounds.Entries(bitmapIndex).Blocks(Sounds.Entries(bitmapIndex).Columns)
 
-            For submapcount = 0 To Sounds.Entries(mapnumsubmaps).Columns - 1
-                mapstring2 = Sounds.Entries(mapnumsubmaps).Names(submapcount)
-                Select Case mapstring2
+            For submapIndex = 0 To Sounds.Entries(bitmapIndex).Columns - 1
+                Select Case Sounds.Entries(bitmapIndex).Names(submapIndex)
                     Case "Internal"
-                        Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(mapReader, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
+                        Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(mapReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
 
                     Case "External Shared"
                         ' Only Campaign and Multiplayer maps are handled here. For any other map
                         ' type, a shared chunk's Bytes stay unset.
-                        mapstring = Map.MapType
-                        Select Case mapstring
+                        Select Case Map.MapType
                             Case "Campaign"
-                                ms = New BinaryReader(New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open))
-                                Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(ms, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
-                                ms.Close() : ms = Nothing
+                                singlePlayerSharedReader = New BinaryReader(New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open))
+                                Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(singlePlayerSharedReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                                singlePlayerSharedReader.Close() : singlePlayerSharedReader = Nothing
                             Case "Multiplayer"
-                                mp = New BinaryReader(New FileStream(Map.MapDir & "\shared.map", FileMode.Open))
-                                Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(mp, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
-                                mp.Close() : mp = Nothing
+                                sharedReader = New BinaryReader(New FileStream(Map.MapDir & "\shared.map", FileMode.Open))
+                                Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(sharedReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                                sharedReader.Close() : sharedReader = Nothing
                         End Select
 
                     Case "External Main Menu"
-                        me2 = New BinaryReader(New FileStream(Map.MapDir & "\mainmenu.map", FileMode.Open))
-                        Sounds.Entries(mapnumsubmaps).Blocks(submapcount).Bytes = ReadChunk(me2, Sounds.Entries(mapnumsubmaps).Offsets(submapcount), Sounds.Entries(mapnumsubmaps).Sizes(submapcount))
-                        me2.Close() : me2 = Nothing
+                        mainMenuReader = New BinaryReader(New FileStream(Map.MapDir & "\mainmenu.map", FileMode.Open))
+                        Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(mainMenuReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                        mainMenuReader.Close() : mainMenuReader = Nothing
                 End Select
             Next
         Next
@@ -289,9 +284,9 @@ Partial Public Class MainForm
     End Sub
 
     Public Sub WriteBitmapRaw(ByVal fileName As String, ByVal bitmapIndex As Integer, ByVal submapIndex As Short)
-        Dim mo As New BinaryWriter(New FileStream(fileName, FileMode.Create))
-        mo.Write(Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
-        mo.Close() : mo = Nothing
+        Dim writer As New BinaryWriter(New FileStream(fileName, FileMode.Create))
+        writer.Write(Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
+        writer.Close() : writer = Nothing
     End Sub
     ''' <summary>
     ''' The offsets of one bitmap are 4 bytes apart, starting at its first offset slot, and its
@@ -299,20 +294,20 @@ Partial Public Class MainForm
     ''' </summary>
     Public Sub WriteBitmapOffsets(ByVal bitmapIndex As Integer, ByVal submapIndex As Short, ByVal size As Integer, ByVal offset As Integer)
         Dim fs As New FileStream(Map.MapFile, FileMode.Open)
-        Dim mp As New BinaryWriter(fs)
+        Dim writer As New BinaryWriter(fs)
 
-        mp.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.DataPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
+        writer.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.DataPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
         ' An offset of 0 or -1 is written as 0xFFFFFFFF, which LoadBitmaps reads as the end of the
         ' offset list. A shared offset has the sign bit set and is written as it is.
         If offset > 0 Or offset < -1 Then
-            mp.Write(offset)
-        Else : mp.Write(CByte(255)) : mp.Write(CByte(255)) : mp.Write(CByte(255)) : mp.Write(CByte(255))
+            writer.Write(offset)
+        Else : writer.Write(CByte(255)) : writer.Write(CByte(255)) : writer.Write(CByte(255)) : writer.Write(CByte(255))
         End If
 
-        mp.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.RawPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
-        mp.Write(size)
-        mp.Close() : fs.Close()
-        mp = Nothing : fs = Nothing
+        writer.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.RawPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
+        writer.Write(size)
+        writer.Close() : fs.Close()
+        writer = Nothing : fs = Nothing
     End Sub
 
     ''' <summary>
@@ -320,27 +315,27 @@ Partial Public Class MainForm
     ''' fileName without its extension, as Bitmap[i][j].raw. SaveMap reads the same names back.
     ''' </summary>
     Public Sub ExportBitmaps(ByVal fileName As String, ByVal submaps As Boolean)
-        Dim bm As New BinaryReader(New FileStream(Map.MapFile, FileMode.Open))
+        Dim reader As New BinaryReader(New FileStream(Map.MapFile, FileMode.Open))
 
-        ExportTagData(Sounds.Count, fileName, bm, False)
+        ExportTagData(Sounds.Count, fileName, reader, False)
 
-        bm.Close() : bm = Nothing
+        reader.Close() : reader = Nothing
 
         ' Not applies to the whole comparison, so the raw files are written when submaps is False
         ' or when the first chunk of bitmap 0 is stored inside this map.
         If Not submaps = True Or Sounds.Entries(0).Names(0) = "Internal" Then
-            Dim spo As String = fileName.Substring(0, fileName.LastIndexOf("."))
+            Dim folder As String = fileName.Substring(0, fileName.LastIndexOf("."))
 
-            Dim mc As BinaryWriter
-            Dim bitmapcount As Integer
-            Dim submapcount As Integer
+            Dim writer As BinaryWriter
+            Dim bitmapIndex As Integer
+            Dim submapIndex As Integer
 
-            If Not Directory.Exists(spo) Then Directory.CreateDirectory(spo)
-            For bitmapcount = 0 To Sounds.Header.Count - 1
-                For submapcount = 0 To Sounds.Entries(bitmapcount).Columns - 1
-                    mc = New BinaryWriter(New FileStream(spo & "\Bitmap[" & bitmapcount.ToString & "][" & submapcount.ToString & "].raw", FileMode.Create))
-                    mc.Write(Sounds.Entries(bitmapcount).Blocks(submapcount).Bytes)
-                    mc.Close() : mc = Nothing
+            If Not Directory.Exists(folder) Then Directory.CreateDirectory(folder)
+            For bitmapIndex = 0 To Sounds.Header.Count - 1
+                For submapIndex = 0 To Sounds.Entries(bitmapIndex).Columns - 1
+                    writer = New BinaryWriter(New FileStream(folder & "\Bitmap[" & bitmapIndex.ToString & "][" & submapIndex.ToString & "].raw", FileMode.Create))
+                    writer.Write(Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
+                    writer.Close() : writer = Nothing
                 Next
             Next
         End If
@@ -352,18 +347,18 @@ Partial Public Class MainForm
     ''' step.
     ''' </summary>
     Public Sub ImportMapFolder(ByVal fileName As String)
-        Dim foruncompressed As Integer
+        Dim fileIndex As Integer
         Dim walker As Integer
-        Dim uncompressedbitmaps As Integer
-        Dim subuncompressedbitmaps As Integer
-        Dim seclocation As Integer
+        Dim bitmapIndex As Integer
+        Dim placedCount As Integer
+        Dim slotIndex As Integer
         Dim br As BinaryReader
         Dim bw As BinaryWriter
 
-        Dim compresseddirectory As String = fileName.Substring(0, fileName.LastIndexOf("."))
-        Dim filesinfolder() As String = Directory.GetFiles(compresseddirectory)
+        Dim folder As String = fileName.Substring(0, fileName.LastIndexOf("."))
+        Dim filesinfolder() As String = Directory.GetFiles(folder)
         Dim dataStream As FileStream
-        Dim readinteger As Integer
+        Dim slotValue As Integer
 
         ' Each file lands where the previous one ended, and fileoffsets records where each file
         ' was placed.
@@ -371,28 +366,28 @@ Partial Public Class MainForm
 
         Dim fileoffsets(filesinfolder.Length - 1) As Integer
 
-        For foruncompressed = 0 To filesinfolder.Length - 1
-            AdjustInt32AtOffset(Map.MapFile, 8L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
-            AdjustInt32AtOffset(Map.MapFile, 16L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+        For fileIndex = 0 To filesinfolder.Length - 1
+            AdjustInt32AtOffset(Map.MapFile, 8L, AlignTo512(CInt(FileLen(filesinfolder(fileIndex)))))
+            AdjustInt32AtOffset(Map.MapFile, 16L, AlignTo512(CInt(FileLen(filesinfolder(fileIndex)))))
             ' When the string table is found shifted, two more header fields are grown by the same
             ' amount.
             Select Case IsStringTableShifted()
                 Case True
-                    AdjustInt32AtOffset(Map.MapFile, 708L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
-                    AdjustInt32AtOffset(Map.MapFile, 368L, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+                    AdjustInt32AtOffset(Map.MapFile, 708L, AlignTo512(CInt(FileLen(filesinfolder(fileIndex)))))
+                    AdjustInt32AtOffset(Map.MapFile, 368L, AlignTo512(CInt(FileLen(filesinfolder(fileIndex)))))
                 Case False
             End Select
-            InsertPaddingAtOffset(Map.MapFile, nextoffset, AlignTo512(CInt(FileLen(filesinfolder(foruncompressed)))))
+            InsertPaddingAtOffset(Map.MapFile, nextoffset, AlignTo512(CInt(FileLen(filesinfolder(fileIndex)))))
 
             bw = New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
-            br = New BinaryReader(New FileStream(filesinfolder(foruncompressed), FileMode.Open))
+            br = New BinaryReader(New FileStream(filesinfolder(fileIndex), FileMode.Open))
             bw.BaseStream.Seek(nextoffset, SeekOrigin.Begin)
             bw.Write(br.ReadBytes(CInt(br.BaseStream.Length)))
             bw.Close() : bw = Nothing
             br.Close() : br = Nothing
 
-            fileoffsets(foruncompressed) = nextoffset
-            nextoffset += AlignTo512(CInt(FileLen(filesinfolder(foruncompressed))))
+            fileoffsets(fileIndex) = nextoffset
+            nextoffset += AlignTo512(CInt(FileLen(filesinfolder(fileIndex))))
         Next
 
         dataStream = New FileStream(fileName, FileMode.Open)
@@ -400,37 +395,37 @@ Partial Public Class MainForm
         bw = New BinaryWriter(dataStream)
 
         Dim sr As StreamReader = New StreamReader(fileName & ".data")
-        Dim s() As String = Split(sr.ReadLine, "|")
+        Dim parts() As String = Split(sr.ReadLine, "|")
 
         ' The .data lines are pipe-separated as type|offset|position|count. The scan stops at the
         ' bitmap reflexive at 72 or the structure at 68.
-        Do Until s(1) = "72" And s(0) = "Reflexive" Or s(1) = "68" And s(0) = "Structure"
-            s = Split(sr.ReadLine, "|")
+        Do Until parts(1) = "72" And parts(0) = "Reflexive" Or parts(1) = "68" And parts(0) = "Structure"
+            parts = Split(sr.ReadLine, "|")
         Loop
-        Dim offsettobitmapblock As Integer = s(2)
-        Dim countofbitmapelement As Integer = CInt(s(3))
+        Dim offsettobitmapblock As Integer = parts(2)
+        Dim countofbitmapelement As Integer = CInt(parts(3))
 
-        seclocation = 0
-        uncompressedbitmaps = 0
-        subuncompressedbitmaps = 0
-        readinteger = 0
+        slotIndex = 0
+        bitmapIndex = 0
+        placedCount = 0
+        slotValue = 0
         For walker = 0 To fileoffsets.Length - 1
             ' The slot address is block start + 28 + 116 per bitmap + 4 per chunk slot.
-            br.BaseStream.Seek(offsettobitmapblock + 28 + (116 * uncompressedbitmaps) + (4 * seclocation), SeekOrigin.Begin)
-            readinteger = br.ReadInt32
-            ' A -1 slot ends one bitmap's list. Setting seclocation to -1 means the increment
+            br.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmapIndex) + (4 * slotIndex), SeekOrigin.Begin)
+            slotValue = br.ReadInt32
+            ' A -1 slot ends one bitmap's list. Setting slotIndex to -1 means the increment
             ' below restarts at slot 0 of the next bitmap; the pass places no file, so it is
             ' taken again.
-            If readinteger = -1 Then
-                seclocation = -1
-                uncompressedbitmaps += 1
+            If slotValue = -1 Then
+                slotIndex = -1
+                bitmapIndex += 1
                 walker -= 1
             Else
-                bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * uncompressedbitmaps) + (4 * seclocation), SeekOrigin.Begin)
-                bw.Write(fileoffsets(subuncompressedbitmaps))
-                subuncompressedbitmaps += 1
+                bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmapIndex) + (4 * slotIndex), SeekOrigin.Begin)
+                bw.Write(fileoffsets(placedCount))
+                placedCount += 1
             End If
-            seclocation += 1
+            slotIndex += 1
         Next
 
         sr.Close()
@@ -483,11 +478,11 @@ Partial Public Class MainForm
 
         For bitmaploop As Integer = 0 To bitmapcount - 1
             bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmaploop), SeekOrigin.Begin)
-            Dim writer As Short
+            Dim fillIndex As Short
 
             ' The 24 bytes of 0xFF fill all six offset slots, so any slot not written below reads
             ' as the list terminator.
-            For writer = 1 To 24
+            For fillIndex = 1 To 24
                 bw.Write(CByte(255))
             Next
 
@@ -525,8 +520,8 @@ Partial Public Class MainForm
                     UpdateFileSize()
                 Next
             Else
-                For submapcount As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
-                    InjectChunkData(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & submapcount.ToString & "].raw", bitmapindex, submapcount)
+                For submapIndex As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
+                    InjectChunkData(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & submapIndex.ToString & "].raw", bitmapindex, submapIndex)
                 Next
             End If
         Next
@@ -536,7 +531,7 @@ Partial Public Class MainForm
         WriteMetadataToMap(Sounds.Count, fileName, False)
 
         ' The tag text is saved here because LoadMap and the tree selection below replace it.
-        Dim oldmtxt As String = GetTagTextBox().Text
+        Dim savedTagText As String = GetTagTextBox().Text
 
         LoadBitmaps(Sounds.Count, True)
 
@@ -544,7 +539,7 @@ Partial Public Class MainForm
             LoadMap(Map.MapFile, False)
 
             GetTagTree().SelectedNode = Map.Tags(Sounds.Count).Node
-            GetTagTextBox().Text = oldmtxt
+            GetTagTextBox().Text = savedTagText
         End If
     End Sub
 
@@ -556,7 +551,7 @@ Partial Public Class MainForm
         Dim fs As New FileStream(Map.MapFile, FileMode.Open)
         Dim br As New BinaryReader(fs)
         Dim bw As New BinaryWriter(fs)
-        Dim ted As Byte
+        Dim byteValue As Byte
 
         For Each bitmapsub As BitmapEntry In Sounds.Entries
             Dim l As Integer
@@ -568,12 +563,12 @@ Partial Public Class MainForm
                     ' The reader and writer share one stream, so the position is set again before
                     ' both the read and the write.
                     br.BaseStream.Seek(bitmapsub.Offsets(l) + m, SeekOrigin.Begin)
-                    ted = br.ReadByte
+                    byteValue = br.ReadByte
                     bw.BaseStream.Seek(bitmapsub.Offsets(l) + m, SeekOrigin.Begin)
                     ' Exactly one of the three tests is true, so each position is written once.
-                    If ted + (127 - level) <= 0 Then bw.Write(CByte(0))
-                    If ted + (127 - level) >= 255 Then bw.Write(CByte(255))
-                    If ted + (127 - level) > 0 And ted + (127 - level) < 255 Then bw.Write(CByte(ted + (127 - level)))
+                    If byteValue + (127 - level) <= 0 Then bw.Write(CByte(0))
+                    If byteValue + (127 - level) >= 255 Then bw.Write(CByte(255))
+                    If byteValue + (127 - level) > 0 And byteValue + (127 - level) < 255 Then bw.Write(CByte(byteValue + (127 - level)))
                 Next
             Next
         Next
