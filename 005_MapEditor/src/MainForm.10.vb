@@ -8,7 +8,7 @@ Partial Public Class MainForm
     Private Sub ExportTexture(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveTexture.Click
         'Simple texture chunk saving method.
 
-        Dim Stuff As New TagWriter
+        Dim Bitmap As New TagWriter
         ' Declared as Object so the cleanup below can call Close late-bound. An exception from any
         ' Close skips the closes after it.
         Dim MapStream As Object = New Object()
@@ -33,8 +33,8 @@ Partial Public Class MainForm
             If GetSaveDialog().ShowDialog = DialogResult.OK Then
                 Using Writer As New BinaryWriter(New FileStream(GetSaveDialog().FileName, IO.FileMode.Create))
 
-                    Stuff.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
-                    Stuff.ExtractTextureChunk(Writer, SelectedParentTag)
+                    Bitmap.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
+                    Bitmap.ExtractTextureChunk(Writer, SelectedParentTag)
 
                 End Using
             End If
@@ -54,14 +54,14 @@ Partial Public Class MainForm
         Catch
         End Try
 
-        Stuff = Nothing
+        Bitmap = Nothing
 
     End Sub
 
     Private Sub ImportTexture(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInjectTexture.Click
         'Simple texture chunk injection method.
 
-        Dim Stuff As New TagWriter
+        Dim Bitmap As New TagWriter
         Dim MapStream As Object = New Object()
         Dim SharedMap As Object = New Object()
         Dim MainMenuMap As Object = New Object()
@@ -81,26 +81,26 @@ Partial Public Class MainForm
             If GetOpenDialog().ShowDialog = DialogResult.OK Then
                 Dim Reader As New BinaryReader(New FileStream(GetOpenDialog().FileName, IO.FileMode.Open))
 
-                Stuff.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
+                Bitmap.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
 
                 ' The chunk's location decides which stream receives the data. The checks run in
                 ' this order, and Map.MapFile is used when none match.
-                If Stuff.TextureData.Chunks(SelectedParentTag).IsInShared() Then
+                If Bitmap.TextureData.Chunks(SelectedParentTag).IsInShared() Then
                     Writer = New BinaryWriter(SharedMap)
                     Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
-                    Stuff.InjectTextureChunk(Reader, Writer, SelectedParentTag)
-                ElseIf Stuff.TextureData.Chunks(SelectedParentTag).IsInSinglePlayerShared() Then
+                    Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
+                ElseIf Bitmap.TextureData.Chunks(SelectedParentTag).IsInSinglePlayerShared() Then
                     Writer = New BinaryWriter(SinglePlayerSharedMap)
                     Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
-                    Stuff.InjectTextureChunk(Reader, Writer, SelectedParentTag)
-                ElseIf Stuff.TextureData.Chunks(SelectedParentTag).IsInMainMenu() Then
+                    Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
+                ElseIf Bitmap.TextureData.Chunks(SelectedParentTag).IsInMainMenu() Then
                     Writer = New BinaryWriter(MainMenuMap)
                     Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
-                    Stuff.InjectTextureChunk(Reader, Writer, SelectedParentTag)
+                    Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
                 Else
                     Writer = New BinaryWriter(MapStream)
                     Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
-                    Stuff.InjectTextureChunk(Reader, Writer, SelectedParentTag)
+                    Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
                 End If
 
                 Reader.Close()
@@ -127,7 +127,7 @@ Partial Public Class MainForm
         Catch
         End Try
 
-        Stuff = Nothing
+        Bitmap = Nothing
 
     End Sub
 
@@ -184,11 +184,11 @@ Partial Public Class MainForm
     ''' function returns 0. The return value is the length of the source file, not the number of
     ''' bytes written.
     ''' </summary>
-    Public Function InjectChunkData(ByVal OutputPath As String, ByVal BlockIndex As Integer, ByVal PermutationIndex As Short) As Long
+    Public Function InjectChunkData(ByVal SourcePath As String, ByVal BlockIndex As Integer, ByVal PermutationIndex As Short) As Long
 
         If Sounds.Entries(BlockIndex).Names(PermutationIndex) = "Internal" Then
             Dim MapInject As New FileStream(Map.MapFile, FileMode.Open)
-            Dim MapExtract As New FileStream(OutputPath, FileMode.Open)
+            Dim MapExtract As New FileStream(SourcePath, FileMode.Open)
             Dim Reader As New BinaryReader(MapExtract)
             Dim Writer As New BinaryWriter(MapInject)
 
@@ -211,41 +211,37 @@ Partial Public Class MainForm
         End If
     End Function
 
-    Public Sub LoadMapInfo(ByVal BlockPosition As Integer, Optional ByVal SmartLoad As Boolean = True)
+    Public Sub LoadMapInfo(ByVal TagIndex As Integer, Optional ByVal SmartLoad As Boolean = True)
         Dim Reader As BinaryReader
         Dim SoundBlock As Functions.Functions.Reflexive
         Dim MapStream As FileStream
-        Dim ThirdReflexive As Functions.Functions.Reflexive
+        Dim SoundChunk As Functions.Functions.Reflexive
         Dim SoundPermutation As Functions.Functions.Reflexive
 
-        Dim temp2 As Long
-        Dim temp As Short
+        Dim StoredOffset As Long
+        Dim ChunkIndex As Short
         Dim PermutationCounter As Short
-        Dim temp4 As UShort
-        Dim temp3 As UInteger
 
-        Dim TempTagInfo As ExportOptions
         ' The chunk tree is emptied while it still matches CurrentTagInfo: under Mono, Clear moves
         ' the selection and raises AfterSelect, which sets SelectedChunk and shows that chunk.
         If SmartLoad = True Then GetFolderTree().Nodes.Clear()
         CurrentTagInfo = Nothing
-        CurrentTagInfo = TempTagInfo
         MapStream = New FileStream(Map.MapFile, FileMode.Open)
         Reader = New BinaryReader(MapStream)
 
         SoundBlock.Size = 12
         ' The three reflexives are always read from the last tag's meta, at +32, +40 and +64,
-        ' whatever BlockPosition is. Only the header read at BlockPosition changes between calls.
+        ' whatever TagIndex is. Only the header read at TagIndex changes between calls.
         SoundBlock.Location = Map.Tags(Map.TagCount - 1).MetaOffset + 32
         SoundPermutation.Size = 16
         SoundPermutation.Location = Map.Tags(Map.TagCount - 1).MetaOffset + 40
-        ThirdReflexive.Size = 12
-        ThirdReflexive.Location = Map.Tags(Map.TagCount - 1).MetaOffset + 64
+        SoundChunk.Size = 12
+        SoundChunk.Location = Map.Tags(Map.TagCount - 1).MetaOffset + 64
 
 
         ' This header is 20 bytes: 4 + 1 + 1 + 1 + 1 + 2 + 1 + 1 + 4 + 4. Index, at byte 8, picks
         ' the entry in SoundBlock below.
-        Reader.BaseStream.Seek(Map.Tags(BlockPosition).MetaOffset, IO.SeekOrigin.Begin)
+        Reader.BaseStream.Seek(Map.Tags(TagIndex).MetaOffset, IO.SeekOrigin.Begin)
         CurrentTagInfo.Id = Reader.ReadInt32
         CurrentTagInfo.Flags = Reader.ReadByte
         CurrentTagInfo.Type = Reader.ReadByte
@@ -267,9 +263,9 @@ Partial Public Class MainForm
         SoundPermutation.Count = Reader.ReadInt32
         SoundPermutation.Offset = Reader.ReadInt32 - Map.MapMagic
 
-        Reader.BaseStream.Seek(ThirdReflexive.Location, IO.SeekOrigin.Begin)
-        ThirdReflexive.Count = Reader.ReadInt32
-        ThirdReflexive.Offset = Reader.ReadInt32 - Map.MapMagic
+        Reader.BaseStream.Seek(SoundChunk.Location, IO.SeekOrigin.Begin)
+        SoundChunk.Count = Reader.ReadInt32
+        SoundChunk.Offset = Reader.ReadInt32 - Map.MapMagic
 
 
         ' Entries are 12 bytes, with Start and Length 8 bytes in. With Index 2, the read starts at
@@ -291,33 +287,31 @@ Partial Public Class MainForm
         ReDim CurrentTagInfo.Range.Values(CurrentTagInfo.Range.Max)
 
 
-        For temp = 0 To CurrentTagInfo.Range.Max - 1
+        For ChunkIndex = 0 To CurrentTagInfo.Range.Max - 1
             ' Entries are 12 bytes each, starting at entry Min: a 4-byte offset followed by a
-            ' 2-byte length. With Min 3 and temp 2, the entry sits at ThirdReflexive.Offset + 36 +
+            ' 2-byte length. With Min 3 and ChunkIndex 2, the entry sits at SoundChunk.Offset + 36 +
             ' 24.
-            CurrentTagInfo.Range.Values(temp) = ThirdReflexive.Offset + (ThirdReflexive.Size * CurrentTagInfo.Range.Min) + (temp * 12)
-            Reader.BaseStream.Seek(CurrentTagInfo.Range.Values(temp), IO.SeekOrigin.Begin)
-            temp3 = Reader.ReadUInt32
+            CurrentTagInfo.Range.Values(ChunkIndex) = SoundChunk.Offset + (SoundChunk.Size * CurrentTagInfo.Range.Min) + (ChunkIndex * 12)
+            Reader.BaseStream.Seek(CurrentTagInfo.Range.Values(ChunkIndex), IO.SeekOrigin.Begin)
             ' Reading as UInt32 and widening into a Long keeps values at or above &h80000000
             ' positive, so the range tests below work. Read as a signed Int32, such a value would
             ' be negative and fall through to Internal.
-            temp2 = temp3.ToString
+            StoredOffset = Reader.ReadUInt32
 
-            temp4 = Reader.ReadUInt16
-            CurrentTagInfo.Part.Indices(temp) = temp4.ToString
+            CurrentTagInfo.Part.Indices(ChunkIndex) = Reader.ReadUInt16
 
             ' The top bits of the stored value select the file: &h80000000 and up is External
             ' Shared, &h40000000 and up is External Main Menu, and anything lower is Internal. The
             ' flag is subtracted, so &h80001000 gives offset &h1000. Material is overwritten for
             ' every chunk, so after the loop it holds the last chunk's location.
-            If temp2 >= CLng("&h80000000") Then
-                CurrentTagInfo.Part.Offsets(temp) = temp2 - CLng("&h80000000")
+            If StoredOffset >= &H80000000L Then
+                CurrentTagInfo.Part.Offsets(ChunkIndex) = StoredOffset - &H80000000L
                 CurrentTagInfo.Part.Material = "External Shared"
-            ElseIf temp2 >= CLng("&h40000000") Then
-                CurrentTagInfo.Part.Offsets(temp) = temp2 - CLng("&h40000000")
+            ElseIf StoredOffset >= &H40000000L Then
+                CurrentTagInfo.Part.Offsets(ChunkIndex) = StoredOffset - &H40000000L
                 CurrentTagInfo.Part.Material = "External Main Menu"
             Else
-                CurrentTagInfo.Part.Offsets(temp) = temp2
+                CurrentTagInfo.Part.Offsets(ChunkIndex) = StoredOffset
                 CurrentTagInfo.Part.Material = "Internal"
             End If
         Next
@@ -418,7 +412,7 @@ Partial Public Class MainForm
             Case Is = "Internal"
                 Dim Reader As BinaryReader
                 Dim MapExtract As New FileStream(Map.MapFile, FileMode.Open)
-                Dim SoundBlockData As WaveHeaderWriter
+                Dim WaveHeader As WaveHeaderWriter
                 Reader = New BinaryReader(MapExtract)
 
                 'RIFF Stuff
@@ -427,8 +421,8 @@ Partial Public Class MainForm
                 ' The wave header goes before the data and is sized from this one chunk's length,
                 ' always at 44100.
                 If MakeRiffWave = True Then
-                    SoundBlockData.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
-                    SoundBlockData.WriteHeader(Writer)
+                    WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                    WaveHeader.WriteHeader(Writer)
                 End If
                 Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
 
@@ -445,13 +439,13 @@ Partial Public Class MainForm
                     Case Is = "Campaign"
                         Dim Reader As BinaryReader
                         Dim MapStream As New FileStream(Map.MapDir & "\" & "single_player_shared.map", FileMode.Open)
-                        Dim SoundBlockData As WaveHeaderWriter
+                        Dim WaveHeader As WaveHeaderWriter
                         Reader = New BinaryReader(MapStream)
 
                         Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
                         If MakeRiffWave = True Then
-                            SoundBlockData.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
-                            SoundBlockData.WriteHeader(Writer)
+                            WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                            WaveHeader.WriteHeader(Writer)
                         End If
                         Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
 
@@ -463,13 +457,13 @@ Partial Public Class MainForm
                     Case Is = "Multiplayer"
                         Dim Reader As BinaryReader
                         Dim MapStream As New FileStream(Map.MapDir & "\" & "shared.map", FileMode.Open)
-                        Dim SoundBlockData As WaveHeaderWriter
+                        Dim WaveHeader As WaveHeaderWriter
                         Reader = New BinaryReader(MapStream)
 
                         Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
                         If MakeRiffWave = True Then
-                            SoundBlockData.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
-                            SoundBlockData.WriteHeader(Writer)
+                            WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                            WaveHeader.WriteHeader(Writer)
                         End If
                         Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
 
@@ -483,13 +477,13 @@ Partial Public Class MainForm
             Case Is = "External Main Menu"
                 Dim Reader As BinaryReader
                 Dim MapStream As New FileStream(Map.MapDir & "\" & "mainmenu.map", FileMode.Open)
-                Dim SoundBlockData As WaveHeaderWriter
+                Dim WaveHeader As WaveHeaderWriter
                 Reader = New BinaryReader(MapStream)
 
                 Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
                 If MakeRiffWave = True Then
-                    SoundBlockData.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
-                    SoundBlockData.WriteHeader(Writer)
+                    WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                    WaveHeader.WriteHeader(Writer)
                 End If
                 Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
 
@@ -541,15 +535,15 @@ Partial Public Class MainForm
                 If SoundFile() = "" Then Exit Select
                 Dim Reader As BinaryReader
                 Dim MapExtract As New FileStream(SoundFile(), FileMode.Open)
-                Dim SoundBlockData As WaveHeaderWriter
+                Dim WaveHeader As WaveHeaderWriter
                 Dim SoundCounter As Short
                 Reader = New BinaryReader(MapExtract)
 
                 If MakeRiffWave = True Then
                     ' One header covers every chunk, so its size is PartSize rather than a single
                     ' chunk's length.
-                    SoundBlockData.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.Flags, 44100)
-                    SoundBlockData.WriteHeader(Writer)
+                    WaveHeader.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.Flags, 44100)
+                    WaveHeader.WriteHeader(Writer)
                 End If
 
                 For SoundCounter = 0 To CurrentTagInfo.Range.Max - 1
@@ -574,12 +568,12 @@ Partial Public Class MainForm
 
     End Sub
 
-    Public Sub InjectChunk(ByVal OutputPath As String, ByVal BlockIndex As Integer)
+    Public Sub InjectChunk(ByVal SourcePath As String, ByVal BlockIndex As Integer)
         Dim Reader As BinaryReader
         Dim Writer As BinaryWriter
         Dim FileLength As Long
         Dim RIFFString As String
-        Dim SoundBlockStream As New FileStream(OutputPath, FileMode.Open)
+        Dim SoundBlockStream As New FileStream(SourcePath, FileMode.Open)
         Dim MapStream As New FileStream(SoundFile(), FileMode.Open)
         Reader = New BinaryReader(SoundBlockStream)
         Writer = New BinaryWriter(MapStream)

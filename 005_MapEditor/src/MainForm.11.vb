@@ -56,8 +56,8 @@ Partial Public Class MainForm
         MapStream = Nothing
     End Sub
 
-    Public Sub ExportSoundList(ByVal val As String)
-        Dim writer As New System.IO.StreamWriter(val)
+    Public Sub ExportSoundList(ByVal OutputPath As String)
+        Dim writer As New System.IO.StreamWriter(OutputPath)
 
         Dim ChunkLen As Integer
         Dim i As Short
@@ -75,15 +75,15 @@ Partial Public Class MainForm
 
 #Region "Model Import/Export"
 
-    Public Sub InjectModels(ByVal SourceFolder As String)
+    Public Sub InjectModels(ByVal MetaPath As String)
         ' Models are taken from a folder named like the source file without its extension, as
         ' model[i].raw.
-        Dim SubFolder As String = SourceFolder.Substring(0, SourceFolder.LastIndexOf("."))
+        Dim SubFolder As String = MetaPath.Substring(0, MetaPath.LastIndexOf("."))
         Dim MapReader As System.IO.BinaryReader
         Dim MapWriter As System.IO.BinaryWriter
         Dim MapStream As System.IO.FileStream
 
-        Dim DataReader As New IO.StreamReader(SourceFolder & ".data")
+        Dim DataReader As New IO.StreamReader(MetaPath & ".data")
         Dim data() As String
         Dim ModelCount As Integer = 0
         Dim ReflexivePointer As Integer
@@ -118,7 +118,7 @@ Partial Public Class MainForm
         MapReader = New System.IO.BinaryReader(MapStream)
         MapWriter = New System.IO.BinaryWriter(MapStream)
 
-        Dim newWriter As System.IO.BinaryWriter = New System.IO.BinaryWriter(New System.IO.FileStream(SourceFolder, System.IO.FileMode.Open))
+        Dim MetaWriter As System.IO.BinaryWriter = New System.IO.BinaryWriter(New System.IO.FileStream(MetaPath, System.IO.FileMode.Open))
         Dim i As Integer
 
         'Start injecting the Submodels
@@ -138,9 +138,9 @@ Partial Public Class MainForm
 
             ' Source entries are 92 bytes apart. Byte 56 of each gets the model's new map offset,
             ' followed by its length.
-            newWriter.BaseStream.Seek(56 + ReflexivePointer + (92 * i), SeekOrigin.Begin)
-            newWriter.Write(insertPoint)
-            newWriter.Write(CInt(ModelStream.BaseStream.Length))
+            MetaWriter.BaseStream.Seek(56 + ReflexivePointer + (92 * i), SeekOrigin.Begin)
+            MetaWriter.Write(insertPoint)
+            MetaWriter.Write(CInt(ModelStream.BaseStream.Length))
 
             insertPoint = insertPoint + DifferenceSize
             TotalChange = TotalChange + DifferenceSize
@@ -153,8 +153,8 @@ Partial Public Class MainForm
         MapWriter.BaseStream.Seek(&H8, SeekOrigin.Begin)
         MapWriter.Write(CInt(MapWriter.BaseStream.Length))
 
-        newWriter.Close()
-        newWriter = Nothing
+        MetaWriter.Close()
+        MetaWriter = Nothing
         MapReader.Close()
         MapReader = Nothing
         MapWriter.Close()
@@ -167,16 +167,15 @@ Partial Public Class MainForm
         Call Map.Load()
     End Sub
 
-    Public Sub LoadModelTable(ByVal TagID As Integer)
+    Public Sub LoadModelTable(ByVal TagIndex As Integer)
         Dim s As New System.IO.FileStream(Map.MapFile, FileMode.Open)
         Dim r As New System.IO.BinaryReader(s)
-        CurrentMetaInfo = New MetaInfo
         CurrentMetaInfo = Nothing
 
-        CurrentMetaInfo.Count = TagID
+        CurrentMetaInfo.Count = TagIndex
 
         CurrentMetaInfo.Header.Size = 92
-        CurrentMetaInfo.Header.Location = Map.Tags(TagID).MetaOffset + 36
+        CurrentMetaInfo.Header.Location = Map.Tags(TagIndex).MetaOffset + 36
         r.BaseStream.Seek(CurrentMetaInfo.Header.Location, IO.SeekOrigin.Begin)
         CurrentMetaInfo.Header.Count = r.ReadInt32
         ' Map pointers hold memory addresses; subtracting MapMagic turns them into file offsets.
@@ -201,7 +200,7 @@ Partial Public Class MainForm
             r.BaseStream.Seek(CurrentMetaInfo.Images(i).Flags, IO.SeekOrigin.Begin)
             ' Read as unsigned so a value with the high bit set stays positive for the flag tests
             ' below.
-            CurrentMetaInfo.Images(i).Timestamp = r.ReadUInt32.ToString
+            CurrentMetaInfo.Images(i).Timestamp = r.ReadUInt32
             CurrentMetaInfo.Images(i).Id = r.ReadInt32
 
             ' The top bits of Timestamp are kind flags. They are stripped so the rest is a file
@@ -253,11 +252,11 @@ Partial Public Class MainForm
         Return r.ReadBytes(count)
     End Function
 
-    Public Sub ExportModels(ByVal val As String)
+    Public Sub ExportModels(ByVal OutputFolder As String)
         Dim w As System.IO.BinaryWriter
         Try
             For i As Integer = 0 To (CurrentMetaInfo.Header.Count - 1)
-                w = New IO.BinaryWriter(New IO.FileStream(val & "\Model[" & i.ToString & "].raw", IO.FileMode.Create))
+                w = New IO.BinaryWriter(New IO.FileStream(OutputFolder & "\Model[" & i.ToString & "].raw", IO.FileMode.Create))
                 w.Write(CurrentMetaInfo.Images(i).Pixels)
                 w.Close()
                 w = Nothing
@@ -268,23 +267,22 @@ Partial Public Class MainForm
             w = Nothing
             ' On any failure the whole output folder is deleted, including models already written
             ' and anything else in it, and the user is told why.
-            If IO.Directory.Exists(val) Then IO.Directory.Delete(val, True)
+            If IO.Directory.Exists(OutputFolder) Then IO.Directory.Delete(OutputFolder, True)
             MsgBox("The models could not be saved: " & ex.Message, MsgBoxStyle.Critical, "Save Model")
         Finally
             w = Nothing
         End Try
     End Sub
 
-    Public Sub SaveModelTable(ByVal SourceFolder As String)
-        Dim SourceStream As System.IO.FileStream = New System.IO.FileStream(SourceFolder, System.IO.FileMode.Open)
+    Public Sub SaveModelTable(ByVal MetaPath As String)
+        Dim SourceStream As System.IO.FileStream = New System.IO.FileStream(MetaPath, System.IO.FileMode.Open)
         Dim Reader As System.IO.BinaryReader = New System.IO.BinaryReader(SourceStream)
         Dim Writer As System.IO.BinaryWriter = New System.IO.BinaryWriter(SourceStream)
-        Dim Reader2 As System.IO.StreamReader = New IO.StreamReader(SourceFolder & ".data")
-        Dim Chunks() As Object
+        Dim DataReader As System.IO.StreamReader = New IO.StreamReader(MetaPath & ".data")
+        Dim Fields() As Object
         Dim ReflexivePoint As Integer
         Dim SubmodelCount As Integer
         Dim i As Integer
-        Dim BooleanInjecting As Boolean = False
         'OK so first we gotta check the model count
         Reader.BaseStream.Seek(36, SeekOrigin.Begin)
         SubmodelCount = Reader.ReadInt32
@@ -298,16 +296,16 @@ Partial Public Class MainForm
         End If
 
         'Get the data
-        Dim Data As MetaInfo = ImportModels(SourceFolder.Substring(0, SourceFolder.LastIndexOf(".")), SubmodelCount)
+        Dim Data As MetaInfo = ImportModels(MetaPath.Substring(0, MetaPath.LastIndexOf(".")), SubmodelCount)
 
         'Find the submodel
-        Chunks = Split(Reader2.ReadLine, "|")
+        Fields = Split(DataReader.ReadLine, "|")
         ' Either marker gives the table pointer (field 2), as in InjectModels.
-        While Not (Chunks(1) = "40" And Chunks(0) = "Reflexive") And Not (Chunks(1) = "36" And Chunks(0) = "Structure")
-            Chunks = Split(Reader2.ReadLine, "|")
+        While Not (Fields(1) = "40" And Fields(0) = "Reflexive") And Not (Fields(1) = "36" And Fields(0) = "Structure")
+            Fields = Split(DataReader.ReadLine, "|")
         End While
-        ReflexivePoint = Chunks(2)
-        Chunks = Nothing
+        ReflexivePoint = Fields(2)
+        Fields = Nothing
 
         'Now let's go ahead and write the information
         For i = 0 To (Data.Header.Count - 1)
@@ -318,41 +316,37 @@ Partial Public Class MainForm
             Writer.Write(Data.Images(i).Id)
         Next i
 
-        BooleanInjecting = True
-
         Writer.Close()
         Reader.Close()
         SourceStream.Close()
-        Reader2.Close()
+        DataReader.Close()
 
         Writer = Nothing
         Reader = Nothing
         SourceStream = Nothing
-        Reader2 = Nothing
-        If BooleanInjecting = True Then
-            Call WriteMetadataToMap(CurrentMetaInfo.Count, SourceFolder, False)
-        End If
+        DataReader = Nothing
+        Call WriteMetadataToMap(CurrentMetaInfo.Count, MetaPath, False)
     End Sub
 
-    Public Sub BuildMapFile(ByVal SourceFolder As String, ByVal val As String)
-        Dim writer As New System.IO.StreamWriter(val)
+    Public Sub BuildMapFile(ByVal SourceFolder As String, ByVal LogPath As String)
+        Dim writer As New System.IO.StreamWriter(LogPath)
         ' Submodel numbers follow the order Directory.GetFiles returns, which the framework does
         ' not guarantee to be sorted.
         Dim modelfiles() As String = IO.Directory.GetFiles(SourceFolder)
-        Dim o As System.IO.BinaryReader
+        Dim modelReader As System.IO.BinaryReader
         Dim w As System.IO.BinaryWriter = New System.IO.BinaryWriter(New System.IO.FileStream(Map.MapFile, IO.FileMode.Open))
         Dim i As Integer
 
-        For i = 0 To CInt(modelfiles.Length - 1)
+        For i = 0 To modelfiles.Length - 1
             ' Each file is appended at the current end of the map, and its start offset is logged
             ' in hex before writing.
             w.BaseStream.Seek(0, IO.SeekOrigin.End)
             writer.WriteLine("Submodel #" & i.ToString & ": " & "0x" & Hex(w.BaseStream.Position))
-            o = New System.IO.BinaryReader(New System.IO.FileStream(modelfiles(i), FileMode.Open))
-            w.Write(o.ReadBytes(o.BaseStream.Length))
+            modelReader = New System.IO.BinaryReader(New System.IO.FileStream(modelfiles(i), FileMode.Open))
+            w.Write(modelReader.ReadBytes(modelReader.BaseStream.Length))
 
-            o.Close()
-            o = Nothing
+            modelReader.Close()
+            modelReader = Nothing
 
             ' The map is extended after each file, so the next one starts at the aligned length.
             w.BaseStream.SetLength(AlignTo512(CInt(w.BaseStream.Length)))
@@ -410,20 +404,19 @@ Partial Public Class MainForm
 #End Region
 
 #Region "Render Geometry"
-    Public Sub LoadAnimationTable(ByVal TagID As Integer)
+    Public Sub LoadAnimationTable(ByVal TagIndex As Integer)
         Dim b As System.IO.BinaryReader
 
-        _animationCollection = New AnimationCollection
         _animationCollection = Nothing
 
-        _animationCollection.Count = TagID
+        _animationCollection.Count = TagIndex
         b = New IO.BinaryReader(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
 
         _animationCollection.Header.Location = &HAC
         _animationCollection.Header.Size = &H14
 
 
-        b.BaseStream.Seek(Map.Tags(TagID).MetaOffset + _animationCollection.Header.Location, IO.SeekOrigin.Begin)
+        b.BaseStream.Seek(Map.Tags(TagIndex).MetaOffset + _animationCollection.Header.Location, IO.SeekOrigin.Begin)
         _animationCollection.Header.Count = b.ReadInt32
         _animationCollection.Header.Offset = b.ReadInt32 - Map.MapMagic
 
@@ -434,7 +427,7 @@ Partial Public Class MainForm
             _animationCollection.Surfaces(i).Count = b.ReadInt32
             ' Flags records the file position of the offset field, not a flag value.
             _animationCollection.Surfaces(i).Flags = b.BaseStream.Position
-            _animationCollection.Surfaces(i).Offset = b.ReadUInt32.ToString
+            _animationCollection.Surfaces(i).Offset = b.ReadUInt32
 
             If _animationCollection.Surfaces(i).Offset > &H80000000L Then
                 _animationCollection.Surfaces(i).Offset -= &H80000000L
@@ -456,23 +449,23 @@ Partial Public Class MainForm
 
     End Sub
 
-    Public Sub ExportAnimations(ByVal val As String, ByVal inflate As Boolean)
-        Dim w As New System.IO.BinaryReader(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
-        Call ExportTagData(_animationCollection.Count, val, w, True)
-        w.Close()
-        w = Nothing
+    Public Sub ExportAnimations(ByVal metaPath As String, ByVal inflate As Boolean)
+        Dim reader As New System.IO.BinaryReader(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
+        Call ExportTagData(_animationCollection.Count, metaPath, reader, True)
+        reader.Close()
+        reader = Nothing
 
         ' Raw files are written only when the first surface has bytes and either inflate is off or
         ' that surface is Default.
         If (inflate = False Or _animationCollection.Surfaces(0).Format = ElementKind.Default) And Not (_animationCollection.Surfaces(0).Bytes Is Nothing) Then
-            Dim waxdir As String = val.Substring(0, val.LastIndexOf("."))
+            Dim folder As String = metaPath.Substring(0, metaPath.LastIndexOf("."))
 
-            If IO.Directory.Exists(waxdir) = False Then IO.Directory.CreateDirectory(waxdir)
+            If IO.Directory.Exists(folder) = False Then IO.Directory.CreateDirectory(folder)
 
             For i As Integer = 0 To (_animationCollection.Header.Count - 1)
                 ' An Alternate or Extended surface was not read, so it gets no file.
                 If _animationCollection.Surfaces(i).Bytes Is Nothing Then Continue For
-                Dim h As New System.IO.BinaryWriter(New IO.FileStream(waxdir & "\Animation[" & i.ToString & "].raw", IO.FileMode.Create))
+                Dim h As New System.IO.BinaryWriter(New IO.FileStream(folder & "\Animation[" & i.ToString & "].raw", IO.FileMode.Create))
 
                 h.Write(_animationCollection.Surfaces(i).Bytes)
                 h.Close()
@@ -482,9 +475,9 @@ Partial Public Class MainForm
 
     End Sub
 
-    Public Sub RebuildMapFromFolder(ByVal Val As String)
-        Dim slash As String = Val.Substring(0, Val.LastIndexOf("."))
-        Dim files() As String = IO.Directory.GetFiles(slash)
+    Public Sub RebuildMapFromFolder(ByVal metaPath As String)
+        Dim folder As String = metaPath.Substring(0, metaPath.LastIndexOf("."))
+        Dim files() As String = IO.Directory.GetFiles(folder)
         ' Files are placed one after another, starting at the first BSP's offset.
         Dim TagResource_offset As Integer = Map.Bsp(0).Offset
         Dim values(files.Length - 1) As Integer
@@ -519,30 +512,27 @@ Partial Public Class MainForm
 
         Next
 
-        Dim s As New System.IO.FileStream(Val, FileMode.Open)
+        Dim s As New System.IO.FileStream(metaPath, FileMode.Open)
         Dim w As New System.IO.BinaryWriter(s)
 
-        Dim SxR As New IO.StreamReader(Val & ".data")
-        Dim spl() As String = Split(SxR.ReadLine(), "|")
+        Dim dataReader As New IO.StreamReader(metaPath & ".data")
+        Dim fields() As String = Split(dataReader.ReadLine(), "|")
 
-        While Not (spl(1) = "176" And spl(0) = "Reflexive") And Not (spl(1) = "172" And spl(0) = "Structure")
-            spl = Split(SxR.ReadLine, "|")
+        While Not (fields(1) = "176" And fields(0) = "Reflexive") And Not (fields(1) = "172" And fields(0) = "Structure")
+            fields = Split(dataReader.ReadLine, "|")
         End While
 
-        Dim reflexive As Integer = CInt(spl(2))
-        Dim location As Integer = 0
-        Dim sizePoint As Integer = CInt(spl(3))
+        Dim reflexive As Integer = CInt(fields(2))
+        Dim sizePoint As Integer = CInt(fields(3))
 
         For i As Integer = 0 To (values.Length - 1)
-            ' Entries are &H14 bytes apart. Byte 8 of entry i gets the start offset of file i, and
-            ' location always equals i.
+            ' Entries are &H14 bytes apart. Byte 8 of entry i gets the start offset of file i.
             w.BaseStream.Seek(reflexive + (((i * &H14) + &H8)), IO.SeekOrigin.Begin)
-            w.Write(values(location))
-            location += 1
+            w.Write(values(i))
         Next i
 
-        SxR.Close()
-        SxR = Nothing
+        dataReader.Close()
+        dataReader = Nothing
 
         w.Close()
         w = Nothing
@@ -554,14 +544,14 @@ Partial Public Class MainForm
         Map.Load()
     End Sub
 
-    Public Sub LoadBspData(ByVal val As Integer)
+    Public Sub LoadBspData(ByVal bspTag As Integer)
 
 
         _currentBspIndex = 0
         ' This is a linear search for the BSP whose Tag matches. When none matches, the index is
         ' set to -1 and the text boxes are left unchanged.
         While _currentBspIndex <= Map.BspCount - 1
-            If Map.Bsp(_currentBspIndex).Tag = val Then
+            If Map.Bsp(_currentBspIndex).Tag = bspTag Then
                 Exit While
             Else
                 _currentBspIndex = _currentBspIndex + 1
@@ -576,69 +566,66 @@ Partial Public Class MainForm
         GetValueTextBox().Text = Map.Bsp(_currentBspIndex).Size.ToString
         GetNameTextBox().Text = Hex(Map.Bsp(_currentBspIndex).Offset)
 
-        Dim rxt As New IO.BinaryReader(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
+        Dim reader As New IO.BinaryReader(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
 
-        rxt.BaseStream.Seek(Map.Bsp(_currentBspIndex).Offset + &HAC, IO.SeekOrigin.Begin)
+        reader.BaseStream.Seek(Map.Bsp(_currentBspIndex).Offset + &HAC, IO.SeekOrigin.Begin)
 
-        Dim cca As Integer = _currentBspIndex
-        Map.Bsp(cca).RawChunkReflexive.Location = &HAC
+        Map.Bsp(_currentBspIndex).RawChunkReflexive.Location = &HAC
         ' The chunk entries are &HB0 (176) bytes apart.
-        Map.Bsp(cca).RawChunkReflexive.Size = &HB0
+        Map.Bsp(_currentBspIndex).RawChunkReflexive.Size = &HB0
 
-        Map.Bsp(cca).RawChunkReflexive.Count = rxt.ReadInt32
+        Map.Bsp(_currentBspIndex).RawChunkReflexive.Count = reader.ReadInt32
         ' BSP pointers are turned into file offsets with the BSP's own Magic and base Offset, not
         ' Map.MapMagic. For example, pointer &H5000 with Magic &H4000 and Offset &H20000 gives
         ' &H21000.
-        Map.Bsp(cca).RawChunkReflexive.Offset = (rxt.ReadInt32 - Map.Bsp(cca).Magic) + Map.Bsp(cca).Offset
+        Map.Bsp(_currentBspIndex).RawChunkReflexive.Offset = (reader.ReadInt32 - Map.Bsp(_currentBspIndex).Magic) + Map.Bsp(_currentBspIndex).Offset
 
-        CheckEntryCount(rxt, Map.Bsp(cca).RawChunkReflexive.Count)
-        ReDim Map.Bsp(cca).Data(Map.Bsp(cca).RawChunkReflexive.Count - 1)
-        For c As Integer = 0 To (Map.Bsp(cca).RawChunkReflexive.Count - 1)
-            rxt.BaseStream.Seek(Map.Bsp(cca).RawChunkReflexive.Offset + (Map.Bsp(cca).RawChunkReflexive.Size * c), IO.SeekOrigin.Begin)
-            Dim cf As Integer = c
-            Map.Bsp(cca).Data(cf).VertexCount = rxt.ReadInt16
-            Map.Bsp(cca).Data(cf).IndexCount = rxt.ReadInt16
+        CheckEntryCount(reader, Map.Bsp(_currentBspIndex).RawChunkReflexive.Count)
+        ReDim Map.Bsp(_currentBspIndex).Data(Map.Bsp(_currentBspIndex).RawChunkReflexive.Count - 1)
+        For c As Integer = 0 To (Map.Bsp(_currentBspIndex).RawChunkReflexive.Count - 1)
+            reader.BaseStream.Seek(Map.Bsp(_currentBspIndex).RawChunkReflexive.Offset + (Map.Bsp(_currentBspIndex).RawChunkReflexive.Size * c), IO.SeekOrigin.Begin)
+            Map.Bsp(_currentBspIndex).Data(c).VertexCount = reader.ReadInt16
+            Map.Bsp(_currentBspIndex).Data(c).IndexCount = reader.ReadInt16
 
             'skip 36 bytes
-            rxt.BaseStream.Seek(36, IO.SeekOrigin.Current)
+            reader.BaseStream.Seek(36, IO.SeekOrigin.Current)
             ' Store the file positions of the Offset and Size fields as well as their values, so
             ' those fields can be rewritten later.
-            Map.Bsp(cca).Data(cf).OffsetOffset = rxt.BaseStream.Position
-            Map.Bsp(cca).Data(cf).Offset = rxt.ReadInt32
-            Map.Bsp(cca).Data(cf).SizeOffset = rxt.BaseStream.Position
-            Map.Bsp(cca).Data(cf).Size = rxt.ReadInt32
-            Map.Bsp(cca).Data(cf).HeaderSize = rxt.ReadInt32
-            Map.Bsp(cca).Data(cf).DataSize = rxt.ReadInt32
-            Map.Bsp(cca).Data(cf).InfoReflexive.Count = rxt.ReadInt32
+            Map.Bsp(_currentBspIndex).Data(c).OffsetOffset = reader.BaseStream.Position
+            Map.Bsp(_currentBspIndex).Data(c).Offset = reader.ReadInt32
+            Map.Bsp(_currentBspIndex).Data(c).SizeOffset = reader.BaseStream.Position
+            Map.Bsp(_currentBspIndex).Data(c).Size = reader.ReadInt32
+            Map.Bsp(_currentBspIndex).Data(c).HeaderSize = reader.ReadInt32
+            Map.Bsp(_currentBspIndex).Data(c).DataSize = reader.ReadInt32
+            Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Count = reader.ReadInt32
             ' After VertexCount, IndexCount, the 36-byte skip and four Int32 fields, this pointer
             ' sits at byte 56 of the entry, which matches Location &H38.
-            Map.Bsp(cca).Data(cf).InfoReflexive.Offset = (rxt.ReadInt32 - Map.Bsp(_currentBspIndex).Magic) + Map.Bsp(_currentBspIndex).Offset
-            Map.Bsp(cca).Data(cf).InfoReflexive.Size = &H10
-            Map.Bsp(cca).Data(cf).InfoReflexive.Location = &H38
+            Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Offset = (reader.ReadInt32 - Map.Bsp(_currentBspIndex).Magic) + Map.Bsp(_currentBspIndex).Offset
+            Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Size = &H10
+            Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Location = &H38
 
-            CheckEntryCount(rxt, Map.Bsp(cca).Data(cf).InfoReflexive.Count)
+            CheckEntryCount(reader, Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Count)
             ' This makes Count + 1 elements, and the last one stays empty.
-            ReDim Map.Bsp(cca).Data(cf).Info(Map.Bsp(cca).Data(cf).InfoReflexive.Count)
-            For i As Integer = 0 To (Map.Bsp(cca).Data(cf).InfoReflexive.Count - 1)
-                rxt.BaseStream.Seek(Map.Bsp(cca).Data(cf).InfoReflexive.Offset + (Map.Bsp(cca).Data(cf).InfoReflexive.Size * i) + 8, IO.SeekOrigin.Begin)
-                Dim index As Integer = i
-                Map.Bsp(cca).Data(cf).Info(index).Size = rxt.ReadInt32
+            ReDim Map.Bsp(_currentBspIndex).Data(c).Info(Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Count)
+            For i As Integer = 0 To (Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Count - 1)
+                reader.BaseStream.Seek(Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Offset + (Map.Bsp(_currentBspIndex).Data(c).InfoReflexive.Size * i) + 8, IO.SeekOrigin.Begin)
+                Map.Bsp(_currentBspIndex).Data(c).Info(i).Size = reader.ReadInt32
                 ' Info offsets are used as plain file offsets, with no magic subtracted.
-                Map.Bsp(cca).Data(cf).Info(index).Offset = rxt.ReadInt32
+                Map.Bsp(_currentBspIndex).Data(c).Info(i).Offset = reader.ReadInt32
 
-                rxt.BaseStream.Seek(Map.Bsp(cca).Data(cf).Info(index).Offset, IO.SeekOrigin.Begin)
-                Map.Bsp(cca).Data(cf).Info(index).Raw = ReadAvailableBytes(rxt, Map.Bsp(cca).Data(cf).Info(index).Size)
+                reader.BaseStream.Seek(Map.Bsp(_currentBspIndex).Data(c).Info(i).Offset, IO.SeekOrigin.Begin)
+                Map.Bsp(_currentBspIndex).Data(c).Info(i).Raw = ReadAvailableBytes(reader, Map.Bsp(_currentBspIndex).Data(c).Info(i).Size)
             Next
 
-            rxt.BaseStream.Seek(Map.Bsp(cca).Data(cf).Offset, IO.SeekOrigin.Begin)
-            Map.Bsp(cca).Data(cf).Raw = ReadAvailableBytes(rxt, Map.Bsp(cca).Data(cf).Size)
+            reader.BaseStream.Seek(Map.Bsp(_currentBspIndex).Data(c).Offset, IO.SeekOrigin.Begin)
+            Map.Bsp(_currentBspIndex).Data(c).Raw = ReadAvailableBytes(reader, Map.Bsp(_currentBspIndex).Data(c).Size)
         Next
 
-        rxt.Close()
-        rxt = Nothing
+        reader.Close()
+        reader = Nothing
     End Sub
 
-    Public Sub ExportBspMeshes(ByVal val As String)
+    Public Sub ExportBspMeshes(ByVal folder As String)
         Dim i As Integer
         For i = 0 To (Map.BspCount - 1)
             ' The match is made against this form's Tag, not a passed-in value.
@@ -650,13 +637,13 @@ Partial Public Class MainForm
         Exit Sub
 Good:
         For c As Integer = 0 To (Map.Bsp(i).RawChunkReflexive.Count - 1)
-            Dim raw As New IO.BinaryWriter(New IO.FileStream(val & "\Mesh[" & c.ToString & "].raw", IO.FileMode.Create))
+            Dim raw As New IO.BinaryWriter(New IO.FileStream(folder & "\Mesh[" & c.ToString & "].raw", IO.FileMode.Create))
             raw.Write(Map.Bsp(i).Data(c).Raw)
             raw.Close()
             raw = Nothing
 
             For j As Integer = 0 To (Map.Bsp(i).Data(c).InfoReflexive.Count - 1)
-                Dim rawInfo As New IO.BinaryWriter(New IO.FileStream(val & "\Resource[" & c.ToString & "][" & j.ToString & "]" & ".raw", IO.FileMode.Create))
+                Dim rawInfo As New IO.BinaryWriter(New IO.FileStream(folder & "\Resource[" & c.ToString & "][" & j.ToString & "]" & ".raw", IO.FileMode.Create))
                 rawInfo.Write(Map.Bsp(i).Data(c).Info(j).Raw)
                 rawInfo.Close()
                 rawInfo = Nothing

@@ -240,7 +240,7 @@ Partial Public Class MainForm
 
             ' Each value goes back to the offset it was read from. Plugins and the text boxes must
             ' come from LoadTagPlugins for this same tag.
-            writer.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + CInt(Plugins(index).Flags), SeekOrigin.Begin)
+            writer.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + Plugins(index).Flags, SeekOrigin.Begin)
 
             Select Case Plugins(index).Group
 
@@ -259,7 +259,7 @@ Partial Public Class MainForm
                     writer.Write(CLng(_pluginTextBoxes(index).Text))
 
                 Case "String"
-                    writer.Write(CStr(_pluginTextBoxes(index).Text))
+                    writer.Write(_pluginTextBoxes(index).Text)
 
             End Select
 
@@ -327,7 +327,7 @@ Partial Public Class MainForm
                                 ' Adding Integer.MinValue sets the top bit of a non-negative
                                 ' stored value, e.g. &H1234 is written as &H80001234. A negative
                                 ' stored value overflows the sum and throws.
-                                writer.Write(CInt(entries(entryIndex).Indexes(entry)(item)) + Integer.MinValue)
+                                writer.Write(entries(entryIndex).Indexes(entry)(item) + Integer.MinValue)
 
                             Next
                         Next
@@ -356,7 +356,7 @@ Partial Public Class MainForm
                         For item As Integer = 0 To CurrentTagInfo.Range.Max - 1
 
                             writer.BaseStream.Seek(CurrentTagInfo.Range.Values(item), SeekOrigin.Begin)
-                            writer.Write(CInt(entries(entryIndex).Indexes(0)(item)) + Integer.MinValue)
+                            writer.Write(entries(entryIndex).Indexes(0)(item) + Integer.MinValue)
 
                         Next
 
@@ -383,7 +383,7 @@ Partial Public Class MainForm
                         For item As Integer = 0 To _animationCollection.Header.Count - 1
 
                             writer.BaseStream.Seek(_animationCollection.Surfaces(item).Flags, SeekOrigin.Begin)
-                            writer.Write(CInt(entries(entryIndex).Indexes(0)(item)) + Integer.MinValue)
+                            writer.Write(entries(entryIndex).Indexes(0)(item) + Integer.MinValue)
 
                         Next
 
@@ -410,7 +410,7 @@ Partial Public Class MainForm
                         For item As Integer = 0 To CurrentMetaInfo.Header.Count - 1
 
                             writer.BaseStream.Seek(CurrentMetaInfo.Images(item).Flags, SeekOrigin.Begin)
-                            writer.Write(CInt(entries(entryIndex).Indexes(0)(item)) + Integer.MinValue)
+                            writer.Write(entries(entryIndex).Indexes(0)(item) + Integer.MinValue)
 
                         Next
 
@@ -625,7 +625,7 @@ Partial Public Class MainForm
             If GetOpenDialog().ShowDialog = Windows.Forms.DialogResult.OK Then
 
                 BuildReferences(GetOpenDialog().FileName)
-                MsgBox("Successfully built those tags!", 64, "Recursive Builder")
+                MsgBox("Successfully built those tags!", MsgBoxStyle.Information, "Recursive Builder")
 
             End If
 
@@ -765,16 +765,16 @@ Partial Public Class MainForm
 
         writer.BaseStream.Seek(8, SeekOrigin.Begin)
         ' Offset 8 receives the new end of file: the old end plus both aligned blocks.
-        writer.Write(CInt(Map.EndOfFile + stringTableLength + scriptNamesLength))
+        writer.Write(Map.EndOfFile + stringTableLength + scriptNamesLength)
 
         writer.BaseStream.Seek(708, SeekOrigin.Begin)
         ' Offset 708 receives where the string copy now starts, the old end of file.
-        writer.Write(CInt(Map.EndOfFile))
+        writer.Write(Map.EndOfFile)
 
         writer.BaseStream.Seek(368, SeekOrigin.Begin)
         ' Offset 368 receives where the script name copy starts, right after the aligned string
         ' block.
-        writer.Write(CInt(Map.EndOfFile + stringTableLength))
+        writer.Write(Map.EndOfFile + stringTableLength)
 
         reader.Close()
         writer.Close()

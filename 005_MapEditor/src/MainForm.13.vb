@@ -30,7 +30,7 @@ Partial Public Class MainForm
         PatchBitmapOffsets(AlignTo2048(name.Length + 1))
         ' Adding 65537 (0x10001) raises both 16-bit halves of an identifier by one, e.g.
         ' 0x00050004 becomes 0x00060005, as long as the low half does not carry.
-        ReplaceTagIdentifier(CInt(CStr(CLng(Map.Tags(Map.TagCount - 1).Identifier) + 65537)))
+        ReplaceTagIdentifier(CInt(CLng(Map.Tags(Map.TagCount - 1).Identifier) + 65537))
 
         If InsertPaddingAtOffset(Map.MapFile, Map.Tags(Map.TagCount - 1).IndexOffset, 16) = OperationResult.Default Then
             'Write the minor TagInfoStruct
@@ -100,7 +100,6 @@ Partial Public Class MainForm
 
             Dim newTag As Functions.Functions.TagInfoStruct
             Dim nextTag As Functions.Functions.TagInfoStruct
-            Dim tagCount As Integer = Map.TagCount
 
             Dim fields As String() = Split(dataReader.ReadLine, "|")
             Dim name As String
@@ -111,7 +110,7 @@ Partial Public Class MainForm
             dataReader.Close()
             dataReader = Nothing
 
-            ReplaceTagIdentifier(CInt(CStr(CLng(Map.Tags(Map.TagCount - 1).Identifier) + 65537)))
+            ReplaceTagIdentifier(CInt(CLng(Map.Tags(Map.TagCount - 1).Identifier) + 65537))
 
             ' No bytes are inserted for these two writes. The new name overwrites the last
             ' name's place, and that name is rewritten right after it, so a 3-character new
@@ -192,7 +191,7 @@ Partial Public Class MainForm
             tagReader.Close()
             tagStream.Close()
         Else
-            MsgBox("You must shift the string table (aka the string index) before adding a tag." & vbCrLf & "You may choose to do this under the 'Tools' menu.", 48, "Map Builder")
+            MsgBox("You must shift the string table (aka the string index) before adding a tag." & vbCrLf & "You may choose to do this under the 'Tools' menu.", MsgBoxStyle.Exclamation, "Map Builder")
         End If
 
     End Function
@@ -275,14 +274,13 @@ Partial Public Class MainForm
 
     Public Sub BuildMap(ByVal tagPath As String)
 
-        ' 68 is Yes/No with the information icon, and 6 is the Yes result.
-        Dim buildRawFiles As Boolean = MsgBox("Build Unsupported Raw Files?", 68, "Compiler") = 6
-        Dim buildStringReferences As Boolean = MsgBox("Build String References?", 68, "Compiler") = 6
+        Dim buildRawFiles As Boolean = MsgBox("Build Unsupported Raw Files?", MsgBoxStyle.YesNo + MsgBoxStyle.Information, "Compiler") = MsgBoxResult.Yes
+        Dim buildStringReferences As Boolean = MsgBox("Build String References?", MsgBoxStyle.YesNo + MsgBoxStyle.Information, "Compiler") = MsgBoxResult.Yes
 
         Dim tags As Functions.Functions.TagInfoStruct()
         ' IIf evaluates both arguments, so the prompt always shows. Its answer only counts
         ' before the form is initialized; otherwise the interflexive format is used.
-        Dim twoolFormat As Boolean = CBool(IIf(_isInitialized, False, MsgBox("Are the tags being built of twool format?", 4, "Format") = 6))
+        Dim twoolFormat As Boolean = CBool(IIf(_isInitialized, False, MsgBox("Are the tags being built of twool format?", MsgBoxStyle.YesNo, "Format") = MsgBoxResult.Yes))
         ' Slot 0 holds the root tag, so collection starts at count 1 and a reference back to
         ' the root is not collected again.
         Dim paths(1) As String
@@ -305,8 +303,6 @@ Partial Public Class MainForm
         count = 1
         paths = Nothing
         tags = Nothing
-        tags = Nothing
-        paths = Nothing
 
         'Build the requested tag
         Dim buildPaths(1) As String
@@ -494,7 +490,7 @@ NextLine:
         For i = 0 To count - 1
             Select Case tags(i).TagType
                 Case "mode"
-                    If MsgBox("Add model " & tags(i).Filename & "?", 4, "Add Model?") = vbYes Then
+                    If MsgBox("Add model " & tags(i).Filename & "?", MsgBoxStyle.YesNo, "Add Model?") = vbYes Then
                         InjectModels(paths(i))
                     End If
             End Select
@@ -575,7 +571,7 @@ NextLine:
         AdjustInt32AtOffset(Map.MapFile, 368, total)
         AdjustInt32AtOffset(Map.MapFile, 708, total)
         If InsertPaddingAtOffset(Map.MapFile, Map.Tags(Map.TagCount - 1).MetaOffset, total) <> OperationResult.Default Then
-            MsgBox("An error occured while attempting to make space in your map, you should check to see if you have run out of disk space.", 16, "Uh-oh.")
+            MsgBox("An error occured while attempting to make space in your map, you should check to see if you have run out of disk space.", MsgBoxStyle.Critical, "Uh-oh.")
             Exit Sub
         End If
     End Sub
@@ -584,7 +580,7 @@ NextLine:
         AdjustInt32AtOffset(Map.MapFile, 8, (count - 1) * 16)
         AdjustInt32AtOffset(Map.MapFile, 708, (count - 1) * 16)
         If InsertPaddingAtOffset(Map.MapFile, Map.Tags(Map.TagCount - 1).IndexOffset, (count - 1) * 16) <> OperationResult.Default Then
-            MsgBox("An error occured while attempting to make space in your map, you should check to see if you have run out of disk space.", 16, "Fuck.")
+            MsgBox("An error occured while attempting to make space in your map, you should check to see if you have run out of disk space.", MsgBoxStyle.Critical, "Fuck.")
             Exit Sub
         End If
     End Sub
