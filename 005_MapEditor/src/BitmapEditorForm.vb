@@ -4,23 +4,23 @@ Public Class BitmapEditorForm
 
     Private _owner As MainForm
 
-    Public Sub New(ByRef auot As MainForm)
+    Public Sub New(ByRef owner As MainForm)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-        _owner = auot
+        _owner = owner
 
-        Dim GUI As New Office2003Renderer
+        Dim renderer As Office2003Renderer
         ' The colour scheme is set on the bar's own renderer, so the Invalidate repaints the bar
         ' in the new colours.
-        GUI = Me.MainNavigation.Renderer
-        GUI.ColorScheme = Office2003Renderer.Office2003ColorScheme.Olive
+        renderer = Me.MainNavigation.Renderer
+        renderer.ColorScheme = Office2003Renderer.Office2003ColorScheme.Olive
         Me.MainNavigation.Invalidate(True)
-        Me.MainNavigation.BackColor = GUI.PaneBackgroundColor1
-        Me.LuminosityTrack.BackColor = GUI.PaneBackgroundColor1
+        Me.MainNavigation.BackColor = renderer.PaneBackgroundColor1
+        Me.LuminosityTrack.BackColor = renderer.PaneBackgroundColor1
     End Sub
 
     Private Sub LuminosityTrack_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles LuminosityTrack.Scroll

@@ -1,15 +1,15 @@
 Imports Microsoft.VisualBasic.compilerservices
 Partial Public Class HexPropertiesForm
 
-    Public Sub New(ByVal offsetValue As Integer, ByRef mapInfo As Functions.Functions.HaloMapStruct, ByRef ownerForm As MainForm)
+    Public Sub New(ByVal tagIndex As Integer, ByRef mapInfo As Functions.Functions.HaloMapStruct, ByRef ownerForm As MainForm)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-        parentForm = ownerForm
+        _owner = ownerForm
         mapData = mapInfo
-        Offset = offsetValue
+        Me.TagIndex = tagIndex
         'Add any initialization after the InitializeComponent() call
 
     End Sub
@@ -20,8 +20,8 @@ Partial Public Class HexPropertiesForm
     Public HexValue As String
 
     Dim mapData As Functions.Functions.HaloMapStruct
-    Dim parentForm As MainForm
-    Public Offset As Integer
+    Dim _owner As MainForm
+    Public TagIndex As Integer
 
 #Region "Link Label Clicks"
     Private Sub ByteLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ByteLink.LinkClicked
@@ -44,7 +44,7 @@ Partial Public Class HexPropertiesForm
     Private Sub TagLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles TagLink.LinkClicked
         ' Expects a four-character tag class, then the name from the eighth character on; text
         ' shorter than seven characters makes Substring throw.
-        HexValue = Hex(parentForm.FindTagIndex(TagComboBox.Text.Substring(0, 4), TagComboBox.Text.Substring(7)))
+        HexValue = Hex(_owner.FindTagIndex(TagComboBox.Text.Substring(0, 4), TagComboBox.Text.Substring(7)))
     End Sub
     Private Sub HexLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles HexLink.LinkClicked
         HexValue = HexTextBox.Text
@@ -58,7 +58,7 @@ Partial Public Class HexPropertiesForm
     End Sub
 
     Private Sub PointerLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles PointerLink.LinkClicked
-        HexValue = Hex(CInt(CLng(PointerTextBox.Text) + mapData.MapMagic + mapData.Tags(Offset).MetaOffset))
+        HexValue = Hex(CInt(CLng(PointerTextBox.Text) + mapData.MapMagic + mapData.Tags(TagIndex).MetaOffset))
     End Sub
 
     Private Sub ScriptLink_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles ScriptLink.LinkClicked

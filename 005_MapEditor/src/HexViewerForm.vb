@@ -20,16 +20,16 @@ Public Class HexViewerForm
     Private _map As Functions.Functions.HaloMapStruct
     Private _owner As MainForm
 
-    Public Sub New(ByVal hhElement As Integer, ByRef Mapfile As Functions.Functions.HaloMapStruct, ByRef J As MainForm)
+    Public Sub New(ByVal tagIndex As Integer, ByRef map As Functions.Functions.HaloMapStruct, ByRef owner As MainForm)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-        _tagIndex = hhElement
-        _map = Mapfile
-        _owner = J
+        _tagIndex = tagIndex
+        _map = map
+        _owner = owner
 
     End Sub
 
@@ -63,52 +63,52 @@ Public Class HexViewerForm
     End Sub
 
     Private Sub InterpretItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles InterpretItem.Click
-        Dim bf As String = Me.HexBox.SelectedText
-        Dim hex As New ValueInfo
-        hex.TagIndex = -1
+        Dim selection As String = Me.HexBox.SelectedText
+        Dim info As New ValueInfo
+        info.TagIndex = -1
 
         ' The number of hex digits picks the width. A selection that includes a space or line
         ' break has a different length.
-        Select Case bf.Length
+        Select Case selection.Length
             Case 2
-                hex.HexText = bf
-                hex.ByteValue = CByte(CInt("&h" & bf))
-                hex.CharText = ChrW(CInt("&h" & bf))
+                info.HexText = selection
+                info.ByteValue = CByte(CInt("&h" & selection))
+                info.CharText = ChrW(CInt("&h" & selection))
             Case 4
-                hex.HexText = bf
-                hex.ShortValue = Convert.ToInt16(bf, 16)
+                info.HexText = selection
+                info.ShortValue = Convert.ToInt16(selection, 16)
 
-                hex.CharText = ChrW(CInt("&h" & bf.Substring(0, 2))) & _
-                         ChrW(CInt("&h" & bf.Substring(2, 2)))
+                info.CharText = ChrW(CInt("&h" & selection.Substring(0, 2))) & _
+                         ChrW(CInt("&h" & selection.Substring(2, 2)))
 
                 Try
                     ' A negative or out-of-range short falls to the Catch.
-                    hex.ScriptName = _map.Scripts(hex.ShortValue)
-                Catch : hex.ScriptName = "Unavailable."
+                    info.ScriptName = _map.Scripts(info.ShortValue)
+                Catch : info.ScriptName = "Unavailable."
                 End Try
             Case 8
-                hex.HexText = bf
-                hex.IntValue = Convert.ToInt32(bf, 16)
-                hex.FloatValue = CLibrary.AdiHelpers.HexToFloat(bf)
-                hex.CharText = ChrW(CInt("&h" & bf.Substring(0, 2))) & _
-                             ChrW(CInt("&h" & bf.Substring(2, 2))) & _
-                             ChrW(CInt("&h" & bf.Substring(4, 2))) & _
-                             ChrW(CInt("&h" & bf.Substring(6, 2)))
-                If _owner.HasTagId(Convert.ToInt32(bf, 16)) Then
-                    hex.TagIndex = CInt(_owner.FindTagIndexById(Convert.ToInt32(bf, 16)))
+                info.HexText = selection
+                info.IntValue = Convert.ToInt32(selection, 16)
+                info.FloatValue = CLibrary.AdiHelpers.HexToFloat(selection)
+                info.CharText = ChrW(CInt("&h" & selection.Substring(0, 2))) & _
+                             ChrW(CInt("&h" & selection.Substring(2, 2))) & _
+                             ChrW(CInt("&h" & selection.Substring(4, 2))) & _
+                             ChrW(CInt("&h" & selection.Substring(6, 2)))
+                If _owner.HasTagId(Convert.ToInt32(selection, 16)) Then
+                    info.TagIndex = CInt(_owner.FindTagIndexById(Convert.ToInt32(selection, 16)))
                 End If
 
-                If _owner.IsInMapMagicRange(Convert.ToInt32(bf, 16)) Then
+                If _owner.IsInMapMagicRange(Convert.ToInt32(selection, 16)) Then
                     ' This is the target's place inside this tag. For example, 0x40001000 - magic
                     ' 0x40000000 - MetaOffset 0x800 = 0x800.
-                    hex.MetaPosition = Convert.ToInt32(bf, 16) - _map.MapMagic - _map.Tags(_tagIndex).MetaOffset
+                    info.MetaPosition = Convert.ToInt32(selection, 16) - _map.MapMagic - _map.Tags(_tagIndex).MetaOffset
                 End If
 
                 ' A BSP match overwrites the map-magic result. If the BSP lookup fails, the
                 ' earlier value is kept.
                 Try
-                    If _owner.IsInMapRangeAt(Convert.ToInt32(bf, 16), _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic) Then
-                        hex.MetaPosition = Convert.ToInt32(bf, 16) - _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic - _map.Tags(_tagIndex).MetaOffset
+                    If _owner.IsInMapRangeAt(Convert.ToInt32(selection, 16), _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic) Then
+                        info.MetaPosition = Convert.ToInt32(selection, 16) - _map.Bsp(_owner.FindBspIndexByTag(_tagIndex)).Magic - _map.Tags(_tagIndex).MetaOffset
                     End If
                 Catch
 
@@ -122,16 +122,16 @@ Public Class HexViewerForm
         Dim frm As New HexPropertiesForm(_tagIndex, _map, _owner)
 
         'Push
-        frm.HexValue = bf
-        frm.AsciiTextBox.Text = hex.CharText
-        frm.ByteTextBox.Text = CStr(hex.ByteValue)
-        frm.FloatTextBox.Text = CStr(hex.FloatValue)
-        frm.HexTextBox.Text = hex.HexText
-        frm.IntegerTextBox.Text = CStr(hex.IntValue)
-        frm.PointerTextBox.Text = CStr(hex.MetaPosition)
-        frm.ShortTextBox.Text = CStr(hex.ShortValue)
-        frm.ScriptComboBox.Text = hex.ScriptName
-        If hex.TagIndex <> -1 Then frm.TagComboBox.Text = _map.Tags(hex.TagIndex).Filename
+        frm.HexValue = selection
+        frm.AsciiTextBox.Text = info.CharText
+        frm.ByteTextBox.Text = CStr(info.ByteValue)
+        frm.FloatTextBox.Text = CStr(info.FloatValue)
+        frm.HexTextBox.Text = info.HexText
+        frm.IntegerTextBox.Text = CStr(info.IntValue)
+        frm.PointerTextBox.Text = CStr(info.MetaPosition)
+        frm.ShortTextBox.Text = CStr(info.ShortValue)
+        frm.ScriptComboBox.Text = info.ScriptName
+        If info.TagIndex <> -1 Then frm.TagComboBox.Text = _map.Tags(info.TagIndex).Filename
         frm.ShowDialog()
 
         Me.HexBox.SelectedText = frm.HexValue
@@ -143,23 +143,23 @@ Public Class HexViewerForm
     End Sub
 
     Private Sub ValueInfoItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ValueInfoItem.Click
-        Dim orig As String = Me.HexBox.Text.Substring(0, Me.HexBox.SelectionStart)
-        orig = Replace(orig, " ", "")
-        orig = Replace(orig, vbCrLf, "")
-        orig = Replace(orig, vbLf, "")
+        Dim textBefore As String = Me.HexBox.Text.Substring(0, Me.HexBox.SelectionStart)
+        textBefore = Replace(textBefore, " ", "")
+        textBefore = Replace(textBefore, vbCrLf, "")
+        textBefore = Replace(textBefore, vbLf, "")
         ' Spaces and line breaks are stripped from the text before the selection, so its length
         ' counts hex digits; halved, it is the byte offset.
-        MsgBox("Offset: 0x" & Hex(orig.Length >> 1), MsgBoxStyle.Information, "Information!")
+        MsgBox("Offset: 0x" & Hex(textBefore.Length >> 1), MsgBoxStyle.Information, "Information!")
     End Sub
 
     ''' <summary>
     ''' Left-pads with zeros, so "1F" becomes "0000001F". Longer strings come back unchanged.
     ''' </summary>
-    Public Shared Function PadHex(ByVal kbs As String, Optional ByVal Padding As Integer = 8) As String
-        For i As Integer = 1 To Padding - (kbs.Length)
-            kbs = "0" & kbs
+    Public Shared Function PadHex(ByVal digits As String, Optional ByVal Padding As Integer = 8) As String
+        For i As Integer = 1 To Padding - (digits.Length)
+            digits = "0" & digits
         Next
-        PadHex = kbs
+        PadHex = digits
     End Function
 
 End Class

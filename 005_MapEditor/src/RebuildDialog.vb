@@ -35,10 +35,10 @@ Public Class RebuildDialog
             ' Read info report
             Dim read As New StreamReader(_scenarioPath & ".data")
             Dim current As String = read.ReadLine
-            Dim dirs() As String = Split(current, "|")
-            ' The first line must contain a "|", or dirs(1) is out of range; the label shows the
+            Dim fields() As String = Split(current, "|")
+            ' The first line must contain a "|", or fields(1) is out of range; the label shows the
             ' second field.
-            lblScenario.Text = dirs(1)
+            lblScenario.Text = fields(1)
             read.Close()
 
             ' Clean Up
@@ -57,8 +57,8 @@ Public Class RebuildDialog
             ' Read info report
             Dim read As New StreamReader(_globalsPath & ".data")
             Dim current As String = read.ReadLine
-            Dim dirs() As String = Split(current, "|")
-            lblGlobals.Text = dirs(1)
+            Dim fields() As String = Split(current, "|")
+            lblGlobals.Text = fields(1)
             read.Close()
 
             ' Clean Up
@@ -78,8 +78,8 @@ Public Class RebuildDialog
             ' Read info report
             Dim read As New StreamReader(_soulPath & ".data")
             Dim current As String = read.ReadLine
-            Dim dirs() As String = Split(current, "|")
-            lblSoul.Text = dirs(1)
+            Dim fields() As String = Split(current, "|")
+            lblSoul.Text = fields(1)
             read.Close()
 
             ' Clean Up
