@@ -33,7 +33,7 @@ Partial Public Class MainForm
             If GetSaveDialog().ShowDialog = DialogResult.OK Then
                 Using Writer As New BinaryWriter(New FileStream(GetSaveDialog().FileName, IO.FileMode.Create))
 
-                    Bitmap.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
+                    Bitmap.TexturePopulate(MapStream, Map.Tags(Bitmaps.Count).MetaOffset, Map.MapMagic, Map.Tags(Bitmaps.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
                     Bitmap.ExtractTextureChunk(Writer, SelectedParentTag)
 
                 End Using
@@ -81,25 +81,25 @@ Partial Public Class MainForm
             If GetOpenDialog().ShowDialog = DialogResult.OK Then
                 Dim Reader As New BinaryReader(New FileStream(GetOpenDialog().FileName, IO.FileMode.Open))
 
-                Bitmap.TexturePopulate(MapStream, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
+                Bitmap.TexturePopulate(MapStream, Map.Tags(Bitmaps.Count).MetaOffset, Map.MapMagic, Map.Tags(Bitmaps.Count).Filename, SharedMap, MainMenuMap, SinglePlayerSharedMap)
 
                 ' The chunk's location decides which stream receives the data. The checks run in
                 ' this order, and Map.MapFile is used when none match.
                 If Bitmap.TextureData.Chunks(SelectedParentTag).IsInShared() Then
                     Writer = New BinaryWriter(SharedMap)
-                    Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
+                    Writer.BaseStream.Seek(Bitmaps.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
                     Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
                 ElseIf Bitmap.TextureData.Chunks(SelectedParentTag).IsInSinglePlayerShared() Then
                     Writer = New BinaryWriter(SinglePlayerSharedMap)
-                    Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
+                    Writer.BaseStream.Seek(Bitmaps.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
                     Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
                 ElseIf Bitmap.TextureData.Chunks(SelectedParentTag).IsInMainMenu() Then
                     Writer = New BinaryWriter(MainMenuMap)
-                    Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
+                    Writer.BaseStream.Seek(Bitmaps.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
                     Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
                 Else
                     Writer = New BinaryWriter(MapStream)
-                    Writer.BaseStream.Seek(Sounds.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
+                    Writer.BaseStream.Seek(Bitmaps.Entries(SelectedParentTag).Offsets(0), IO.SeekOrigin.Begin)
                     Bitmap.InjectTextureChunk(Reader, Writer, SelectedParentTag)
                 End If
 
@@ -141,23 +141,23 @@ Partial Public Class MainForm
         Dim Counter As Integer
         Dim MipMap As Integer
 
-        For SoundIndex = 0 To Sounds.Header.Count - 1
-            If Permutation < Sounds.Entries(SoundIndex).Columns Then
+        For SoundIndex = 0 To Bitmaps.Header.Count - 1
+            If Permutation < Bitmaps.Entries(SoundIndex).Columns Then
                 'Beginning Zero Value
-                Width = Sounds.Entries(SoundIndex).PartCount
-                Height = Sounds.Entries(SoundIndex).LodCount
+                Width = Bitmaps.Entries(SoundIndex).PixelWidth
+                Height = Bitmaps.Entries(SoundIndex).PixelHeight
                 Size = Width * Height * 4
-                Offset = Sounds.Entries(SoundIndex).Offsets(0)
+                Offset = Bitmaps.Entries(SoundIndex).Offsets(0)
 
                 ' Runs Permutation - 1 times, and not at all when Permutation is 1 or less. With
-                ' 256 by 128 and ShaderCount 1, the first write gives size 8192 at Offset + 32768.
+                ' 256 by 128 and PixelDepth 1, the first write gives size 8192 at Offset + 32768.
                 ' Each pass halves Width and Height with floating-point division, and storing the
                 ' result in an Integer rounds half to even, so 5 becomes 2 and 3 becomes 2.
                 For Counter = 1 To Permutation - 1
                     'Beginning Counter Value
-                    WriteBitmapOffsets(SoundIndex, Counter, CInt((Width / 2) * (Height / 2) * Sounds.Entries(SoundIndex).ShaderCount), (Width * Height * Sounds.Entries(SoundIndex).ShaderCount) + Offset)
+                    WriteBitmapOffsets(SoundIndex, Counter, CInt((Width / 2) * (Height / 2) * Bitmaps.Entries(SoundIndex).PixelDepth), (Width * Height * Bitmaps.Entries(SoundIndex).PixelDepth) + Offset)
                     'End Counter
-                    Offset += Width * Height * Sounds.Entries(SoundIndex).ShaderCount
+                    Offset += Width * Height * Bitmaps.Entries(SoundIndex).PixelDepth
                     Width = Width / 2
                     Height = Height / 2
                     'End Each Block Loop
@@ -166,10 +166,10 @@ Partial Public Class MainForm
             Else
                 ' Entries with no more Columns than Permutation keep their stored Sizes, rewritten
                 ' from index 6 - Permutation upward with -1 as the offset.
-                For MipMap = 6 - Permutation To Sounds.Entries(SoundIndex).Columns - 1
+                For MipMap = 6 - Permutation To Bitmaps.Entries(SoundIndex).Columns - 1
                     'Beginning Final Counter Value
 
-                    WriteBitmapOffsets(SoundIndex, MipMap, Sounds.Entries(SoundIndex).Sizes(MipMap), -1)
+                    WriteBitmapOffsets(SoundIndex, MipMap, Bitmaps.Entries(SoundIndex).Sizes(MipMap), -1)
 
                 Next
                 'End remaining blocks, end last block!
@@ -186,16 +186,16 @@ Partial Public Class MainForm
     ''' </summary>
     Public Function InjectChunkData(ByVal SourcePath As String, ByVal BlockIndex As Integer, ByVal PermutationIndex As Short) As Long
 
-        If Sounds.Entries(BlockIndex).Names(PermutationIndex) = "Internal" Then
+        If Bitmaps.Entries(BlockIndex).Names(PermutationIndex) = "Internal" Then
             Dim MapInject As New FileStream(Map.MapFile, FileMode.Open)
             Dim MapExtract As New FileStream(SourcePath, FileMode.Open)
             Dim Reader As New BinaryReader(MapExtract)
             Dim Writer As New BinaryWriter(MapInject)
 
-            Writer.BaseStream.Seek(Sounds.Entries(BlockIndex).Offsets(PermutationIndex), IO.SeekOrigin.Begin)
+            Writer.BaseStream.Seek(Bitmaps.Entries(BlockIndex).Offsets(PermutationIndex), IO.SeekOrigin.Begin)
             ' Copies Sizes(PermutationIndex) bytes, so a shorter source file gives a shorter
             ' write.
-            Writer.Write(Reader.ReadBytes(Sounds.Entries(BlockIndex).Sizes(PermutationIndex)))
+            Writer.Write(Reader.ReadBytes(Bitmaps.Entries(BlockIndex).Sizes(PermutationIndex)))
             Dim FileLength As Long = MapExtract.Length
 
             Reader.Close()
@@ -224,7 +224,7 @@ Partial Public Class MainForm
 
         ' The chunk tree is emptied while it still matches CurrentTagInfo: under Mono, Clear moves
         ' the selection and raises AfterSelect, which sets SelectedChunk and shows that chunk.
-        If SmartLoad = True Then GetFolderTree().Nodes.Clear()
+        If SmartLoad = True Then GetSoundChunksTree().Nodes.Clear()
         CurrentTagInfo = Nothing
         MapStream = New FileStream(Map.MapFile, FileMode.Open)
         Reader = New BinaryReader(MapStream)
@@ -282,7 +282,7 @@ Partial Public Class MainForm
 
         ' ReDim takes an upper bound, so these arrays hold Max + 1 items while the loop fills only
         ' 0 to Max - 1. With Max 0, nothing is read.
-        ReDim CurrentTagInfo.Part.Indices(CurrentTagInfo.Range.Max)
+        ReDim CurrentTagInfo.Part.Lengths(CurrentTagInfo.Range.Max)
         ReDim CurrentTagInfo.Part.Offsets(CurrentTagInfo.Range.Max)
         ReDim CurrentTagInfo.Range.Values(CurrentTagInfo.Range.Max)
 
@@ -298,7 +298,7 @@ Partial Public Class MainForm
             ' be negative and fall through to Internal.
             StoredOffset = Reader.ReadUInt32
 
-            CurrentTagInfo.Part.Indices(ChunkIndex) = Reader.ReadUInt16
+            CurrentTagInfo.Part.Lengths(ChunkIndex) = Reader.ReadUInt16
 
             ' The top bits of the stored value select the file: &h80000000 and up is External
             ' Shared, &h40000000 and up is External Main Menu, and anything lower is Internal. The
@@ -319,23 +319,23 @@ Partial Public Class MainForm
         'End full array offset chunk size load.
 
         Select Case CurrentTagInfo.Flags
-            ' Part.Flags serves as the channel count: it is shown as "Channels:" and passed to
+            ' Part.ChannelCount is shown as "Channels:" and passed to
             ' SetFormat. Flags 0 gives one channel, 1 gives two, 2 and 3 give two channels of
             ' Windows Media Audio, and anything else gives 0.
             Case Is = 0
-                CurrentTagInfo.Part.Flags = 1
+                CurrentTagInfo.Part.ChannelCount = 1
                 CurrentTagInfo.Part.Name = "Xbox ADPCM"
 
             Case Is = 1
-                CurrentTagInfo.Part.Flags = 2
+                CurrentTagInfo.Part.ChannelCount = 2
                 CurrentTagInfo.Part.Name = "Xbox ADPCM"
 
             Case Is = 2, 3
-                CurrentTagInfo.Part.Flags = 2
+                CurrentTagInfo.Part.ChannelCount = 2
                 CurrentTagInfo.Part.Name = "Windows Media Audio"
 
             Case Else
-                CurrentTagInfo.Part.Flags = 0
+                CurrentTagInfo.Part.ChannelCount = 0
                 CurrentTagInfo.Part.Name = "Unknown"
 
         End Select
@@ -350,7 +350,7 @@ Partial Public Class MainForm
         ' in ExportSound. Lengths 4096 and 2048 give 6144. Each length comes from a 16-bit read,
         ' so one chunk is at most 65535 bytes.
         For PermutationCounter = 0 To CurrentTagInfo.Range.Max - 1
-            CurrentTagInfo.Part.PartSize = CurrentTagInfo.Part.PartSize + CurrentTagInfo.Part.Indices(PermutationCounter)
+            CurrentTagInfo.Part.PartSize = CurrentTagInfo.Part.PartSize + CurrentTagInfo.Part.Lengths(PermutationCounter)
 
         Next
 
@@ -371,12 +371,12 @@ Partial Public Class MainForm
             ' chunk 0.
             SelectedChunk = 0
             GetSoundLocationBox().Text = Map.Tags(SelectedTagIndex).Filename
-            GetChannelCountBox().Text = "Channels: " & CurrentTagInfo.Part.Flags
-            GetMessageLabel().Text = "Total Size: " & CurrentTagInfo.Part.PartSize.ToString
+            GetChannelCountBox().Text = "Channels: " & CurrentTagInfo.Part.ChannelCount
+            GetCombinedSizeLabel().Text = "Total Size: " & CurrentTagInfo.Part.PartSize.ToString
             GetFormatBox().Text = "Format: " & CurrentTagInfo.Part.Name
-            GetDetailLabel().Text = "Map: " & CurrentTagInfo.Part.Material
+            GetSoundMapLabel().Text = "Map: " & CurrentTagInfo.Part.Material
             GetSoundOffsetBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
-            GetSoundLengthBox().Text = CurrentTagInfo.Part.Indices(SelectedChunk)
+            GetSoundLengthBox().Text = CurrentTagInfo.Part.Lengths(SelectedChunk)
             Dim BoxCounter As Short
             Dim SoundBox As TreeNode
 
@@ -387,12 +387,12 @@ Partial Public Class MainForm
                 SoundBox.Tag = BoxCounter
                 SoundBox.Text = "Sound Chunk " & (BoxCounter + 1).ToString
 
-                GetFolderTree().Nodes.Add(SoundBox)
+                GetSoundChunksTree().Nodes.Add(SoundBox)
             Next
 
         Else
             GetSoundOffsetBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
-            GetSoundLengthBox().Text = CurrentTagInfo.Part.Indices(SelectedChunk)
+            GetSoundLengthBox().Text = CurrentTagInfo.Part.Lengths(SelectedChunk)
 
         End If
 
@@ -421,10 +421,10 @@ Partial Public Class MainForm
                 ' The wave header goes before the data and is sized from this one chunk's length,
                 ' always at 44100.
                 If MakeRiffWave = True Then
-                    WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                    WaveHeader.SetFormat(CurrentTagInfo.Part.Lengths(BlockIndex), CurrentTagInfo.Part.ChannelCount, 44100)
                     WaveHeader.WriteHeader(Writer)
                 End If
-                Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
+                Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Lengths(BlockIndex)))
 
                 Reader.Close()
                 MapExtract.Close()
@@ -444,10 +444,10 @@ Partial Public Class MainForm
 
                         Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
                         If MakeRiffWave = True Then
-                            WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                            WaveHeader.SetFormat(CurrentTagInfo.Part.Lengths(BlockIndex), CurrentTagInfo.Part.ChannelCount, 44100)
                             WaveHeader.WriteHeader(Writer)
                         End If
-                        Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
+                        Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Lengths(BlockIndex)))
 
                         Reader.Close()
                         MapStream.Close()
@@ -462,10 +462,10 @@ Partial Public Class MainForm
 
                         Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
                         If MakeRiffWave = True Then
-                            WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                            WaveHeader.SetFormat(CurrentTagInfo.Part.Lengths(BlockIndex), CurrentTagInfo.Part.ChannelCount, 44100)
                             WaveHeader.WriteHeader(Writer)
                         End If
-                        Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
+                        Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Lengths(BlockIndex)))
 
                         Reader.Close()
                         MapStream.Close()
@@ -482,10 +482,10 @@ Partial Public Class MainForm
 
                 Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(BlockIndex), IO.SeekOrigin.Begin)
                 If MakeRiffWave = True Then
-                    WaveHeader.SetFormat(CurrentTagInfo.Part.Indices(BlockIndex), CurrentTagInfo.Part.Flags, 44100)
+                    WaveHeader.SetFormat(CurrentTagInfo.Part.Lengths(BlockIndex), CurrentTagInfo.Part.ChannelCount, 44100)
                     WaveHeader.WriteHeader(Writer)
                 End If
-                Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(BlockIndex)))
+                Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Lengths(BlockIndex)))
 
                 Reader.Close()
                 MapStream.Close()
@@ -542,13 +542,13 @@ Partial Public Class MainForm
                 If MakeRiffWave = True Then
                     ' One header covers every chunk, so its size is PartSize rather than a single
                     ' chunk's length.
-                    WaveHeader.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.Flags, 44100)
+                    WaveHeader.SetFormat(CurrentTagInfo.Part.PartSize, CurrentTagInfo.Part.ChannelCount, 44100)
                     WaveHeader.WriteHeader(Writer)
                 End If
 
                 For SoundCounter = 0 To CurrentTagInfo.Range.Max - 1
                     Reader.BaseStream.Seek(CurrentTagInfo.Part.Offsets(SoundCounter), IO.SeekOrigin.Begin)
-                    Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Indices(SoundCounter)))
+                    Writer.Write(Reader.ReadBytes(CurrentTagInfo.Part.Lengths(SoundCounter)))
                 Next
 
 
@@ -594,9 +594,9 @@ Partial Public Class MainForm
 
         ' A larger input is either cut to the slot length or dropped with nothing written. A
         ' smaller input overwrites only its own length and leaves the rest of the slot as it was.
-        If FileLength > CurrentTagInfo.Part.Indices(BlockIndex) Then
+        If FileLength > CurrentTagInfo.Part.Lengths(BlockIndex) Then
             If MsgBox("The chunk being injected is larger than the current chunk. Would you like it to be truncated to fit the alotted space?", MsgBoxStyle.YesNo, "Sound Injector") = MsgBoxResult.Yes Then
-                FileLength = CurrentTagInfo.Part.Indices(BlockIndex)
+                FileLength = CurrentTagInfo.Part.Lengths(BlockIndex)
             Else
                 Reader.Close()
                 Writer.Close()

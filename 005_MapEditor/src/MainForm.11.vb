@@ -41,7 +41,7 @@ Partial Public Class MainForm
         '//Main Injection
         For i = 0 To CurrentTagInfo.Range.Max - 1
             MainWriter.BaseStream.Seek(CurrentTagInfo.Part.Offsets(i), SeekOrigin.Begin)
-            MainWriter.Write(MainReader.ReadBytes(CurrentTagInfo.Part.Indices(i)))
+            MainWriter.Write(MainReader.ReadBytes(CurrentTagInfo.Part.Lengths(i)))
         Next i
 
         '//Release those resources
@@ -64,9 +64,9 @@ Partial Public Class MainForm
 
         For i = 0 To (CurrentTagInfo.Range.Max - 1)
             ' Each line gives a chunk's start in the concatenated stream and its length. For
-            ' example, Indices 100 and 200 give "SoundChunk|0|100" and "SoundChunk|100|200".
-            writer.WriteLine("SoundChunk|" + ChunkLen.ToString + "|" & CurrentTagInfo.Part.Indices(i))
-            ChunkLen += CurrentTagInfo.Part.Indices(i)
+            ' example, Lengths 100 and 200 give "SoundChunk|0|100" and "SoundChunk|100|200".
+            writer.WriteLine("SoundChunk|" + ChunkLen.ToString + "|" & CurrentTagInfo.Part.Lengths(i))
+            ChunkLen += CurrentTagInfo.Part.Lengths(i)
         Next i
 
         writer.Close()
@@ -193,23 +193,23 @@ Partial Public Class MainForm
             r.BaseStream.Seek(CurrentMetaInfo.Header.Offset + 4 + (CurrentMetaInfo.Header.Size * i), IO.SeekOrigin.Begin)
 
             CurrentMetaInfo.Images(i).Kind = r.ReadInt16
-            ' Flags holds the file position of byte 56 of entry i, not a flag value; Timestamp is
-            ' read from there and Id from byte 60, and both are written back to those same bytes.
-            CurrentMetaInfo.Images(i).Flags = CurrentMetaInfo.Header.Offset + 56 + (CurrentMetaInfo.Header.Size * i)
+            ' OffsetPosition holds the file position of byte 56 of entry i; RawOffset is
+            ' read from there and RawSize from byte 60, and both are written back to those same bytes.
+            CurrentMetaInfo.Images(i).OffsetPosition = CurrentMetaInfo.Header.Offset + 56 + (CurrentMetaInfo.Header.Size * i)
 
-            r.BaseStream.Seek(CurrentMetaInfo.Images(i).Flags, IO.SeekOrigin.Begin)
+            r.BaseStream.Seek(CurrentMetaInfo.Images(i).OffsetPosition, IO.SeekOrigin.Begin)
             ' Read as unsigned so a value with the high bit set stays positive for the flag tests
             ' below.
-            CurrentMetaInfo.Images(i).Timestamp = r.ReadUInt32
-            CurrentMetaInfo.Images(i).Id = r.ReadInt32
+            CurrentMetaInfo.Images(i).RawOffset = r.ReadUInt32
+            CurrentMetaInfo.Images(i).RawSize = r.ReadInt32
 
-            ' The top bits of Timestamp are kind flags. They are stripped so the rest is a file
+            ' The top bits of RawOffset are kind flags. They are stripped so the rest is a file
             ' offset, e.g. &H80001200 gives offset &H1200 and kind Alternate.
-            If CurrentMetaInfo.Images(i).Timestamp > &H80000000L Then
-                CurrentMetaInfo.Images(i).Timestamp -= &H80000000L
+            If CurrentMetaInfo.Images(i).RawOffset > &H80000000L Then
+                CurrentMetaInfo.Images(i).RawOffset -= &H80000000L
                 CurrentMetaInfo.Images(i).Format = ElementKind.Alternate
-            ElseIf CurrentMetaInfo.Images(i).Timestamp > &H40000000 Then
-                CurrentMetaInfo.Images(i).Timestamp -= &H40000000
+            ElseIf CurrentMetaInfo.Images(i).RawOffset > &H40000000 Then
+                CurrentMetaInfo.Images(i).RawOffset -= &H40000000
                 CurrentMetaInfo.Images(i).Format = ElementKind.Extended
             Else
                 CurrentMetaInfo.Images(i).Format = ElementKind.Default
@@ -221,10 +221,10 @@ Partial Public Class MainForm
             CheckEntryCount(r, CurrentMetaInfo.Images(i).Header.Count)
             ReDim CurrentMetaInfo.Images(i).Chunks(CurrentMetaInfo.Images(i).Header.Count)
 
-            ' Once the flag bits are removed, Timestamp is the offset of the model's raw data and
-            ' Id is its byte length.
-            r.BaseStream.Seek(CurrentMetaInfo.Images(i).Timestamp, SeekOrigin.Begin)
-            CurrentMetaInfo.Images(i).Pixels = ReadAvailableBytes(r, CurrentMetaInfo.Images(i).Id)
+            ' Once the flag bits are removed, RawOffset is the offset of the model's raw data and
+            ' RawSize is its byte length.
+            r.BaseStream.Seek(CurrentMetaInfo.Images(i).RawOffset, SeekOrigin.Begin)
+            CurrentMetaInfo.Images(i).Pixels = ReadAvailableBytes(r, CurrentMetaInfo.Images(i).RawSize)
         Next i
 
         r.Close()
@@ -312,8 +312,8 @@ Partial Public Class MainForm
             ' Byte 56 of each 92-byte entry gets the model's offset with its kind flag put back
             ' (offset &H1200 of kind Alternate is &H80001200), and byte 60 gets its length.
             Writer.BaseStream.Seek(ReflexivePoint + 56 + (92 * i), IO.SeekOrigin.Begin)
-            Writer.Write(CUInt(Data.Images(i).Timestamp + IIf(Data.Images(i).Format = ElementKind.Alternate, &H80000000L, IIf(Data.Images(i).Format = ElementKind.Extended, &H40000000L, 0L))))
-            Writer.Write(Data.Images(i).Id)
+            Writer.Write(CUInt(Data.Images(i).RawOffset + IIf(Data.Images(i).Format = ElementKind.Alternate, &H80000000L, IIf(Data.Images(i).Format = ElementKind.Extended, &H40000000L, 0L))))
+            Writer.Write(Data.Images(i).RawSize)
         Next i
 
         Writer.Close()
@@ -376,23 +376,23 @@ Partial Public Class MainForm
 
             ' CurrentMetaInfo is updated too, so its lengths match what was written to the map.
             CurrentMetaInfo.Images(s).Pixels = Reader.ReadBytes(Reader.BaseStream.Length)
-            CurrentMetaInfo.Images(s).Id = Reader.BaseStream.Length
+            CurrentMetaInfo.Images(s).RawSize = Reader.BaseStream.Length
 
             Reader.Close()
             Reader = Nothing
 
-            data.Images(s).Timestamp = CurrentMetaInfo.Images(s).Timestamp
-            data.Images(s).Id = CurrentMetaInfo.Images(s).Id
+            data.Images(s).RawOffset = CurrentMetaInfo.Images(s).RawOffset
+            data.Images(s).RawSize = CurrentMetaInfo.Images(s).RawSize
             data.Images(s).Format = CurrentMetaInfo.Images(s).Format
 
             ' Each model is written over its old offset in the map. Nothing checks the new length
             ' against the space the old model used.
-            Writer.BaseStream.Seek(CurrentMetaInfo.Images(s).Timestamp, SeekOrigin.Begin)
+            Writer.BaseStream.Seek(CurrentMetaInfo.Images(s).RawOffset, SeekOrigin.Begin)
             Writer.Write(CurrentMetaInfo.Images(s).Pixels)
-            ' &H3C is byte 60 of entry s, where LoadModelTable read Id, so the new length replaces
+            ' &H3C is byte 60 of entry s, where LoadModelTable read RawSize, so the new length replaces
             ' the old one in place.
             Writer.BaseStream.Seek((CurrentMetaInfo.Header.Offset + (CurrentMetaInfo.Header.Size * s)) + &H3C, IO.SeekOrigin.Begin)
-            Writer.Write(CurrentMetaInfo.Images(s).Id)
+            Writer.Write(CurrentMetaInfo.Images(s).RawSize)
         Next s
         Writer.Close()
         Writer = Nothing
@@ -425,8 +425,8 @@ Partial Public Class MainForm
         For i As Integer = 0 To (_animationCollection.Header.Count - 1)
             b.BaseStream.Seek(_animationCollection.Header.Offset + (_animationCollection.Header.Size * i) + 4, IO.SeekOrigin.Begin)
             _animationCollection.Surfaces(i).Count = b.ReadInt32
-            ' Flags records the file position of the offset field, not a flag value.
-            _animationCollection.Surfaces(i).Flags = b.BaseStream.Position
+            ' OffsetPosition records the file position of the offset field.
+            _animationCollection.Surfaces(i).OffsetPosition = b.BaseStream.Position
             _animationCollection.Surfaces(i).Offset = b.ReadUInt32
 
             If _animationCollection.Surfaces(i).Offset > &H80000000L Then
@@ -486,7 +486,7 @@ Partial Public Class MainForm
             ' Every header field here is passed the aligned size of the current file.
             Call Me.AdjustInt32AtOffset(Map.MapFile, 8, AlignTo512(CInt(FileLen(files(c)))))
             Call Me.AdjustInt32AtOffset(Map.MapFile, 16, AlignTo512(CInt(FileLen(files(c)))))
-            SetMapHeaderFlags(AlignTo512(CInt(FileLen(files(c)))))
+            MovePointers(AlignTo512(CInt(FileLen(files(c)))))
             WriteBspHeaderValues(AlignTo512(CInt(FileLen(files(c)))))
 
             Call Me.AdjustInt32AtOffset(Map.MapFile, 708, AlignTo512(CInt(FileLen(files(c)))))
@@ -562,9 +562,9 @@ Partial Public Class MainForm
             _currentBspIndex = -1
             Exit Sub
         End If
-        GetSearchTextBox().Text = Map.Bsp(_currentBspIndex).Magic.ToString
-        GetValueTextBox().Text = Map.Bsp(_currentBspIndex).Size.ToString
-        GetNameTextBox().Text = Hex(Map.Bsp(_currentBspIndex).Offset)
+        GetBspMagicTextBox().Text = Map.Bsp(_currentBspIndex).Magic.ToString
+        GetBspSizeTextBox().Text = Map.Bsp(_currentBspIndex).Size.ToString
+        GetBspOffsetTextBox().Text = Hex(Map.Bsp(_currentBspIndex).Offset)
 
         Dim reader As New IO.BinaryReader(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
 
@@ -654,14 +654,14 @@ Good:
 
     Private Sub OnBspMagicChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtBspMagic.TextChanged
         ' Text that is no number yet, e.g. a cleared box, writes nothing.
-        If Not IsNumeric(GetSearchTextBox().Text) Then Exit Sub
+        If Not IsNumeric(GetBspMagicTextBox().Text) Then Exit Sub
         Dim w As New IO.BinaryWriter(New IO.FileStream(Map.MapFile, IO.FileMode.Open))
         ' BSP table entries are 68 bytes apart, with Magic at byte 8.
         w.BaseStream.Seek(Map.BspOffset + 8 + (_currentBspIndex * 68), IO.SeekOrigin.Begin)
-        w.Write(CInt(GetSearchTextBox().Text))
+        w.Write(CInt(GetBspMagicTextBox().Text))
         ' The in-memory Magic is updated too, because later pointer translations for this BSP
         ' subtract it.
-        Map.Bsp(_currentBspIndex).Magic = CInt(GetSearchTextBox().Text)
+        Map.Bsp(_currentBspIndex).Magic = CInt(GetBspMagicTextBox().Text)
         w.Close()
         w = Nothing
     End Sub

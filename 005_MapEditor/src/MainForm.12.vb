@@ -7,33 +7,33 @@ Partial Public Class MainForm
 
     Private Sub SaveBspSize(ByVal sender As Object, ByVal e As EventArgs) Handles txtBspSize.TextChanged
         ' Text that is no number yet, e.g. a cleared box, writes nothing.
-        If Not IsNumeric(GetValueTextBox().Text) Then Exit Sub
+        If Not IsNumeric(GetBspSizeTextBox().Text) Then Exit Sub
 
         Using writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 
             ' Each BSP entry is &H44 bytes, with the offset first and the size 4 bytes after it. For
             ' example, index 2 writes at BspOffset + &H88 + 4.
             writer.BaseStream.Seek(Map.BspOffset + 4 + (_currentBspIndex * &H44), SeekOrigin.Begin)
-            writer.Write(CInt(GetValueTextBox().Text))
+            writer.Write(CInt(GetBspSizeTextBox().Text))
 
             ' The in-memory BSP is kept in step with what was written.
-            Map.Bsp(_currentBspIndex).Size = GetValueTextBox().Text
+            Map.Bsp(_currentBspIndex).Size = GetBspSizeTextBox().Text
 
         End Using
 
     End Sub
 
     Private Sub SaveBspOffset(ByVal sender As Object, ByVal e As EventArgs) Handles txtBspOffset.TextChanged
-        If Not IsNumeric("&h" & GetNameTextBox().Text) Then Exit Sub
+        If Not IsNumeric("&h" & GetBspOffsetTextBox().Text) Then Exit Sub
 
         Dim writer As New BinaryWriter(New FileStream(Map.MapFile, FileMode.Open))
 
         writer.BaseStream.Seek(Map.BspOffset + (_currentBspIndex * &H44), SeekOrigin.Begin)
         ' Offsets are typed as hex, so "1A00" is written as 6656. The size box in SaveBspSize is
         ' parsed as decimal.
-        writer.Write(CInt("&h" & GetNameTextBox().Text))
+        writer.Write(CInt("&h" & GetBspOffsetTextBox().Text))
 
-        Map.Bsp(_currentBspIndex).Offset = CInt("&h" & GetNameTextBox().Text)
+        Map.Bsp(_currentBspIndex).Offset = CInt("&h" & GetBspOffsetTextBox().Text)
 
         writer.Close()
         writer = Nothing
@@ -74,9 +74,9 @@ Partial Public Class MainForm
                 metaFile.Close()
                 metaFile = Nothing
 
-                ' The value box is set to the injected size, which is the full length of the .meta
+                ' The BSP size box is set to the injected size, which is the full length of the .meta
                 ' file in bytes.
-                GetValueTextBox().Text = metaSize
+                GetBspSizeTextBox().Text = metaSize
                 ReloadMetadata()
 
                 MsgBox("Complete.", MsgBoxStyle.OKOnly + _
@@ -93,25 +93,25 @@ Partial Public Class MainForm
 
         ' These arrays get count + 1 slots. Only the first count are filled, and the last stays
         ' Nothing.
-        ReDim _labelCache(count)
+        ReDim _pluginLabels(count)
         ReDim _pluginTextBoxes(count)
 
         For index As Integer = 0 To count - 1
 
-            _labelCache(index) = New Label
-            _labelCache(index).BorderStyle = BorderStyle.FixedSingle
+            _pluginLabels(index) = New Label
+            _pluginLabels(index).BorderStyle = BorderStyle.FixedSingle
             ' Rows are 26 pixels apart. The 20 high box sits 2 pixels lower than the 24 high
             ' label, e.g. index 3 puts the label at y 106 and the box at y 108.
-            _labelCache(index).Location = New Point(4, 28 + (26 * index))
-            _labelCache(index).Name = "lblPlugin" & (index + 1).ToString
-            _labelCache(index).Size = New Size(248, 24)
-            _labelCache(index).TabIndex = 0
+            _pluginLabels(index).Location = New Point(4, 28 + (26 * index))
+            _pluginLabels(index).Name = "lblPlugin" & (index + 1).ToString
+            _pluginLabels(index).Size = New Size(248, 24)
+            _pluginLabels(index).TabIndex = 0
             ' Tag carries the plugin title so the control can be matched back to its entry.
-            _labelCache(index).Tag = Plugins(index).Title
-            _labelCache(index).Text = Plugins(index).Path & " (" & Plugins(index).Group & ")"
-            _labelCache(index).TextAlign = ContentAlignment.MiddleLeft
-            GetFourthXPander().Controls.Add(_labelCache(index))
-            _labelCache(index).BringToFront()
+            _pluginLabels(index).Tag = Plugins(index).Title
+            _pluginLabels(index).Text = Plugins(index).Path & " (" & Plugins(index).Group & ")"
+            _pluginLabels(index).TextAlign = ContentAlignment.MiddleLeft
+            GetMetaEditorXPander().Controls.Add(_pluginLabels(index))
+            _pluginLabels(index).BringToFront()
 
             _pluginTextBoxes(index) = New TextBox
             _pluginTextBoxes(index).BackColor = SystemColors.Control
@@ -123,7 +123,7 @@ Partial Public Class MainForm
             _pluginTextBoxes(index).TabIndex = 1
             _pluginTextBoxes(index).Tag = Plugins(index).Title
             _pluginTextBoxes(index).Text = Plugins(index).Payload
-            GetFourthXPander().Controls.Add(_pluginTextBoxes(index))
+            GetMetaEditorXPander().Controls.Add(_pluginTextBoxes(index))
             _pluginTextBoxes(index).BringToFront()
 
         Next
@@ -162,10 +162,10 @@ Partial Public Class MainForm
             Plugins(PluginCount - 1).Group = fields(0)
             Plugins(PluginCount - 1).Path = fields(1)
             Plugins(PluginCount - 1).Title = fields(2)
-            Plugins(PluginCount - 1).Flags = CInt(fields(3))
+            Plugins(PluginCount - 1).Offset = CInt(fields(3))
 
             ' The fourth field is a byte offset from the tag's meta, e.g. MetaOffset &H1000 with
-            ' field 12 reads at &H100C. It is kept in Flags for the save.
+            ' field 12 reads at &H100C. It is kept in Offset for the save.
             reader.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + CInt(fields(3)), SeekOrigin.Begin)
 
             ' Group names match exactly. A line with any other group gets no Payload, and
@@ -216,12 +216,12 @@ Partial Public Class MainForm
             ' and box is removed.
             For index As Integer = 0 To PluginCount - 1
 
-                GetFourthXPander().Controls.Remove(_labelCache(index))
-                GetFourthXPander().Controls.Remove(_pluginTextBoxes(index))
+                GetMetaEditorXPander().Controls.Remove(_pluginLabels(index))
+                GetMetaEditorXPander().Controls.Remove(_pluginTextBoxes(index))
 
             Next
 
-            _labelCache = Nothing
+            _pluginLabels = Nothing
             _pluginTextBoxes = Nothing
 
         End If
@@ -240,7 +240,7 @@ Partial Public Class MainForm
 
             ' Each value goes back to the offset it was read from. Plugins and the text boxes must
             ' come from LoadTagPlugins for this same tag.
-            writer.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + Plugins(index).Flags, SeekOrigin.Begin)
+            writer.BaseStream.Seek(Map.Tags(tagIndex).MetaOffset + Plugins(index).Offset, SeekOrigin.Begin)
 
             Select Case Plugins(index).Group
 
@@ -320,10 +320,10 @@ Partial Public Class MainForm
 
                         ' The XML Indexes must have at least as many sections and columns as the
                         ' current tag, or the indexing throws partway through the writes.
-                        For entry As Integer = 0 To Sounds.Header.Count - 1
-                            For item As Integer = 0 To Sounds.Entries(entry).Columns - 1
+                        For entry As Integer = 0 To Bitmaps.Header.Count - 1
+                            For item As Integer = 0 To Bitmaps.Entries(entry).Columns - 1
 
-                                writer.BaseStream.Seek(Sounds.Entries(entry).Indexes.DataPositions(item), SeekOrigin.Begin)
+                                writer.BaseStream.Seek(Bitmaps.Entries(entry).Indexes.DataPositions(item), SeekOrigin.Begin)
                                 ' Adding Integer.MinValue sets the top bit of a non-negative
                                 ' stored value, e.g. &H1234 is written as &H80001234. A negative
                                 ' stored value overflows the sum and throws.
@@ -382,7 +382,7 @@ Partial Public Class MainForm
 
                         For item As Integer = 0 To _animationCollection.Header.Count - 1
 
-                            writer.BaseStream.Seek(_animationCollection.Surfaces(item).Flags, SeekOrigin.Begin)
+                            writer.BaseStream.Seek(_animationCollection.Surfaces(item).OffsetPosition, SeekOrigin.Begin)
                             writer.Write(entries(entryIndex).Indexes(0)(item) + Integer.MinValue)
 
                         Next
@@ -409,7 +409,7 @@ Partial Public Class MainForm
 
                         For item As Integer = 0 To CurrentMetaInfo.Header.Count - 1
 
-                            writer.BaseStream.Seek(CurrentMetaInfo.Images(item).Flags, SeekOrigin.Begin)
+                            writer.BaseStream.Seek(CurrentMetaInfo.Images(item).OffsetPosition, SeekOrigin.Begin)
                             writer.Write(entries(entryIndex).Indexes(0)(item) + Integer.MinValue)
 
                         Next
@@ -456,24 +456,24 @@ Partial Public Class MainForm
 
                     ' Tags whose first name is "External Main Menu" are not saved, so a reload
                     ' lists them as unreferenced.
-                    If Sounds.Entries(0).Names(0) <> "External Main Menu" Then
+                    If Bitmaps.Entries(0).Names(0) <> "External Main Menu" Then
 
                        'Resize the array and stick some values in it.
                         ReDim Preserve entries(count)
                         entries(count).Name = Map.Tags(tagNumber).Filename
                         entries(count).Source = Map.Tags(tagNumber).TagType
                         ' One inner array per section, each sized to that section's column count.
-                        ReDim entries(count).Indexes(Sounds.Header.Count - 1)
+                        ReDim entries(count).Indexes(Bitmaps.Header.Count - 1)
 
-                        For sectionIndex As Integer = 0 To Sounds.Header.Count - 1
+                        For sectionIndex As Integer = 0 To Bitmaps.Header.Count - 1
 
                             Dim values() As Integer
-                            ReDim values(Sounds.Entries(sectionIndex).Columns - 1)
+                            ReDim values(Bitmaps.Entries(sectionIndex).Columns - 1)
                             entries(count).Indexes(sectionIndex) = values
 
                             ' A Short counter throws once a count passes 32767.
-                            For valueIndex As Short = 0 To Sounds.Entries(sectionIndex).Columns - 1
-                                entries(count).Indexes(sectionIndex)(valueIndex) = CInt(Sounds.Entries(sectionIndex).Offsets(valueIndex))
+                            For valueIndex As Short = 0 To Bitmaps.Entries(sectionIndex).Columns - 1
+                                entries(count).Indexes(sectionIndex)(valueIndex) = CInt(Bitmaps.Entries(sectionIndex).Offsets(valueIndex))
                             Next
 
                         Next
@@ -558,7 +558,7 @@ Partial Public Class MainForm
                             entries(count).Indexes(0) = values
 
                             For valueIndex As Short = 0 To CurrentMetaInfo.Header.Count - 1
-                                entries(count).Indexes(0)(valueIndex) = CInt(CurrentMetaInfo.Images(valueIndex).Timestamp)
+                                entries(count).Indexes(0)(valueIndex) = CInt(CurrentMetaInfo.Images(valueIndex).RawOffset)
                             Next
 
                             count += 1
@@ -616,7 +616,7 @@ Partial Public Class MainForm
 
         ' When checked, the tag is built together with its references. Otherwise only the single
         ' tag is inserted.
-        If GetHiddenCheckBox().Checked = True Then
+        If GetRecursiveCheckBox().Checked = True Then
 
             GetOpenDialog().FileName = "*.meta"
             GetOpenDialog().Filter = "Binary Metadata (*.meta)|*.meta|All Files (*.*)|*.*"
@@ -649,7 +649,7 @@ Partial Public Class MainForm
             ' The map is reloaded so the in-memory offsets match the new layout.
             ShiftStringTable()
             LoadMap(Map.MapFile, False)
-            GetMenuShowHidden().Visible = False
+            GetMenuShiftStrings().Visible = False
 
         Else
 
@@ -790,7 +790,7 @@ Partial Public Class MainForm
         Dim padding() As Byte
         ' An upper bound of 4 gives five zero bytes.
         ReDim padding(4)
-        AppendBytesWithChecksum(Map.MapFile, padding, True)
+        AppendBytesAligned(Map.MapFile, padding, True)
         padding = Nothing
 
     End Sub

@@ -55,7 +55,7 @@ Partial Public Class MainForm
             ' copied.
             If InsertPaddingAtOffset(Map.MapFile, Map.Tags(Map.TagCount - 1).FilenameOffset, AlignTo2048(name.Length + 1)) = OperationResult.Default Then
                 Dim metaBytes As Byte() = tagReader.ReadBytes(CInt(tagStream.Length))
-                AppendBytesWithChecksum(Map.MapFile, metaBytes, True)
+                AppendBytesAligned(Map.MapFile, metaBytes, True)
 
                 'Now write the new filename for the tag to the map
                 WriteStringAt(Map.MapFile, newTag.Filename, newTag.FilenameOffset)
@@ -156,7 +156,7 @@ Partial Public Class MainForm
 
                     ' An upper bound of 4 gives five zero bytes.
                     Dim padding(4) As Byte
-                    AppendBytesWithChecksum(Map.MapFile, padding, True)
+                    AppendBytesAligned(Map.MapFile, padding, True)
                     padding = Nothing
 
                     LoadMap(Map.MapFile, showMessage)

@@ -200,8 +200,8 @@ Partial Public Class MainForm
 
     Public Structure ModelPart
         Public Name As String
-        Public Flags As Short
-        Public Indices() As Long
+        Public ChannelCount As Short
+        Public Lengths() As Long
         Public Offsets() As Long
         Public Material As String
         Public PartSize As Long
@@ -221,9 +221,9 @@ Partial Public Class MainForm
 
     Public Structure ImageRecord
         Public Kind As Short
-        Public Flags As Integer
-        Public Timestamp As Long
-        Public Id As Integer
+        Public OffsetPosition As Integer
+        Public RawOffset As Long
+        Public RawSize As Integer
         Public Format As ElementKind
         Public Pixels() As Byte
         Public Header As Reflexive
@@ -240,7 +240,7 @@ Partial Public Class MainForm
         Public Group As String
         Public Path As String
         Public Title As String
-        Public Flags As Integer
+        Public Offset As Integer
         Public Payload As Object
     End Structure
 
@@ -259,11 +259,11 @@ Partial Public Class MainForm
 
     Public Structure BitmapEntry
         Public Name As String
-        Public PartCount As Short
-        Public LodCount As Short
-        Public ShaderCount As Short
+        Public PixelWidth As Short
+        Public PixelHeight As Short
+        Public PixelDepth As Short
         Public MarkerCount As Short
-        Public Width As Short
+        Public FormatCode As Short
         Public Height As Short
         Public Depth As Short
         Public Layers As Short
@@ -318,7 +318,7 @@ Partial Public Class MainForm
 
     Public Structure AnimationEntry
         Public Bytes() As Byte
-        Public Flags As Integer
+        Public OffsetPosition As Integer
         Public Offset As Long
         Public Count As Integer
         Public Format As ElementKind

@@ -18,7 +18,7 @@ Partial Public Class MainForm
     Private Function GetMetaOffsetTextBox() As TextBox
         Return txtMO
     End Function
-    Private Function GetCommentTextBox2() As TextBox
+    Private Function GetMetaSizeTextBox() As TextBox
         Return txtMS
     End Function
     Private Function GetIdentifierTextBox() As TextBox
@@ -66,13 +66,13 @@ Partial Public Class MainForm
     Private Function GetSwapTagComboBox() As ComboBox
         Return cmbSwapTag
     End Function
-    Private Function GetStyleComboBox() As ComboBox
+    Private Function GetSwapNameComboBox() As ComboBox
         Return cmbSwapName
     End Function
-    Private Function GetCancelButton() As Button
+    Private Function GetSwapButton() As Button
         Return btnSwap
     End Function
-    Private Function GetResizeXPander() As XPanderControl.XPander
+    Private Function GetMetaScannerXPander() As XPanderControl.XPander
         Return xpcMetaScanner
     End Function
     Private Function GetDependencyOption() As RadioButton
@@ -99,13 +99,13 @@ Partial Public Class MainForm
     Private Function GetEditorControl() As ComboBox
         Return cmbSwapName
     End Function
-    Private Function GetFourthXPander() As XPanderControl.XPander
+    Private Function GetMetaEditorXPander() As XPanderControl.XPander
         Return xpcUseless
     End Function
-    Private Function GetHiddenCheckBox() As CheckBox
+    Private Function GetRecursiveCheckBox() As CheckBox
         Return chkRecursive
     End Function
-    Private Function GetRecursiveCheckBox() As MenuItem
+    Private Function GetRecursiveInjectMenuItem() As MenuItem
         Return mnuInconsistancies
     End Function
     Private Function GetMenuTools() As MenuItem
@@ -117,7 +117,7 @@ Partial Public Class MainForm
     Private Function GetToolsMenuItem() As MenuItem
         Return mnuTools
     End Function
-    Private Function GetMenuShowHidden() As MenuItem
+    Private Function GetMenuShiftStrings() As MenuItem
         Return mnuShiftStrings
     End Function
     Private Function GetMenuCompiler() As MenuItem
@@ -168,34 +168,34 @@ Partial Public Class MainForm
     Private Function GetMenuOpenFile() As MenuItem
         Return mnuFileOpen
     End Function
-    Private Function GetMenuSecondItem() As MenuItem
+    Private Function GetMenuClose() As MenuItem
         Return mnuFileClose
     End Function
-    Private Function GetMenuThirdItem() As MenuItem
+    Private Function GetMenuFirstSeparator() As MenuItem
         Return mnuFileSep1
     End Function
     Private Function GetMenuSeparator() As MenuItem
         Return mnuFileSep2
     End Function
-    Private Function GetMenuLastItem() As MenuItem
+    Private Function GetMenuExit() As MenuItem
         Return mnuFileExit
     End Function
-    Private Function GetHeaderGroup() As GroupBox
+    Private Function GetSoundEditorGroup() As GroupBox
         Return grpSoundEditor
     End Function
-    Private Function GetFilterGroup() As GroupBox
+    Private Function GetSoundPropertiesGroup() As GroupBox
         Return grpSoundProperties
     End Function
-    Private Function GetSoundGroup() As Button
+    Private Function GetPlaySoundButton() As Button
         Return btnPlaySound
     End Function
     Private Function GetMediaPlayer() As AxMediaPlayer.AxMediaPlayer
         Return wmpSound
     End Function
-    Private Function GetEnabledCheckBox() As CheckBox
+    Private Function GetAttachHeaderCheckBox() As CheckBox
         Return chkAttachHeader
     End Function
-    Private Function GetFolderTree() As TreeView
+    Private Function GetSoundChunksTree() As TreeView
         Return trwSoundChunks
     End Function
     Private Function GetSoundLocationBox() As Label
@@ -204,13 +204,13 @@ Partial Public Class MainForm
     Private Function GetChannelCountBox() As Label
         Return lblSoundChannels
     End Function
-    Private Function GetMessageLabel() As Label
+    Private Function GetCombinedSizeLabel() As Label
         Return lblCombinedSize
     End Function
     Private Function GetFormatBox() As Label
         Return lblSoundFormat
     End Function
-    Private Function GetDetailLabel() As Label
+    Private Function GetSoundMapLabel() As Label
         Return lblSoundMap
     End Function
     Private Function GetSoundOffsetBox() As TextBox
@@ -219,112 +219,112 @@ Partial Public Class MainForm
     Private Function GetSoundLengthBox() As TextBox
         Return txtSoundSize
     End Function
-    Private Function GetUpdateButton() As Button
+    Private Function GetInjectChunkButton() As Button
         Return btnInjectChunk
     End Function
-    Private Function GetBackButton() As Button
+    Private Function GetSaveChunkButton() As Button
         Return btnSaveChunk
     End Function
-    Private Function GetConfirmButton() As Button
+    Private Function GetInjectSoundButton() As Button
         Return btnInjectSound
     End Function
-    Private Function GetErrorLabel() As Label
+    Private Function GetChunkOffsetLabel() As Label
         Return lblSoundOffset
     End Function
-    Private Function GetIconLabel() As Label
+    Private Function GetChunkSizeLabel() As Label
         Return lblSoundSize
     End Function
-    Private Function GetSoundItem1() As Button
+    Private Function GetSaveSoundButton() As Button
         Return btnSaveSound
     End Function
-    Private Function GetSoundItem2() As TextBox
+    Private Function GetSoundOffsetTextBox() As TextBox
         Return txtSoundOffset
     End Function
-    Private Function GetSoundItem3() As TextBox
+    Private Function GetSoundSizeTextBox() As TextBox
         Return txtSoundSize
     End Function
-    Private Function GetSoundItem4() As Label
+    Private Function GetSoundFormatLabel() As Label
         Return lblSoundFormat
     End Function
-    Private Function GetSoundItem5() As Label
+    Private Function GetSoundChannelsLabel() As Label
         Return lblSoundChannels
     End Function
-    Private Function GetSoundItem6() As Label
+    Private Function GetSoundNameLabel() As Label
         Return lblSoundName
     End Function
-    Private Function GetSettingsGroup() As GroupBox
+    Private Function GetBspEditorGroup() As GroupBox
         Return grpBspEditor
     End Function
-    Private Function GetSearchTextBox() As TextBox
+    Private Function GetBspMagicTextBox() As TextBox
         Return txtBspMagic
     End Function
-    Private Function GetValueTextBox() As TextBox
+    Private Function GetBspSizeTextBox() As TextBox
         Return txtBspSize
     End Function
-    Private Function GetNameTextBox() As TextBox
+    Private Function GetBspOffsetTextBox() As TextBox
         Return txtBspOffset
     End Function
-    Private Function GetSearchLabel() As Label
+    Private Function GetBspMagicLabel() As Label
         Return lblBspMagic
     End Function
-    Private Function GetScenarioItem1() As Label
+    Private Function GetBspSizeLabel() As Label
         Return lblBspSize
     End Function
-    Private Function GetNameLabel() As Label
+    Private Function GetBspOffsetLabel() As Label
         Return lblBspOffset
     End Function
-    Private Function GetApplyButton() As Button
+    Private Function GetInjectBspButton() As Button
         Return btnInjectBsp
     End Function
-    Private Function GetColumnsGroup() As GroupBox
+    Private Function GetModelEditorGroup() As GroupBox
         Return grpModelEditor
     End Function
-    Private Function GetRemoveButton() As Button
+    Private Function GetInjectRawModelButton() As Button
         Return btnInjectRawModel
     End Function
-    Private Function GetAddButton() As Button
+    Private Function GetSaveModelButton() As Button
         Return btnSaveModel
     End Function
-    Private Function GetDetailsGroup() As GroupBox
+    Private Function GetPluginGroup() As GroupBox
         Return grpPlugin
     End Function
-    Private Function GetPlayButton() As Button
+    Private Function GetPluginInfoButton() As Button
         Return btnPluginInfo
     End Function
-    Private Function GetBrowseButton2() As Button
+    Private Function GetSavePluginButton() As Button
         Return btnSavePlugin
     End Function
-    Private Function GetOptionsGroup() As GroupBox
+    Private Function GetBitmapEditorGroup() As GroupBox
         Return grpBitmapEditor
     End Function
-    Private Function GetPreviewGroup() As GroupBox
+    Private Function GetBitmapPropertiesGroup() As GroupBox
         Return grpBitmapProperties
     End Function
-    Private Function GetLogoPictureBox() As PictureBox
+    Private Function GetBitmapPictureBox() As PictureBox
         Return picBitmap
     End Function
-    Private Sub SetLogoPictureBox(ByVal value As PictureBox)
+    Private Sub SetBitmapPictureBox(ByVal value As PictureBox)
         picBitmap = value
     End Sub
-    Private Function GetNavigationTree() As TreeView
+    Private Function GetBitmapsTree() As TreeView
         Return trwBitmaps
     End Function
-    Private Function GetCaptionLabel() As Label
+    Private Function GetBitmapNameLabel() As Label
         Return lblBitmapName
     End Function
-    Private Function GetStatusLabel() As Label
+    Private Function GetBitmapMapLabel() As Label
         Return lblBitmapMap
     End Function
-    Private Function GetHintLabel() As Label
+    Private Function GetBitmapPropertiesLabel() As Label
         Return lblBitmapProperties
     End Function
-    Private Function GetCommentTextBox() As TextBox
+    Private Function GetBitmapOffsetTextBox() As TextBox
         Return txtBitmapOffset
     End Function
-    Private Function GetOffsetTextBox() As TextBox
+    Private Function GetBitmapSizeTextBox() As TextBox
         Return txtBitmapSize
     End Function
-    Private Function GetDescriptionTextBox() As TextBox
+    Private Function GetBitmapSizeBox() As TextBox
         Return txtBitmapSize
     End Function
     Private Function GetIncludeRawCheckBox() As CheckBox
@@ -333,52 +333,52 @@ Partial Public Class MainForm
     Private Function GetChunkTrackBar() As TrackBar
         Return sldBitmapLod
     End Function
-    Private Function GetTitleLabel() As Label
+    Private Function GetBitmapOffsetLabel() As Label
         Return lblBitmapOffset
     End Function
-    Private Function GetFooterLabel() As Label
+    Private Function GetBitmapSizeLabel() As Label
         Return lblBitmapSize
     End Function
-    Private Function GetBrowseButton() As Button
+    Private Function GetInjectTextureButton() As Button
         Return btnInjectTexture
     End Function
-    Private Function GetLoadButton() As Button
+    Private Function GetSaveTextureButton() As Button
         Return btnSaveTexture
     End Function
-    Private Function GetCloseButton() As Button
+    Private Function GetInjectBitmapButton() As Button
         Return btnInjectBitmap
     End Function
     Private Function GetExportButton() As Button
         Return btnSaveBitmap
     End Function
-    Private Function GetPreviewButton() As Button
+    Private Function GetSaveBitmapInfoButton() As Button
         Return btnSaveBitmapInfo
     End Function
-    Private Function GetSaveButton() As Button
+    Private Function GetInjectSubmapButton() As Button
         Return btnInjectSubmap
     End Function
-    Private Function GetResetButton() As Button
+    Private Function GetSaveSubmapButton() As Button
         Return btnSaveSubmap
     End Function
-    Private Function GetBitmapItem1() As GroupBox
+    Private Function GetBitmapLodGroup() As GroupBox
         Return grpBitmapLod
     End Function
-    Private Function GetBitmapItem2() As Button
+    Private Function GetSaveBitmapLodButton() As Button
         Return btnSaveBitmapLod
     End Function
-    Private Function GetBitmapItem3() As Label
+    Private Function GetBitmapLodLabel() As Label
         Return lblBitmapLod
     End Function
-    Private Function GetBitmapItem4() As TrackBar
+    Private Function GetBitmapLodTrackBar() As TrackBar
         Return sldBitmapLod
     End Function
-    Private Function GetBitmapItem5() As Button
+    Private Function GetEditBitmapButton() As Button
         Return btnEditBitmap
     End Function
     Private Function GetXPanderItems() As XPanderControl.XPanderList
         Return xplLeft
     End Function
-    Private Function GetRenderHost() As TD.Eyefinder.NavigationPane
+    Private Function GetInformationPane() As TD.Eyefinder.NavigationPane
         Return panInformation
     End Function
     Private Function GetNavigationBar() As TD.Eyefinder.NavigationBar

@@ -183,7 +183,7 @@ Partial Public Class MainForm
                 ' Show-hidden is offered only when the string table is not shifted. The other
                 ' Halo 2 menus show regardless, and all of them are hidden for other formats.
                 If Not IsStringTableShifted() Then
-                    GetMenuShowHidden().Visible = True
+                    GetMenuShiftStrings().Visible = True
                 End If
                 GetMenuCompiler().Visible = True
                 GetMenuBlueGuerilla().Visible = True
@@ -191,7 +191,7 @@ Partial Public Class MainForm
                 GetMenuTechnicalStuff().Visible = True
                 GetMenuDebugStuff().Visible = True
             Else
-                GetMenuShowHidden().Visible = False
+                GetMenuShiftStrings().Visible = False
                 GetMenuCompiler().Visible = False
                 GetMenuBlueGuerilla().Visible = False
                 GetMenuBetaStuff().Visible = False

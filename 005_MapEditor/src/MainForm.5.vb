@@ -27,9 +27,9 @@ Partial Public Class MainForm
                                 ' its type field, so the identifier lands right after it.
                                 WriteStringBytes(StrReverse(GetSwapTagComboBox().Text), writer)
                             End If
-                            If GetStyleComboBox().Text <> "Nulled Out" Then
-                                writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetStyleComboBox().Text)).Identifier))
-                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - " + GetStyleComboBox().Text
+                            If GetSwapNameComboBox().Text <> "Nulled Out" Then
+                                writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetSwapNameComboBox().Text)).Identifier))
+                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - " + GetSwapNameComboBox().Text
                             Else
                                 ' Four 0xFF bytes form the Int32 -1, which marks the reference as
                                 ' pointing at no tag.
@@ -47,21 +47,21 @@ Partial Public Class MainForm
                             writer.BaseStream.Seek(CLng(Val(GetItemsListView().Items(itemIndex).Tag)), SeekOrigin.Begin)
                             If GetDependencyOption().Checked Then
                                 WriteStringBytes(StrReverse(GetSwapTagComboBox().Text), writer)
-                                If GetStyleComboBox().Text <> "Nulled Out" Then
+                                If GetSwapNameComboBox().Text <> "Nulled Out" Then
                                     ' Halo 1 references written with their type also hold a name
                                     ' pointer and a zero word before the identifier. The layout is
                                     ' type, FilenameOffset + MapMagic, 0, identifier, 16 bytes in
                                     ' all. The writer advances after each write, so this order
                                     ' must match the file layout.
-                                    writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetStyleComboBox().Text)).FilenameOffset + Map.MapMagic))
+                                    writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetSwapNameComboBox().Text)).FilenameOffset + Map.MapMagic))
                                 Else
                                     writer.Write(0)
                                 End If
                                 writer.Write(0)
                             End If
-                            If GetStyleComboBox().Text <> "Nulled Out" Then
-                                writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetStyleComboBox().Text)).Identifier))
-                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - " + GetStyleComboBox().Text
+                            If GetSwapNameComboBox().Text <> "Nulled Out" Then
+                                writer.Write(CInt(Map.Tags(FindTagIndex(GetSwapTagComboBox().Text, GetSwapNameComboBox().Text)).Identifier))
+                                GetItemsListView().Items(itemIndex).Text = GetSwapTagComboBox().Text + " - " + GetSwapNameComboBox().Text
                             Else
                                 writer.Write(CByte(255))
                                 writer.Write(CByte(255))
@@ -79,12 +79,12 @@ Partial Public Class MainForm
             ' The combo holds a hex file offset: "1A0" parses to 416, and MapMagic is added to
             ' store it in pointer form. The count is written first because it comes before the
             ' pointer.
-            writer.Write(CInt(Convert.ToInt32(GetStyleComboBox().Text, 16) + Map.MapMagic))
-            GetItemsListView().FocusedItem.Text = "Count: " & GetSwapTagComboBox().Text & " Points To: 0x" & GetStyleComboBox().Text & " At: 0x" & Hex(GetItemsListView().FocusedItem.Tag.Location)
+            writer.Write(CInt(Convert.ToInt32(GetSwapNameComboBox().Text, 16) + Map.MapMagic))
+            GetItemsListView().FocusedItem.Text = "Count: " & GetSwapTagComboBox().Text & " Points To: 0x" & GetSwapNameComboBox().Text & " At: 0x" & Hex(GetItemsListView().FocusedItem.Tag.Location)
         ElseIf GetScriptOption().Checked Then
             found = -1
             For scriptIndex = 0 To Map.ScriptRefCount
-                If Map.Scripts(scriptIndex) = GetStyleComboBox().Text Then
+                If Map.Scripts(scriptIndex) = GetSwapNameComboBox().Text Then
                     ' There is no early exit, so the last matching string wins. found stays -1
                     ' when nothing matches.
                     found = scriptIndex
@@ -117,38 +117,38 @@ Partial Public Class MainForm
                 ' FindString matches by prefix and gives -1 when nothing matches, which clears the
                 ' selection.
                 GetSwapTagComboBox().SelectedIndex = GetSwapTagComboBox().FindString(Split(itemText, " - ")(0))
-                GetStyleComboBox().SelectedIndex = GetStyleComboBox().FindString(Split(itemText, " - ")(1))
+                GetSwapNameComboBox().SelectedIndex = GetSwapNameComboBox().FindString(Split(itemText, " - ")(1))
             ElseIf GetReflexiveOption().Checked Then
                 GetSwapTagComboBox().Text = CStr(GetItemsListView().FocusedItem.Tag.Count)
-                GetStyleComboBox().Text = Hex(GetItemsListView().FocusedItem.Tag.Offset)
+                GetSwapNameComboBox().Text = Hex(GetItemsListView().FocusedItem.Tag.Offset)
             ElseIf GetScriptOption().Checked Then
                 GetSwapTagComboBox().Text = GetItemsListView().FocusedItem.Tag.Mask.ToString()
-                GetStyleComboBox().Text = Map.Scripts(CInt(GetItemsListView().FocusedItem.Tag.Reference))
+                GetSwapNameComboBox().Text = Map.Scripts(CInt(GetItemsListView().FocusedItem.Tag.Reference))
             End If
         End If
     End Sub
     Private Sub RefillSwapNames(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbSwapTag.SelectedIndexChanged
         ' Refills the name combo with tags of the type now chosen.
-        FillComboByTagType(GetStyleComboBox(), GetSwapTagComboBox().Text)
+        FillComboByTagType(GetSwapNameComboBox(), GetSwapTagComboBox().Text)
     End Sub
     Private Sub EnableDependencyMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radDependency.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = True
-        GetCancelButton().Text = "Swap Dependency"
-        GetResizeXPander().CaptionText = "Dependency Swapper"
+        GetSwapButton().Text = "Swap Dependency"
+        GetMetaScannerXPander().CaptionText = "Dependency Swapper"
         GetSwapTagComboBox().Enabled = True
         FillComboWithExistingTags(GetSwapTagComboBox())
-        FillComboByTagType(GetStyleComboBox(), GetSwapTagComboBox().Text)
+        FillComboByTagType(GetSwapNameComboBox(), GetSwapTagComboBox().Text)
         ReloadMetadata()
     End Sub
     Private Sub EnableLoneIdMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radLoneID.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = True
-        GetCancelButton().Text = "Swap LoneID"
-        GetResizeXPander().CaptionText = "Resource Repredictor"
+        GetSwapButton().Text = "Swap LoneID"
+        GetMetaScannerXPander().CaptionText = "Resource Repredictor"
         GetSwapTagComboBox().Enabled = True
         FillComboWithExistingTags(GetSwapTagComboBox())
-        FillComboByTagType(GetStyleComboBox(), GetSwapTagComboBox().Text)
+        FillComboByTagType(GetSwapNameComboBox(), GetSwapTagComboBox().Text)
         ReloadMetadata()
     End Sub
     Private Sub EnableReflexiveMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radReflexive.Click
@@ -156,24 +156,24 @@ Partial Public Class MainForm
         ' Single-select because the reflexive and script branches of SaveSwaps write only to
         ' FocusedItem.
         GetItemsListView().MultiSelect = False
-        GetCancelButton().Text = "Update Reflexive"
-        GetResizeXPander().CaptionText = "Reflexive Editor"
+        GetSwapButton().Text = "Update Reflexive"
+        GetMetaScannerXPander().CaptionText = "Reflexive Editor"
         GetSwapTagComboBox().Enabled = True
         ReloadMetadata()
     End Sub
     Private Sub EnableReferenceSwapMode(ByVal sender As Object, ByVal e As System.EventArgs) Handles radScriptReference.Click
         SetEditorVisible(True)
         GetItemsListView().MultiSelect = False
-        GetCancelButton().Text = "Swap Reference"
-        GetResizeXPander().CaptionText = "Map Fucker-Upper"
+        GetSwapButton().Text = "Swap Reference"
+        GetMetaScannerXPander().CaptionText = "Map Fucker-Upper"
         GetSwapTagComboBox().Enabled = False
         ReloadMetadata()
     End Sub
     Private Sub SetEditorVisible(Optional ByVal isVisible As Boolean = True)
         GetSwapTagComboBox().Visible = isVisible
-        GetStyleComboBox().Visible = isVisible
+        GetSwapNameComboBox().Visible = isVisible
         GetItemsListView().Visible = isVisible
-        GetCancelButton().Visible = isVisible
+        GetSwapButton().Visible = isVisible
     End Sub
     Private Sub NullSelectedReferences(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNull.Click
         Dim writer As BinaryWriter
@@ -231,7 +231,7 @@ Partial Public Class MainForm
         ' step.
         GetEditModeMenuItem().Checked = Not GetEditModeMenuItem().Checked
         GetEditorControl().Enabled = Not GetEditorControl().Enabled
-        GetCancelButton().Enabled = Not GetCancelButton().Enabled
+        GetSwapButton().Enabled = Not GetSwapButton().Enabled
         ReloadMetadata()
     End Sub
     Private Sub SelectUnknownReferences(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuNullAll.Click
@@ -320,7 +320,7 @@ Partial Public Class MainForm
             ' The earlier XML plugin is removed and unloaded first, so only one is ever hosted in
             ' the panel.
             If Not _loadedPlugin Is Nothing Then
-                GetFourthXPander().Controls.Remove(CType(_loadedPlugin, Control))
+                GetMetaEditorXPander().Controls.Remove(CType(_loadedPlugin, Control))
                 _loadedPlugin.Unload()
                 _loadedPlugin = Nothing
             End If
@@ -378,7 +378,7 @@ Partial Public Class MainForm
                 Else
                     _loadedPlugin.Location = New Point(2, 26)
                     _loadedPlugin.Dock = DockStyle.None
-                    GetFourthXPander().Controls.Add(CType(_loadedPlugin, Control))
+                    GetMetaEditorXPander().Controls.Add(CType(_loadedPlugin, Control))
                     _loadedPlugin.Visible = True
                     _loadedPlugin.BringToFront()
                 End If
@@ -398,7 +398,7 @@ Partial Public Class MainForm
         Catch
         End Try
         Me.GetMetaOffsetTextBox().Text = Hex(Me.Map.Tags(index).MetaOffset)
-        Me.GetCommentTextBox2().Text = CStr(Me.Map.Tags(index).MetaSize)
+        Me.GetMetaSizeTextBox().Text = CStr(Me.Map.Tags(index).MetaSize)
         Me.GetIdentifierTextBox().Text = Hex(Me.Map.Tags(index).Identifier)
         ' FindStringExact returns -1 for a type not in the list, which clears the selection.
         Me.GetTagComboBox().SelectedIndex = Me.GetTagComboBox().FindStringExact(Me.Map.Tags(index).TagType)
@@ -449,7 +449,7 @@ Partial Public Class MainForm
             fileStream = Nothing
         End If
     End Function
-    Public Function WriteTagIdentifier(ByVal index As Integer, ByVal value As String) As String
+    Public Function WriteTagMetaOffset(ByVal index As Integer, ByVal value As String) As String
         Dim fileStream As New FileStream(Map.MapFile, FileMode.Open)
         Dim writer As New BinaryWriter(fileStream)
         writer.BaseStream.Seek(Map.TagsStart + (index * 16) + 8, SeekOrigin.Begin)
@@ -486,8 +486,8 @@ Partial Public Class MainForm
         System.Windows.Forms.Application.DoEvents()
         WriteTagType(SelectedTagIndex, GetTagComboBox().Text)
         WriteTagFilename(SelectedTagIndex, GetTagTextBox().Text)
-        WriteTagIdentifier(SelectedTagIndex, GetMetaOffsetTextBox().Text)
-        WriteTagSizeField(SelectedTagIndex, GetCommentTextBox2().Text)
+        WriteTagMetaOffset(SelectedTagIndex, GetMetaOffsetTextBox().Text)
+        WriteTagSizeField(SelectedTagIndex, GetMetaSizeTextBox().Text)
         ' Reloading rebuilds Map from the file, so the tree and tag data show the bytes just
         ' written.
         LoadMap(Me.Map.MapFile, False)

@@ -27,7 +27,7 @@ Partial Public Class MainForm
         End With
     End Sub
 
-    Private Sub OnShowSettingsClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAbout.Click
+    Private Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAbout.Click
         Dim about As New AboutForm
         about.ShowDialog()
         about = Nothing
@@ -95,7 +95,7 @@ Partial Public Class MainForm
         InfoForm = Nothing
     End Sub
 
-    Private Sub OnReloadClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuZeroPad.Click
+    Private Sub OnZeroPadClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuZeroPad.Click
         PadMapWithZeros()
     End Sub
 
@@ -115,7 +115,7 @@ Partial Public Class MainForm
         Me.Text = SavedTitle
     End Sub
 
-    Private Sub OnLoadMapClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddRawToEnd.Click
+    Private Sub OnAddRawToEndClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAddRawToEnd.Click
         With GetOpenDialog()
             .Filter = "Binary Metadata|*.meta"
             If .ShowDialog = DialogResult.OK Then

@@ -203,7 +203,7 @@ Partial Public Class MainForm
 
         ' When checked, the tag and its dependencies are dumped into a folder; when unchecked,
         ' only this tag is saved to one file.
-        If GetHiddenCheckBox().Checked Then
+        If GetRecursiveCheckBox().Checked Then
             GetFolderDialog().ShowNewFolderButton = True
             If GetFolderDialog().ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Dim startTime, finishTime As Date, elapsed As TimeSpan
@@ -240,7 +240,7 @@ Partial Public Class MainForm
         GetOpenDialog().Filter = "Binary Metadata|*.meta|All Files|*.*"
         GetOpenDialog().FileName = "*.meta"
         If GetOpenDialog().ShowDialog() = Windows.Forms.DialogResult.OK Then
-            injected = Me.WriteMetadataToMap(SelectedTagIndex, GetOpenDialog().FileName, GetRecursiveCheckBox().Checked)
+            injected = Me.WriteMetadataToMap(SelectedTagIndex, GetOpenDialog().FileName, GetRecursiveInjectMenuItem().Checked)
 
             If injected Then
                 Dim dataReader As New IO.StreamReader(GetOpenDialog().FileName & ".data")
@@ -265,7 +265,7 @@ Partial Public Class MainForm
                 GetTagComboBox().Text = typeParts(1)
                 ' This is the size in bytes of the injected .meta file, not of the tag's
                 ' region.
-                GetCommentTextBox2().Text = metaSize
+                GetMetaSizeTextBox().Text = metaSize
 
                 Me.ReloadMetadata()
                 MsgBox("Complete.", MsgBoxStyle.Information, "Inject Metadata")
@@ -275,7 +275,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ToggleOptionClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuInconsistancies.Click
-        GetRecursiveCheckBox().Checked = Not GetRecursiveCheckBox().Checked
+        GetRecursiveInjectMenuItem().Checked = Not GetRecursiveInjectMenuItem().Checked
     End Sub
 
 #End Region
@@ -464,7 +464,7 @@ Partial Public Class MainForm
         For tagIndex As Integer = 0 To Map.TagCount - 1
             ' Math.Abs shows a negative result as its magnitude; for example, offset &H1000
             ' with shift -&H1800 gives "800".
-            Me.WriteTagIdentifier(tagIndex, Hex(Math.Abs(Map.Tags(tagIndex).MetaOffset + shift)))
+            Me.WriteTagMetaOffset(tagIndex, Hex(Math.Abs(Map.Tags(tagIndex).MetaOffset + shift)))
         Next
     End Sub
 
@@ -510,7 +510,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Public Sub AppendBytesWithChecksum(ByVal path As String, ByRef data() As Byte, Optional ByVal align As Boolean = True)
+    Public Sub AppendBytesAligned(ByVal path As String, ByRef data() As Byte, Optional ByVal align As Boolean = True)
         Dim stream As IO.FileStream, writer As IO.BinaryWriter, newLength As Integer
 
         stream = New IO.FileStream(path, IO.FileMode.Open)
@@ -542,11 +542,11 @@ Partial Public Class MainForm
                 Me.LoadBitmaps(tagIndex, False)
                 ' Only the first entry's first name is checked; when it is "Internal", every
                 ' bitmap in the tag is patched.
-                If Sounds.Entries(0).Names(0) = "Internal" Then
-                    For bitmapIndex = 0 To Sounds.Header.Count - 1
-                        For submapIndex = 0 To Sounds.Entries(bitmapIndex).Columns - 1
+                If Bitmaps.Entries(0).Names(0) = "Internal" Then
+                    For bitmapIndex = 0 To Bitmaps.Header.Count - 1
+                        For submapIndex = 0 To Bitmaps.Entries(bitmapIndex).Columns - 1
                             ' Each submap keeps its size and gets its offset plus shift.
-                            Me.WriteBitmapOffsets(bitmapIndex, submapIndex, Sounds.Entries(bitmapIndex).Sizes(submapIndex), Sounds.Entries(bitmapIndex).Offsets(submapIndex) + shift)
+                            Me.WriteBitmapOffsets(bitmapIndex, submapIndex, Bitmaps.Entries(bitmapIndex).Sizes(submapIndex), Bitmaps.Entries(bitmapIndex).Offsets(submapIndex) + shift)
                         Next
                     Next
                 End If

@@ -44,7 +44,7 @@ Partial Public Class MainForm
         GetFileMenu.Index = 0
         ' Cleared first, otherwise each rebuild would append the fixed and recent items again.
         GetFileMenu.MenuItems.Clear()
-        GetFileMenu.MenuItems.AddRange(New MenuItem() {GetMenuOpenFile, GetMenuSecondItem, GetMenuThirdItem})
+        GetFileMenu.MenuItems.AddRange(New MenuItem() {GetMenuOpenFile, GetMenuClose, GetMenuFirstSeparator})
 
         For i As Integer = 0 To RecentMenuItems.Length - 1
             GetFileMenu.MenuItems.Add(RecentMenuItems(i))
@@ -53,7 +53,7 @@ Partial Public Class MainForm
             AddHandler RecentMenuItems(i).Click, AddressOf OpenRecentFile
         Next
         ' The separator and last item always follow the recent entries.
-        GetFileMenu.MenuItems.AddRange(New MenuItem() {GetMenuSeparator, GetMenuLastItem})
+        GetFileMenu.MenuItems.AddRange(New MenuItem() {GetMenuSeparator, GetMenuExit})
 
     End Sub
 
@@ -77,11 +77,11 @@ Partial Public Class MainForm
         If Err.Number <> 0 Or Map.MapFile = "" Then ResetMapView(Nothing, Nothing) : Cursor = Cursors.Default : Return
         Text = "ADI: " & Map.Title
         GetMapMenu.Visible = True
-        If Not IsStringTableShifted() Then GetMenuShowHidden.Visible = True
+        If Not IsStringTableShifted() Then GetMenuShiftStrings.Visible = True
         Cursor = Cursors.Default
     End Sub
 
-    Private Sub ShowScenarioPanel(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDumpMemory.Click
+    Private Sub OnDumpMemoryClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDumpMemory.Click
         DumpMapData()
     End Sub
 
@@ -227,7 +227,7 @@ Partial Public Class MainForm
     ''' Move back all pointers by the specified amount
     ''' </summary>
     ''' <param name="amount">The amount to move it back by</param>
-    Public Sub SetMapHeaderFlags(ByVal amount As Integer)
+    Public Sub MovePointers(ByVal amount As Integer)
         Dim index As Integer
 
         ' Nine entries, 28 bytes apart, starting 408 bytes into the first tag's meta. Each has two
@@ -269,7 +269,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnTagTypeSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles panRawData.VisibleChanged
+    Private Sub OnRawDataPaneVisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles panRawData.VisibleChanged
         SetEditorVisible(False)
         ' Nothing is loaded until a map is open. SelectedTagIndex is used unchecked below.
         If Map.Tags Is Nothing Then Return
@@ -304,51 +304,51 @@ Partial Public Class MainForm
 #Region " Visibility Routines: Tabs"
     Private Sub SetSoundPanelVisible(Optional ByVal isVisible As Boolean = True)
 
-        GetHeaderGroup.Visible = isVisible
-        GetFilterGroup.Visible = isVisible
-        GetSoundItem1.Visible = isVisible
-        GetSoundItem2.Visible = isVisible
-        GetUpdateButton.Visible = isVisible
-        GetBackButton.Visible = isVisible
-        GetConfirmButton.Visible = isVisible
-        GetSoundGroup.Visible = isVisible
-        GetEnabledCheckBox.Visible = isVisible
-        GetSoundItem3.Visible = isVisible
-        GetSoundItem4.Visible = isVisible
-        GetDetailLabel.Visible = isVisible
-        GetErrorLabel.Visible = isVisible
-        GetIconLabel.Visible = isVisible
-        GetMessageLabel.Visible = isVisible
-        GetSoundItem5.Visible = isVisible
-        GetSoundItem6.Visible = isVisible
-        GetFolderTree.Visible = isVisible
+        GetSoundEditorGroup.Visible = isVisible
+        GetSoundPropertiesGroup.Visible = isVisible
+        GetSaveSoundButton.Visible = isVisible
+        GetSoundOffsetTextBox.Visible = isVisible
+        GetInjectChunkButton.Visible = isVisible
+        GetSaveChunkButton.Visible = isVisible
+        GetInjectSoundButton.Visible = isVisible
+        GetPlaySoundButton.Visible = isVisible
+        GetAttachHeaderCheckBox.Visible = isVisible
+        GetSoundSizeTextBox.Visible = isVisible
+        GetSoundFormatLabel.Visible = isVisible
+        GetSoundMapLabel.Visible = isVisible
+        GetChunkOffsetLabel.Visible = isVisible
+        GetChunkSizeLabel.Visible = isVisible
+        GetCombinedSizeLabel.Visible = isVisible
+        GetSoundChannelsLabel.Visible = isVisible
+        GetSoundNameLabel.Visible = isVisible
+        GetSoundChunksTree.Visible = isVisible
 
     End Sub
     Private Sub SetBitmapPanelVisible(Optional ByVal isVisible As Boolean = True)
 
-        GetOptionsGroup.Visible = isVisible
-        GetPreviewGroup.Visible = isVisible
-        GetBitmapItem1.Visible = isVisible
-        GetLogoPictureBox.Visible = isVisible
-        GetNavigationTree.Visible = isVisible
-        GetCaptionLabel.Visible = isVisible
-        GetTitleLabel.Visible = isVisible
-        GetFooterLabel.Visible = isVisible
-        GetStatusLabel.Visible = isVisible
-        GetHintLabel.Visible = isVisible
-        GetBitmapItem2.Visible = isVisible
-        GetOffsetTextBox.Visible = isVisible
-        GetBrowseButton.Visible = isVisible
-        GetCommentTextBox.Visible = isVisible
-        GetLoadButton.Visible = isVisible
-        GetCloseButton.Visible = isVisible
+        GetBitmapEditorGroup.Visible = isVisible
+        GetBitmapPropertiesGroup.Visible = isVisible
+        GetBitmapLodGroup.Visible = isVisible
+        GetBitmapPictureBox.Visible = isVisible
+        GetBitmapsTree.Visible = isVisible
+        GetBitmapNameLabel.Visible = isVisible
+        GetBitmapOffsetLabel.Visible = isVisible
+        GetBitmapSizeLabel.Visible = isVisible
+        GetBitmapMapLabel.Visible = isVisible
+        GetBitmapPropertiesLabel.Visible = isVisible
+        GetSaveBitmapLodButton.Visible = isVisible
+        GetBitmapSizeTextBox.Visible = isVisible
+        GetInjectTextureButton.Visible = isVisible
+        GetBitmapOffsetTextBox.Visible = isVisible
+        GetSaveTextureButton.Visible = isVisible
+        GetInjectBitmapButton.Visible = isVisible
         GetExportButton.Visible = isVisible
-        GetPreviewButton.Visible = isVisible
-        GetSaveButton.Visible = isVisible
-        GetResetButton.Visible = isVisible
-        GetBitmapItem3.Visible = isVisible
-        GetBitmapItem4.Visible = isVisible
-        GetBitmapItem5.Visible = isVisible
+        GetSaveBitmapInfoButton.Visible = isVisible
+        GetInjectSubmapButton.Visible = isVisible
+        GetSaveSubmapButton.Visible = isVisible
+        GetBitmapLodLabel.Visible = isVisible
+        GetBitmapLodTrackBar.Visible = isVisible
+        GetEditBitmapButton.Visible = isVisible
         GetIncludeRawCheckBox.Visible = isVisible
 
     End Sub
@@ -369,7 +369,7 @@ Partial Public Class MainForm
             Case Else : GetSaveDialog.FilterIndex = 3
         End Select
         If GetSaveDialog.ShowDialog = DialogResult.OK Then
-            ExportSound(GetSaveDialog.FileName, GetEnabledCheckBox.Checked)
+            ExportSound(GetSaveDialog.FileName, GetAttachHeaderCheckBox.Checked)
         End If
 
     End Sub
@@ -403,9 +403,9 @@ Partial Public Class MainForm
             Case Else : GetSaveDialog.FilterIndex = 3
         End Select
         If GetSaveDialog.ShowDialog = DialogResult.OK Then
-            ' SelectedChunk is whatever node OnTagNodeSelected last stored, or 0 before any
+            ' SelectedChunk is whatever node OnSoundChunkSelected last stored, or 0 before any
             ' selection.
-            Me.ExportChunk(GetSaveDialog.FileName, CInt(SelectedChunk), GetEnabledCheckBox.Checked)
+            Me.ExportChunk(GetSaveDialog.FileName, CInt(SelectedChunk), GetAttachHeaderCheckBox.Checked)
         End If
 
     End Sub
@@ -429,7 +429,7 @@ Partial Public Class MainForm
 #End Region
 
 #Region " Function Code: Bitmaps, Submaps"
-    Private Sub OnTagNodeSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trwSoundChunks.AfterSelect
+    Private Sub OnSoundChunkSelected(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles trwSoundChunks.AfterSelect
 
         SelectedChunk = e.Node.Tag
         RefreshDisplay(False)
@@ -468,7 +468,7 @@ Partial Public Class MainForm
         If GetOpenDialog.ShowDialog = DialogResult.OK Then
             ' The value InjectChunkData returns is shown in the offset box, which
             ' ApplyTagOffsetFromUi later passes to WriteBitmapOffsets.
-            GetOffsetTextBox.Text = InjectChunkData(GetOpenDialog.FileName, SelectedParentTag, ChunkNumber)
+            GetBitmapSizeTextBox.Text = InjectChunkData(GetOpenDialog.FileName, SelectedParentTag, ChunkNumber)
         End If
 
     End Sub
@@ -476,36 +476,36 @@ Partial Public Class MainForm
 
         ' VB converts the "&h" string as a hex number, so "1A0" gives 416. Text that isn't hex
         ' throws here before anything is written.
-        Dim offset As Integer = "&h" & GetCommentTextBox.Text
+        Dim offset As Integer = "&h" & GetBitmapOffsetTextBox.Text
         ' These label strings are the state set by CycleMapMode. Any text other than the special
         ' ones, including Internal, writes the offset unchanged.
-        If Not GetStatusLabel.Text = "Map: Nulled Out" Then
+        If Not GetBitmapMapLabel.Text = "Map: Nulled Out" Then
             ' Adds &h40000000, so &h100 becomes &h40000100. An offset of &h40000000 or more
             ' overflows Int32 and throws.
-            If GetStatusLabel.Text = "Map: External Main Menu" Then offset = offset + 1073741824
+            If GetBitmapMapLabel.Text = "Map: External Main Menu" Then offset = offset + 1073741824
             ' 2147483648 is a Long, so this runs in Long and is narrowed back to Integer. For a
             ' non-negative offset it sets the sign bit: &h100 becomes -2147483392, i.e.
             ' &h80000100. The result must fit Int32 or the assignment throws.
-            If GetStatusLabel.Text = "Map: External Shared" Then offset = offset - 2147483648
-            Me.WriteBitmapOffsets(SelectedParentTag, ChunkNumber, GetOffsetTextBox.Text, offset)
+            If GetBitmapMapLabel.Text = "Map: External Shared" Then offset = offset - 2147483648
+            Me.WriteBitmapOffsets(SelectedParentTag, ChunkNumber, GetBitmapSizeTextBox.Text, offset)
         Else
             ' Nulled Out ignores the typed offset and writes -1.
-            Me.WriteBitmapOffsets(SelectedParentTag, ChunkNumber, GetOffsetTextBox.Text, -1)
+            Me.WriteBitmapOffsets(SelectedParentTag, ChunkNumber, GetBitmapSizeTextBox.Text, -1)
         End If
 
     End Sub
     Private Sub SetInputPanelVisible(Optional ByVal isVisible As Boolean = True)
 
-        GetDetailsGroup.Visible = isVisible
-        GetPlayButton.Visible = isVisible
-        GetBrowseButton2.Visible = isVisible
+        GetPluginGroup.Visible = isVisible
+        GetPluginInfoButton.Visible = isVisible
+        GetSavePluginButton.Visible = isVisible
         If isVisible = False Then ClearPluginControls()
 
     End Sub
 #End Region
 
 #Region " Sapien Plugins"
-    Private Sub ResetCurrentTag(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSavePlugin.Click
+    Private Sub OnSavePluginClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSavePlugin.Click
 
         SavePluginValues(SelectedTagIndex)
 
@@ -531,28 +531,28 @@ Partial Public Class MainForm
 
         ' A fixed cycle: Shared, Main Menu, Internal, Nulled Out, then Shared again. Any other
         ' label text is left unchanged. ApplyTagOffsetFromUi reads these exact strings.
-        Select Case GetStatusLabel.Text
-            Case Is = "Map: External Shared" : GetStatusLabel.Text = "Map: External Main Menu"
-            Case Is = "Map: External Main Menu" : GetStatusLabel.Text = "Map: Internal"
-            Case Is = "Map: Internal" : GetStatusLabel.Text = "Map: Nulled Out"
-            Case Is = "Map: Nulled Out" : GetStatusLabel.Text = "Map: External Shared"
+        Select Case GetBitmapMapLabel.Text
+            Case Is = "Map: External Shared" : GetBitmapMapLabel.Text = "Map: External Main Menu"
+            Case Is = "Map: External Main Menu" : GetBitmapMapLabel.Text = "Map: Internal"
+            Case Is = "Map: Internal" : GetBitmapMapLabel.Text = "Map: Nulled Out"
+            Case Is = "Map: Nulled Out" : GetBitmapMapLabel.Text = "Map: External Shared"
         End Select
 
     End Sub
     Private Sub SetScenarioPanelVisible(Optional ByVal isVisible As Boolean = True)
 
-        GetSettingsGroup.Visible = isVisible
-        GetSearchLabel.Visible = isVisible
-        GetSearchTextBox.Visible = isVisible
-        GetScenarioItem1.Visible = isVisible
-        GetValueTextBox.Visible = isVisible
-        GetNameLabel.Visible = isVisible
-        GetNameTextBox.Visible = isVisible
-        GetApplyButton.Visible = isVisible
+        GetBspEditorGroup.Visible = isVisible
+        GetBspMagicLabel.Visible = isVisible
+        GetBspMagicTextBox.Visible = isVisible
+        GetBspSizeLabel.Visible = isVisible
+        GetBspSizeTextBox.Visible = isVisible
+        GetBspOffsetLabel.Visible = isVisible
+        GetBspOffsetTextBox.Visible = isVisible
+        GetInjectBspButton.Visible = isVisible
 
     End Sub
 
-    Private Sub RefreshBspList(ByVal sender As Object, ByVal e As System.EventArgs) Handles picBitmap.Click
+    Private Sub OnBitmapPictureClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles picBitmap.Click
 
         ShowPreviewDialog()
 
@@ -561,7 +561,7 @@ Partial Public Class MainForm
     Private Sub ShowBitmapFormatInfo(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblBitmapProperties.Click
         Dim info As String
         ' Keep checking for different compression types
-        Select Case GetHintLabel.Text
+        Select Case GetBitmapPropertiesLabel.Text
             Case Is = "DXT1" : info = "Swizzled bitmap with interpolated color-key transparency. Uses 4 bits per pixel."
             Case Is = "DXT2/DXT3" : info = "Swizzled bitmap with explicit alpha channel. Uses 8 bits per pixel."
             Case Is = "DXT4/DXT5" : info = "Swizzled bitmap with interpolated alpha channel. Uses 8 bits per pixel."
@@ -608,9 +608,9 @@ Partial Public Class MainForm
     ''' <param name="isVisible">Whether or not to make it visible.  default, true</param>
     Private Sub SetModelPanelVisible(Optional ByVal isVisible As Boolean = True)
 
-        GetColumnsGroup.Visible = isVisible
-        GetRemoveButton.Visible = isVisible
-        GetAddButton.Visible = isVisible
+        GetModelEditorGroup.Visible = isVisible
+        GetInjectRawModelButton.Visible = isVisible
+        GetSaveModelButton.Visible = isVisible
 
     End Sub
 
@@ -662,15 +662,15 @@ Partial Public Class MainForm
             ' branch sets up.
             GetMediaPlayer.Stop()
             GetMediaPlayer.FileName = ""
-            GetSoundGroup.Text = "Media Player"
+            GetPlaySoundButton.Text = "Media Player"
             GetMediaPlayer.Visible = False
-            GetFilterGroup.Visible = True
+            GetSoundPropertiesGroup.Visible = True
 
             GetTagTree.Enabled = True
 
         Else
-            GetSoundGroup.Text = "Properties"
-            GetFilterGroup.Visible = False
+            GetPlaySoundButton.Text = "Properties"
+            GetSoundPropertiesGroup.Visible = False
             GetMediaPlayer.Visible = True
             ' Playback always uses the same file under Data, so each opening overwrites the
             ' previous export.
@@ -686,8 +686,8 @@ Partial Public Class MainForm
 
     Private Sub ResizeRenderPanelToMatch(ByVal sender As Object, ByVal e As System.EventArgs) Handles panInformation.Resize
 
-        GetXPanderItems.Width = GetRenderHost.Width
-        GetXPanderItems.Height = GetRenderHost.Height
+        GetXPanderItems.Width = GetInformationPane.Width
+        GetXPanderItems.Height = GetInformationPane.Height
         ApplyPanelSizes()
 
     End Sub
@@ -695,9 +695,9 @@ Partial Public Class MainForm
     Private Sub LayoutControlsOnResize(ByVal sender As Object, ByVal e As System.EventArgs) Handles xpcMetaScanner.Resize
 
         ' Widths follow the container minus fixed margins. A width of 300 gives 284, 212 and 284.
-        GetItemsListView.Width = GetResizeXPander.Width - 16
-        GetStyleComboBox.Width = GetResizeXPander.Width - 88
-        GetCancelButton.Width = GetResizeXPander.Width - 16
+        GetItemsListView.Width = GetMetaScannerXPander.Width - 16
+        GetSwapNameComboBox.Width = GetMetaScannerXPander.Width - 88
+        GetSwapButton.Width = GetMetaScannerXPander.Width - 16
 
     End Sub
 

@@ -7,28 +7,28 @@ Partial Public Class MainForm
         Dim fs As New FileStream(Map.MapFile, FileMode.Open)
         Dim mapReader As New BinaryReader(fs)
 
-        Sounds = New BspCollection
-        Sounds.Count = tagIndex
+        Bitmaps = New BspCollection
+        Bitmaps.Count = tagIndex
         ' The bitmap reflexive's count and pointer sit 68 bytes into the tag's meta, and each
         ' bitmap entry is 116 bytes long.
-        Sounds.Header.Location = 68 + Map.Tags(tagIndex).MetaOffset
-        Sounds.Header.Size = 116
+        Bitmaps.Header.Location = 68 + Map.Tags(tagIndex).MetaOffset
+        Bitmaps.Header.Size = 116
 
-        mapReader.BaseStream.Seek(Sounds.Header.Location, SeekOrigin.Begin)
-        Sounds.Header.Count = mapReader.ReadInt32()
+        mapReader.BaseStream.Seek(Bitmaps.Header.Location, SeekOrigin.Begin)
+        Bitmaps.Header.Count = mapReader.ReadInt32()
         ' The pointer is stored as a memory address, so MapMagic is subtracted to turn it into a
         ' file offset.
-        Sounds.Header.Offset = mapReader.ReadInt32() - Map.MapMagic
+        Bitmaps.Header.Offset = mapReader.ReadInt32() - Map.MapMagic
 
         ' Long arithmetic keeps the range check from overflowing. For example, 10 entries at
         ' offset 1000 need 1000 + 116 * 10 = 2160 bytes of file.
-        If Sounds.Header.Count < 0 OrElse Sounds.Header.Offset < 0 OrElse _
-           CLng(Sounds.Header.Offset) + CLng(Sounds.Header.Size) * CLng(Sounds.Header.Count) > fs.Length Then
+        If Bitmaps.Header.Count < 0 OrElse Bitmaps.Header.Offset < 0 OrElse _
+           CLng(Bitmaps.Header.Offset) + CLng(Bitmaps.Header.Size) * CLng(Bitmaps.Header.Count) > fs.Length Then
             mapReader.Close() : fs.Close()
             Throw New EndOfStreamException
         End If
 
-        ReadBitmapEntries(mapReader, Sounds)
+        ReadBitmapEntries(mapReader, Bitmaps)
         ReadBitmapChunks(fs, mapReader, refreshTree)
     End Sub
 
@@ -48,11 +48,11 @@ Partial Public Class MainForm
         For bitmapIndex = 0 To bitmaps.Header.Count - 1
             mapReader.BaseStream.Seek(bitmaps.Header.Offset + bitmaps.Header.Size * bitmapIndex, SeekOrigin.Begin)
             bitmaps.Entries(bitmapIndex).Name = New String(mapReader.ReadChars(4))
-            bitmaps.Entries(bitmapIndex).PartCount = mapReader.ReadInt16()
-            bitmaps.Entries(bitmapIndex).LodCount = mapReader.ReadInt16()
-            bitmaps.Entries(bitmapIndex).ShaderCount = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).PixelWidth = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).PixelHeight = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).PixelDepth = mapReader.ReadInt16()
             bitmaps.Entries(bitmapIndex).MarkerCount = mapReader.ReadInt16()
-            bitmaps.Entries(bitmapIndex).Width = mapReader.ReadInt16()
+            bitmaps.Entries(bitmapIndex).FormatCode = mapReader.ReadInt16()
             bitmaps.Entries(bitmapIndex).Height = mapReader.ReadInt16()
             bitmaps.Entries(bitmapIndex).Depth = mapReader.ReadInt16()
             bitmaps.Entries(bitmapIndex).Layers = mapReader.ReadInt16()
@@ -115,13 +115,13 @@ Partial Public Class MainForm
         Dim mainMenuReader As BinaryReader = Nothing
         Dim submapIndex As Integer
 
-        For bitmapIndex = 0 To Sounds.Header.Count - 1
-            ReDim Sounds.Entries(bitmapIndex).Blocks(Sounds.Entries(bitmapIndex).Columns)
+        For bitmapIndex = 0 To Bitmaps.Header.Count - 1
+            ReDim Bitmaps.Entries(bitmapIndex).Blocks(Bitmaps.Entries(bitmapIndex).Columns)
 
-            For submapIndex = 0 To Sounds.Entries(bitmapIndex).Columns - 1
-                Select Case Sounds.Entries(bitmapIndex).Names(submapIndex)
+            For submapIndex = 0 To Bitmaps.Entries(bitmapIndex).Columns - 1
+                Select Case Bitmaps.Entries(bitmapIndex).Names(submapIndex)
                     Case "Internal"
-                        Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(mapReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                        Bitmaps.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(mapReader, Bitmaps.Entries(bitmapIndex).Offsets(submapIndex), Bitmaps.Entries(bitmapIndex).Sizes(submapIndex))
 
                     Case "External Shared"
                         ' Only Campaign and Multiplayer maps are handled here. For any other map
@@ -129,17 +129,17 @@ Partial Public Class MainForm
                         Select Case Map.MapType
                             Case "Campaign"
                                 singlePlayerSharedReader = New BinaryReader(New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open))
-                                Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(singlePlayerSharedReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                                Bitmaps.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(singlePlayerSharedReader, Bitmaps.Entries(bitmapIndex).Offsets(submapIndex), Bitmaps.Entries(bitmapIndex).Sizes(submapIndex))
                                 singlePlayerSharedReader.Close() : singlePlayerSharedReader = Nothing
                             Case "Multiplayer"
                                 sharedReader = New BinaryReader(New FileStream(Map.MapDir & "\shared.map", FileMode.Open))
-                                Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(sharedReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                                Bitmaps.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(sharedReader, Bitmaps.Entries(bitmapIndex).Offsets(submapIndex), Bitmaps.Entries(bitmapIndex).Sizes(submapIndex))
                                 sharedReader.Close() : sharedReader = Nothing
                         End Select
 
                     Case "External Main Menu"
                         mainMenuReader = New BinaryReader(New FileStream(Map.MapDir & "\mainmenu.map", FileMode.Open))
-                        Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(mainMenuReader, Sounds.Entries(bitmapIndex).Offsets(submapIndex), Sounds.Entries(bitmapIndex).Sizes(submapIndex))
+                        Bitmaps.Entries(bitmapIndex).Blocks(submapIndex).Bytes = ReadChunk(mainMenuReader, Bitmaps.Entries(bitmapIndex).Offsets(submapIndex), Bitmaps.Entries(bitmapIndex).Sizes(submapIndex))
                         mainMenuReader.Close() : mainMenuReader = Nothing
                 End Select
             Next
@@ -171,26 +171,26 @@ Partial Public Class MainForm
     Public Sub RebuildTree(Optional ByVal rebuild As Boolean = True)
         If rebuild Then
             SelectedParentTag = 0 : ChunkNumber = 0
-            GetNavigationTree().Nodes.Clear()
+            GetBitmapsTree().Nodes.Clear()
 
             Dim mapnode As New TreeNode
             Dim mapsubnode As New TreeNode
             Dim mapforeachbitmap As Integer
             Dim mapforeachsubmap As Integer
-            For mapforeachbitmap = 0 To Sounds.Header.Count - 1
+            For mapforeachbitmap = 0 To Bitmaps.Header.Count - 1
                 mapsubnode = New TreeNode : mapnode = New TreeNode
                 ' A parent node's Tag holds its bitmap index, and a child's Tag holds its chunk
                 ' index within that bitmap.
                 mapnode.Tag = SelectedParentTag
                 mapnode.Text = "Bitmap " & (mapforeachbitmap + 1).ToString
-                GetNavigationTree().Nodes.Add(mapnode)
+                GetBitmapsTree().Nodes.Add(mapnode)
 
                 ChunkNumber = 0
-                For mapforeachsubmap = 0 To Sounds.Entries(mapforeachbitmap).Columns - 1
+                For mapforeachsubmap = 0 To Bitmaps.Entries(mapforeachbitmap).Columns - 1
                     mapsubnode = New TreeNode
                     mapsubnode.Tag = ChunkNumber
                     mapsubnode.Text = "Submap " & (mapforeachsubmap + 1).ToString
-                    GetNavigationTree().Nodes(GetNavigationTree().Nodes.IndexOf(mapnode)).Nodes.Add(mapsubnode)
+                    GetBitmapsTree().Nodes(GetBitmapsTree().Nodes.IndexOf(mapnode)).Nodes.Add(mapsubnode)
                     ChunkNumber += 1
                 Next
                 SelectedParentTag += 1
@@ -203,14 +203,14 @@ Partial Public Class MainForm
             ' If the selected chunk index is outside the current bitmap's arrays, the fields are
             ' left unchanged instead of raising an error.
             Try
-                GetCommentTextBox().Text = Hex(Sounds.Entries(SelectedParentTag).Offsets(ChunkNumber))
-                GetDescriptionTextBox().Text = Sounds.Entries(SelectedParentTag).Sizes(ChunkNumber).ToString
-                GetStatusLabel().Text = "Map: " & Sounds.Entries(SelectedParentTag).Names(ChunkNumber)
+                GetBitmapOffsetTextBox().Text = Hex(Bitmaps.Entries(SelectedParentTag).Offsets(ChunkNumber))
+                GetBitmapSizeBox().Text = Bitmaps.Entries(SelectedParentTag).Sizes(ChunkNumber).ToString
+                GetBitmapMapLabel().Text = "Map: " & Bitmaps.Entries(SelectedParentTag).Names(ChunkNumber)
             Catch ex As Exception
             End Try
         End If
 
-        GetCaptionLabel().Text = Map.Tags(SelectedTagIndex).Filename
+        GetBitmapNameLabel().Text = Map.Tags(SelectedTagIndex).Filename
         UpdatePreview()
     End Sub
 
@@ -228,15 +228,15 @@ Partial Public Class MainForm
             spl = New FileStream(Map.MapDir & "\single_player_shared.map", FileMode.Open)
             mpl = New FileStream(Map.MapDir & "\shared.map", FileMode.Open)
 
-            Dim logo As PictureBox = GetLogoPictureBox()
+            Dim logo As PictureBox = GetBitmapPictureBox()
             bitmap.SetPictureBox(logo)
-            SetLogoPictureBox(logo)
-            ' Sounds.Count holds the tag index passed to LoadBitmaps, not a count.
-            bitmap.LoadBitmap(s, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, mpl, mm, spl)
+            SetBitmapPictureBox(logo)
+            ' Bitmaps.Count holds the tag index passed to LoadBitmaps, not a count.
+            bitmap.LoadBitmap(s, Map.Tags(Bitmaps.Count).MetaOffset, Map.MapMagic, Map.Tags(Bitmaps.Count).Filename, mpl, mm, spl)
             bitmap.ShowBitmap(SelectedParentTag)
-            Sounds.Entries(SelectedParentTag).Thumbnail = GetLogoPictureBox().Image
-            Sounds.Entries(SelectedParentTag).Reference.Text2 = bitmap.GetInfoLabel().Text
-            GetHintLabel().Text = Sounds.Entries(SelectedParentTag).Reference.Text2
+            Bitmaps.Entries(SelectedParentTag).Thumbnail = GetBitmapPictureBox().Image
+            Bitmaps.Entries(SelectedParentTag).Reference.Text2 = bitmap.GetInfoLabel().Text
+            GetBitmapPropertiesLabel().Text = Bitmaps.Entries(SelectedParentTag).Reference.Text2
         Catch
 
         End Try
@@ -265,7 +265,7 @@ Partial Public Class MainForm
             mpl = New FileStream(Map.MapDir & "\shared.map", FileMode.Open)
 
             bitmap.SetPictureBox(p.PreviewBox)
-            bitmap.LoadBitmap(s, Map.Tags(Sounds.Count).MetaOffset, Map.MapMagic, Map.Tags(Sounds.Count).Filename, mpl, mm, spl)
+            bitmap.LoadBitmap(s, Map.Tags(Bitmaps.Count).MetaOffset, Map.MapMagic, Map.Tags(Bitmaps.Count).Filename, mpl, mm, spl)
             bitmap.ShowBitmap(SelectedParentTag)
 
             p.ShowDialog()
@@ -285,7 +285,7 @@ Partial Public Class MainForm
 
     Public Sub WriteBitmapRaw(ByVal fileName As String, ByVal bitmapIndex As Integer, ByVal submapIndex As Short)
         Dim writer As New BinaryWriter(New FileStream(fileName, FileMode.Create))
-        writer.Write(Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
+        writer.Write(Bitmaps.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
         writer.Close() : writer = Nothing
     End Sub
     ''' <summary>
@@ -296,7 +296,7 @@ Partial Public Class MainForm
         Dim fs As New FileStream(Map.MapFile, FileMode.Open)
         Dim writer As New BinaryWriter(fs)
 
-        writer.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.DataPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
+        writer.BaseStream.Seek(Bitmaps.Entries(bitmapIndex).Indexes.DataPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
         ' An offset of 0 or -1 is written as 0xFFFFFFFF, which LoadBitmaps reads as the end of the
         ' offset list. A shared offset has the sign bit set and is written as it is.
         If offset > 0 Or offset < -1 Then
@@ -304,7 +304,7 @@ Partial Public Class MainForm
         Else : writer.Write(CByte(255)) : writer.Write(CByte(255)) : writer.Write(CByte(255)) : writer.Write(CByte(255))
         End If
 
-        writer.BaseStream.Seek(Sounds.Entries(bitmapIndex).Indexes.RawPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
+        writer.BaseStream.Seek(Bitmaps.Entries(bitmapIndex).Indexes.RawPositions(0) + (4 * submapIndex), SeekOrigin.Begin)
         writer.Write(size)
         writer.Close() : fs.Close()
         writer = Nothing : fs = Nothing
@@ -317,13 +317,13 @@ Partial Public Class MainForm
     Public Sub ExportBitmaps(ByVal fileName As String, ByVal submaps As Boolean)
         Dim reader As New BinaryReader(New FileStream(Map.MapFile, FileMode.Open))
 
-        ExportTagData(Sounds.Count, fileName, reader, False)
+        ExportTagData(Bitmaps.Count, fileName, reader, False)
 
         reader.Close() : reader = Nothing
 
         ' Not applies to the whole comparison, so the raw files are written when submaps is False
         ' or when the first chunk of bitmap 0 is stored inside this map.
-        If Not submaps = True Or Sounds.Entries(0).Names(0) = "Internal" Then
+        If Not submaps = True Or Bitmaps.Entries(0).Names(0) = "Internal" Then
             Dim folder As String = fileName.Substring(0, fileName.LastIndexOf("."))
 
             Dim writer As BinaryWriter
@@ -331,10 +331,10 @@ Partial Public Class MainForm
             Dim submapIndex As Integer
 
             If Not Directory.Exists(folder) Then Directory.CreateDirectory(folder)
-            For bitmapIndex = 0 To Sounds.Header.Count - 1
-                For submapIndex = 0 To Sounds.Entries(bitmapIndex).Columns - 1
+            For bitmapIndex = 0 To Bitmaps.Header.Count - 1
+                For submapIndex = 0 To Bitmaps.Entries(bitmapIndex).Columns - 1
                     writer = New BinaryWriter(New FileStream(folder & "\Bitmap[" & bitmapIndex.ToString & "][" & submapIndex.ToString & "].raw", FileMode.Create))
-                    writer.Write(Sounds.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
+                    writer.Write(Bitmaps.Entries(bitmapIndex).Blocks(submapIndex).Bytes)
                     writer.Close() : writer = Nothing
                 Next
             Next
@@ -469,8 +469,8 @@ Partial Public Class MainForm
 
         If injectFiles = False Then
             ' If the file lists more bitmaps than are loaded, the loaded count is written back.
-            If bitmapcount > Sounds.Header.Count Then
-                bitmapcount = Sounds.Header.Count
+            If bitmapcount > Bitmaps.Header.Count Then
+                bitmapcount = Bitmaps.Header.Count
                 bw.BaseStream.Seek(68, SeekOrigin.Begin)
                 bw.Write(bitmapcount)
             End If
@@ -489,7 +489,7 @@ Partial Public Class MainForm
             bw.BaseStream.Seek(offsettobitmapblock + 28 + (116 * bitmaploop), SeekOrigin.Begin)
 
             If injectFiles = True Then
-                For blockloop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
+                For blockloop As Short = 0 To Bitmaps.Entries(bitmaploop).Columns - 1
                     ' tbloffset is the total length of the files before this block, over all
                     ' bitmaps. For example, with lengths 100 and 200, the third block goes at
                     ' EndOfFile + 300.
@@ -497,9 +497,9 @@ Partial Public Class MainForm
                     tbloffset += FileLen(foldername & "\Bitmap[" & bitmaploop.ToString & "][" & blockloop.ToString & "].raw")
                 Next
             Else
-                For submaploop As Short = 0 To Sounds.Entries(bitmaploop).Columns - 1
+                For submaploop As Short = 0 To Bitmaps.Entries(bitmaploop).Columns - 1
                     ' The location flag that LoadBitmaps took off is put back, so an external chunk stays external.
-                    bw.Write(CInt(Sounds.Entries(bitmaploop).Offsets(submaploop)) Or CInt(IIf(Sounds.Entries(bitmaploop).Names(submaploop) = "External Main Menu", &H40000000, IIf(Sounds.Entries(bitmaploop).Names(submaploop) = "External Shared", &H80000000, 0))))
+                    bw.Write(CInt(Bitmaps.Entries(bitmaploop).Offsets(submaploop)) Or CInt(IIf(Bitmaps.Entries(bitmaploop).Names(submaploop) = "External Main Menu", &H40000000, IIf(Bitmaps.Entries(bitmaploop).Names(submaploop) = "External Shared", &H80000000, 0))))
                 Next
             End If
         Next
@@ -514,13 +514,13 @@ Partial Public Class MainForm
         tbloffset = 0
         For bitmapindex As Integer = 0 To bitmapcount - 1
             If injectFiles = True Then
-                For blockloop As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
+                For blockloop As Short = 0 To Bitmaps.Entries(bitmapindex).Columns - 1
                     CopyFileIntoMap(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & blockloop.ToString & "].raw", Map.EndOfFile + tbloffset)
                     tbloffset += FileLen(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & blockloop.ToString & "].raw")
                     UpdateFileSize()
                 Next
             Else
-                For submapIndex As Short = 0 To Sounds.Entries(bitmapindex).Columns - 1
+                For submapIndex As Short = 0 To Bitmaps.Entries(bitmapindex).Columns - 1
                     InjectChunkData(foldername & "\Bitmap[" & bitmapindex.ToString & "][" & submapIndex.ToString & "].raw", bitmapindex, submapIndex)
                 Next
             End If
@@ -528,17 +528,17 @@ Partial Public Class MainForm
 
         ' The metadata is written back only after the chunk data is in place, and LoadBitmaps then
         ' rereads the new offsets and sizes.
-        WriteMetadataToMap(Sounds.Count, fileName, False)
+        WriteMetadataToMap(Bitmaps.Count, fileName, False)
 
         ' The tag text is saved here because LoadMap and the tree selection below replace it.
         Dim savedTagText As String = GetTagTextBox().Text
 
-        LoadBitmaps(Sounds.Count, True)
+        LoadBitmaps(Bitmaps.Count, True)
 
         If injectFiles = True Then
             LoadMap(Map.MapFile, False)
 
-            GetTagTree().SelectedNode = Map.Tags(Sounds.Count).Node
+            GetTagTree().SelectedNode = Map.Tags(Bitmaps.Count).Node
             GetTagTextBox().Text = savedTagText
         End If
     End Sub
@@ -553,7 +553,7 @@ Partial Public Class MainForm
         Dim bw As New BinaryWriter(fs)
         Dim byteValue As Byte
 
-        For Each bitmapsub As BitmapEntry In Sounds.Entries
+        For Each bitmapsub As BitmapEntry In Bitmaps.Entries
             Dim l As Integer
             For l = 0 To bitmapsub.Columns - 1
                 ' Chunks in mainmenu.map or shared.map are left alone, as InjectChunkData does.

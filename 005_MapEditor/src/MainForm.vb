@@ -199,7 +199,7 @@ Partial Public Class MainForm
 
     Public RecentMenuItems() As MenuItem
 
-    Dim Sounds As New BspCollection
+    Dim Bitmaps As New BspCollection
 
     Dim CurrentTagInfo As New ExportOptions
 
@@ -220,7 +220,7 @@ Partial Public Class MainForm
 
     Dim PluginCount As Integer
     Private Plugins() As PluginEntry
-    Private _labelCache() As Label
+    Private _pluginLabels() As Label
     Private _pluginTextBoxes() As TextBox
 
 #End Region

@@ -8,7 +8,7 @@ Public Class TagWriter
     Private ReadOnly _infoLabel As New Label
 
     ' The names in the order ShowBitmapFormatInfo explains them, and the bitmap format code of
-    ' each: the Int16 at +12 of the entry (Width in BitmapEntry), after width, height, depth and type.
+    ' each: the Int16 at +12 of the entry (FormatCode in BitmapEntry), after width, height, depth and type.
     Public Shared ReadOnly FormatNames() As String = {"DXT1", "DXT2/DXT3", "DXT4/DXT5", "P8", "A8R8G8B8", "X8R8G8B8", "R5G6B5", "A1R5G5B5", "A4R4G4B4", "A8", "Y8", "AY8", "A8Y8"}
     Private Shared ReadOnly FormatCodes() As Integer = {14, 15, 16, 17, 11, 10, 6, 8, 9, 0, 1, 2, 3}
 
@@ -54,7 +54,7 @@ Public Class TagWriter
         End Function
 
         Public Function Format() As Integer
-            Return Array.IndexOf(FormatCodes, CInt(Entry.Width))
+            Return Array.IndexOf(FormatCodes, CInt(Entry.FormatCode))
         End Function
 
         Public Function ReadBytes() As Byte()
@@ -113,20 +113,20 @@ Public Class TagWriter
     End Sub
 
     ''' <summary>
-    ''' Width and height are the Int16s at +4 and +6 of the entry (PartCount and LodCount), as
+    ''' Width and height are the Int16s at +4 and +6 of the entry (PixelWidth and PixelHeight), as
     ''' GenerateMipChunks takes them.
     ''' </summary>
     Public Sub ShowBitmap(ByVal bitmapIndex As Integer)
         Dim chunk As TextureChunk = TextureData.Chunks(bitmapIndex)
         _infoLabel.Text = FormatNames(chunk.Format())
-        _pictureBox.Image = Decode(chunk.ReadBytes(), chunk.Entry.PartCount, chunk.Entry.LodCount, chunk.Format())
+        _pictureBox.Image = Decode(chunk.ReadBytes(), chunk.Entry.PixelWidth, chunk.Entry.PixelHeight, chunk.Format())
     End Sub
 
     Public Sub ExtractTextureChunk(ByVal writer As IO.BinaryWriter, ByVal bitmapIndex As Integer)
         Dim chunk As TextureChunk = TextureData.Chunks(bitmapIndex)
         Dim pf() As Integer = DdsFormats(chunk.Format())
-        Dim width As Integer = chunk.Entry.PartCount
-        Dim height As Integer = chunk.Entry.LodCount
+        Dim width As Integer = chunk.Entry.PixelWidth
+        Dim height As Integer = chunk.Entry.PixelHeight
         Dim i As Integer
 
         writer.Write(&H20534444)                      ' "DDS "
