@@ -46,7 +46,7 @@ Public Class Xapien
     ''' Used as the index of the map section that Render draws and Load logs. This class never
     ''' changes it, so section 0 is the one shown.
     ''' </summary>
-    Private VertexCount As Integer = 0
+    Private CurrentBsp As Integer = 0
     Private LastMouse As MousePos
 
 #End Region
@@ -104,18 +104,18 @@ Public Class Xapien
         ' The buffers of the previous call are released before new ones replace them.
         If CollisionBspIndex IsNot Nothing Then CollisionBspIndex.Dispose()
         If CollisionBspVertex IsNot Nothing Then CollisionBspVertex.Dispose()
-        CollisionBspIndex = New IndexBuffer(Device, StructureBsp(VertexCount).CollisionVertexCount, Usage.None, Pool.Default, True)
+        CollisionBspIndex = New IndexBuffer(Device, StructureBsp(CurrentBsp).CollisionVertexCount, Usage.None, Pool.Default, True)
         ' Vertex is a structure, so GetType still works after it is set to Nothing and gives the
         ' TransformedColored element type.
-        CollisionBspVertex = New VertexBuffer(Vertex.GetType, StructureBsp(VertexCount).CollisionVertexCount, Device, Usage.None, CustomVertex.TransformedColored.Format, Pool.Default)
+        CollisionBspVertex = New VertexBuffer(Vertex.GetType, StructureBsp(CurrentBsp).CollisionVertexCount, Device, Usage.None, CustomVertex.TransformedColored.Format, Pool.Default)
         ' Passing zero for both offset and size locks the whole buffer. The loop writes exactly
         ' CollisionVertexCount vertices, which fills it.
         vertices = CollisionBspVertex.Lock(0, 0, LockFlags.None)
 
-        For index1 As Integer = 0 To StructureBsp(VertexCount).CollisionBspReflexive.Count - 1
-            For index2 As Integer = 0 To StructureBsp(VertexCount).CollisionBsp(index1).VerticeReflexive.Count - 1
+        For index1 As Integer = 0 To StructureBsp(CurrentBsp).CollisionBspReflexive.Count - 1
+            For index2 As Integer = 0 To StructureBsp(CurrentBsp).CollisionBsp(index1).VerticeReflexive.Count - 1
                 Try
-                    vertices.Write(StructureBsp(VertexCount).CollisionBsp(index1).Vertices(index2))
+                    vertices.Write(StructureBsp(CurrentBsp).CollisionBsp(index1).Vertices(index2))
                 Catch ex As Exception
                     DFile("Error writing vertex to graphics stream: " & ex.Message)
                 End Try
@@ -130,7 +130,7 @@ Public Class Xapien
 
         ' A point list draws one primitive per vertex, so the primitive count equals the vertex
         ' count.
-        Device.DrawPrimitives(PrimitiveType.PointList, 0, StructureBsp(VertexCount).CollisionVertexCount)
+        Device.DrawPrimitives(PrimitiveType.PointList, 0, StructureBsp(CurrentBsp).CollisionVertexCount)
 
         Device.EndScene()
         Device.Present()
@@ -215,9 +215,9 @@ Public Class Xapien
         InitGraphics()
         InitLevelMesh()
 
-        DFile("Creating vertex buffer to contain " & StructureBsp(VertexCount).CollisionVertexCount.ToString & " collision vertices.")
+        DFile("Creating vertex buffer to contain " & StructureBsp(CurrentBsp).CollisionVertexCount.ToString & " collision vertices.")
         Vertex = Nothing
-        CollisionBspVertex = New VertexBuffer(Vertex.GetType, StructureBsp(VertexCount).CollisionVertexCount, Device, Usage.None, CustomVertex.TransformedColored.Format, Pool.Default)
+        CollisionBspVertex = New VertexBuffer(Vertex.GetType, StructureBsp(CurrentBsp).CollisionVertexCount, Device, Usage.None, CustomVertex.TransformedColored.Format, Pool.Default)
 
         DFile("Loading sequence complete, ready for user input.")
     End Sub
@@ -330,47 +330,47 @@ Public Class Xapien
     ''' Opens the map file for each section. A reflexive holds a count followed by a pointer, and
     ''' subtracting Magic from the pointer gives a file offset. An invalid count throws IOException.
     ''' </summary>
-    Private Sub InitBspCollisionData(ByVal IIndexer As Int16)
-        DFile("Loading collision partition for state partition " & IIndexer.ToString & "...")
+    Private Sub InitBspCollisionData(ByVal BspIndex As Int16)
+        DFile("Loading collision partition for state partition " & BspIndex.ToString & "...")
 
         Dim rD As BinaryReader
-        Dim Index As Integer = 0
+        Dim VertexTotal As Integer = 0
         rD = New BinaryReader(New FileStream(m_MapStruct.MapFile, FileMode.Open))
-        StructureBsp(IIndexer).CollisionBspReflexive.Location = 36
-        StructureBsp(IIndexer).CollisionBspReflexive.Size = 64
-        rD.BaseStream.Seek(m_MapStruct.Bsp(IIndexer).Offset + StructureBsp(IIndexer).CollisionBspReflexive.Location, SeekOrigin.Begin)
-        StructureBsp(IIndexer).CollisionBspReflexive.Count = ReadEntryCount(rD, StructureBsp(IIndexer).CollisionBspReflexive.Size)
-        StructureBsp(IIndexer).CollisionBspReflexive.Offset = rD.ReadInt32 - m_MapStruct.Bsp(IIndexer).Magic
-        ReDim StructureBsp(IIndexer).CollisionBsp(StructureBsp(IIndexer).CollisionBspReflexive.Count)
-        For index1 As Integer = 0 To StructureBsp(IIndexer).CollisionBspReflexive.Count - 1
-            StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Location = 56
-            StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size = 16
+        StructureBsp(BspIndex).CollisionBspReflexive.Location = 36
+        StructureBsp(BspIndex).CollisionBspReflexive.Size = 64
+        rD.BaseStream.Seek(m_MapStruct.Bsp(BspIndex).Offset + StructureBsp(BspIndex).CollisionBspReflexive.Location, SeekOrigin.Begin)
+        StructureBsp(BspIndex).CollisionBspReflexive.Count = ReadEntryCount(rD, StructureBsp(BspIndex).CollisionBspReflexive.Size)
+        StructureBsp(BspIndex).CollisionBspReflexive.Offset = rD.ReadInt32 - m_MapStruct.Bsp(BspIndex).Magic
+        ReDim StructureBsp(BspIndex).CollisionBsp(StructureBsp(BspIndex).CollisionBspReflexive.Count)
+        For index1 As Integer = 0 To StructureBsp(BspIndex).CollisionBspReflexive.Count - 1
+            StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Location = 56
+            StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Size = 16
             ' Collision entries are 64 bytes apart and their vertex reflexive sits 56 bytes in.
             ' For example, entry 2 is read at Offset + 128 + 56.
-            rD.BaseStream.Seek((StructureBsp(IIndexer).CollisionBspReflexive.Offset + (StructureBsp(IIndexer).CollisionBspReflexive.Size * index1)) + StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Location + m_MapStruct.Bsp(IIndexer).Offset, SeekOrigin.Begin)
-            StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count = ReadEntryCount(rD, StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size)
-            StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Offset = rD.ReadInt32 - m_MapStruct.Bsp(IIndexer).Magic
+            rD.BaseStream.Seek((StructureBsp(BspIndex).CollisionBspReflexive.Offset + (StructureBsp(BspIndex).CollisionBspReflexive.Size * index1)) + StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Location + m_MapStruct.Bsp(BspIndex).Offset, SeekOrigin.Begin)
+            StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Count = ReadEntryCount(rD, StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Size)
+            StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Offset = rD.ReadInt32 - m_MapStruct.Bsp(BspIndex).Magic
             ' Running total across entries, stored as CollisionVertexCount.
-            Index = Index + StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count
-            ReDim StructureBsp(IIndexer).CollisionBsp(index1).Vertices(StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count)
-            For index2 As Integer = 0 To StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Count - 1
+            VertexTotal = VertexTotal + StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Count
+            ReDim StructureBsp(BspIndex).CollisionBsp(index1).Vertices(StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Count)
+            For index2 As Integer = 0 To StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Count - 1
                 ' Vertices are 16 bytes apart and the first 12 bytes are X, Y and Z. For example,
                 ' vertex 3 starts at Offset + 48, past the section's own offset.
-                rD.BaseStream.Seek(StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Offset + (StructureBsp(IIndexer).CollisionBsp(index1).VerticeReflexive.Size * index2) + m_MapStruct.Bsp(IIndexer).Offset, SeekOrigin.Begin)
-                StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).X = rD.ReadSingle
-                StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).Y = rD.ReadSingle
-                StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).Z = rD.ReadSingle
+                rD.BaseStream.Seek(StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Offset + (StructureBsp(BspIndex).CollisionBsp(index1).VerticeReflexive.Size * index2) + m_MapStruct.Bsp(BspIndex).Offset, SeekOrigin.Begin)
+                StructureBsp(BspIndex).CollisionBsp(index1).Vertices(index2).X = rD.ReadSingle
+                StructureBsp(BspIndex).CollisionBsp(index1).Vertices(index2).Y = rD.ReadSingle
+                StructureBsp(BspIndex).CollisionBsp(index1).Vertices(index2).Z = rD.ReadSingle
                 ' -1 sets every colour bit, which is opaque white.
-                StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).Color = -1
-                StructureBsp(IIndexer).CollisionBsp(index1).Vertices(index2).Rhw = 1.0F
+                StructureBsp(BspIndex).CollisionBsp(index1).Vertices(index2).Color = -1
+                StructureBsp(BspIndex).CollisionBsp(index1).Vertices(index2).Rhw = 1.0F
             Next
         Next
-        StructureBsp(IIndexer).CollisionVertexCount = Index
+        StructureBsp(BspIndex).CollisionVertexCount = VertexTotal
 
         rD.Close()
         rD = Nothing
 
-        DFile("Successfully loaded collision partition for state partition " & IIndexer.ToString & ".")
+        DFile("Successfully loaded collision partition for state partition " & BspIndex.ToString & ".")
     End Sub
 
     Private Shared Function ReadEntryCount(ByVal rD As BinaryReader, ByVal EntrySize As Integer) As Int32
