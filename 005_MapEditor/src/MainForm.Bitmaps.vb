@@ -204,7 +204,7 @@ Partial Public Class MainForm
             ' left unchanged instead of raising an error.
             Try
                 GetBitmapOffsetTextBox().Text = Hex(Bitmaps.Entries(SelectedParentTag).Offsets(ChunkNumber))
-                GetBitmapSizeBox().Text = Bitmaps.Entries(SelectedParentTag).Sizes(ChunkNumber).ToString
+                GetBitmapSizeTextBox().Text = Bitmaps.Entries(SelectedParentTag).Sizes(ChunkNumber).ToString
                 GetBitmapMapLabel().Text = "Map: " & Bitmaps.Entries(SelectedParentTag).Names(ChunkNumber)
             Catch ex As Exception
             End Try

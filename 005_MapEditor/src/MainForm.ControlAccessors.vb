@@ -27,9 +27,6 @@ Partial Public Class MainForm
     Private Function GetTagComboBox() As ComboBox
         Return cmbInfoTagType
     End Function
-    Private Function GetPluginPanel() As GroupBox
-        Return grpPlugin
-    End Function
     Private Function GetMapMagicLabel() As Label
         Return lblMM
     End Function
@@ -96,9 +93,6 @@ Partial Public Class MainForm
     Private Function GetEditModeMenuItem() As MenuItem
         Return mnuInvsDepMode
     End Function
-    Private Function GetEditorControl() As ComboBox
-        Return cmbSwapName
-    End Function
     Private Function GetMetaEditorXPander() As XPanderControl.XPander
         Return xpcUseless
     End Function
@@ -107,12 +101,6 @@ Partial Public Class MainForm
     End Function
     Private Function GetRecursiveInjectMenuItem() As MenuItem
         Return mnuInconsistancies
-    End Function
-    Private Function GetMenuTools() As MenuItem
-        Return mnuTools
-    End Function
-    Private Function GetMapMenu() As MenuItem
-        Return mnuTools
     End Function
     Private Function GetToolsMenuItem() As MenuItem
         Return mnuTools
@@ -126,20 +114,11 @@ Partial Public Class MainForm
     Private Function GetBlueGuerillaMenuItem() As MenuItem
         Return mnuBlueGuerilla
     End Function
-    Private Function GetMenuBlueGuerilla() As MenuItem
-        Return mnuBlueGuerilla
-    End Function
     Private Function GetMenuBetaStuff() As MenuItem
         Return mnuBetaStuff
     End Function
-    Private Function GetMenuTechnicalStuff() As MenuItem
-        Return mnuMicrosoft
-    End Function
     Private Function GetTechnicalStuffMenuItem() As MenuItem
         Return mnuMicrosoft
-    End Function
-    Private Function GetMenuDebugStuff() As MenuItem
-        Return mnuDebug
     End Function
     Private Function GetDebugStuffMenuItem() As MenuItem
         Return mnuDebug
@@ -198,26 +177,11 @@ Partial Public Class MainForm
     Private Function GetSoundChunksTree() As TreeView
         Return trwSoundChunks
     End Function
-    Private Function GetSoundLocationBox() As Label
-        Return lblSoundName
-    End Function
-    Private Function GetChannelCountBox() As Label
-        Return lblSoundChannels
-    End Function
     Private Function GetCombinedSizeLabel() As Label
         Return lblCombinedSize
     End Function
-    Private Function GetFormatBox() As Label
-        Return lblSoundFormat
-    End Function
     Private Function GetSoundMapLabel() As Label
         Return lblSoundMap
-    End Function
-    Private Function GetSoundOffsetBox() As TextBox
-        Return txtSoundOffset
-    End Function
-    Private Function GetSoundLengthBox() As TextBox
-        Return txtSoundSize
     End Function
     Private Function GetInjectChunkButton() As Button
         Return btnInjectChunk
@@ -324,14 +288,8 @@ Partial Public Class MainForm
     Private Function GetBitmapSizeTextBox() As TextBox
         Return txtBitmapSize
     End Function
-    Private Function GetBitmapSizeBox() As TextBox
-        Return txtBitmapSize
-    End Function
     Private Function GetIncludeRawCheckBox() As CheckBox
         Return chkBitmapEoF
-    End Function
-    Private Function GetChunkTrackBar() As TrackBar
-        Return sldBitmapLod
     End Function
     Private Function GetBitmapOffsetLabel() As Label
         Return lblBitmapOffset
@@ -380,9 +338,6 @@ Partial Public Class MainForm
     End Function
     Private Function GetInformationPane() As TD.Eyefinder.NavigationPane
         Return panInformation
-    End Function
-    Private Function GetNavigationBar() As TD.Eyefinder.NavigationBar
-        Return navRight
     End Function
     Private Function GetRightNavigationBar() As TD.Eyefinder.NavigationBar
         Return navRight

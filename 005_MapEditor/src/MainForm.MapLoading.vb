@@ -178,7 +178,7 @@ Partial Public Class MainForm
             If Map.MapFile = "" Then Me.Cursor = Cursors.Default : Exit Sub
             Me.Text = "ADI: " & Map.Title
             ' Shown first: on Mono, showing a menu shows all its items too.
-            GetMenuTools().Visible = True
+            GetToolsMenuItem().Visible = True
             If Map.Format = Functions.Functions.HaloMapStruct.HaloFormat.Halo2 Then
                 ' Show-hidden is offered only when the string table is not shifted. The other
                 ' Halo 2 menus show regardless, and all of them are hidden for other formats.
@@ -186,17 +186,17 @@ Partial Public Class MainForm
                     GetMenuShiftStrings().Visible = True
                 End If
                 GetMenuCompiler().Visible = True
-                GetMenuBlueGuerilla().Visible = True
+                GetBlueGuerillaMenuItem().Visible = True
                 GetMenuBetaStuff().Visible = True
-                GetMenuTechnicalStuff().Visible = True
-                GetMenuDebugStuff().Visible = True
+                GetTechnicalStuffMenuItem().Visible = True
+                GetDebugStuffMenuItem().Visible = True
             Else
                 GetMenuShiftStrings().Visible = False
                 GetMenuCompiler().Visible = False
-                GetMenuBlueGuerilla().Visible = False
+                GetBlueGuerillaMenuItem().Visible = False
                 GetMenuBetaStuff().Visible = False
-                GetMenuTechnicalStuff().Visible = False
-                GetMenuDebugStuff().Visible = False
+                GetTechnicalStuffMenuItem().Visible = False
+                GetDebugStuffMenuItem().Visible = False
             End If
         End If
         Me.Cursor = Cursors.Default

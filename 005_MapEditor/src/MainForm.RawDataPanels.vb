@@ -76,7 +76,7 @@ Partial Public Class MainForm
         If Err.Number <> 0 Then MsgBox(Err.Description, MsgBoxStyle.Critical)
         If Err.Number <> 0 Or Map.MapFile = "" Then ResetMapView(Nothing, Nothing) : Cursor = Cursors.Default : Return
         Text = "ADI: " & Map.Title
-        GetMapMenu.Visible = True
+        GetToolsMenuItem.Visible = True
         If Not IsStringTableShifted() Then GetMenuShiftStrings.Visible = True
         Cursor = Cursors.Default
     End Sub

@@ -230,7 +230,7 @@ Partial Public Class MainForm
         ' Each state is flipped rather than set, so the three stay in step only if they started in
         ' step.
         GetEditModeMenuItem().Checked = Not GetEditModeMenuItem().Checked
-        GetEditorControl().Enabled = Not GetEditorControl().Enabled
+        GetSwapNameComboBox().Enabled = Not GetSwapNameComboBox().Enabled
         GetSwapButton().Enabled = Not GetSwapButton().Enabled
         ReloadMetadata()
     End Sub
@@ -285,7 +285,7 @@ Partial Public Class MainForm
         GetItemsListView().Clear()
         GetTagTree().Nodes.Clear()
         Me.Text = "ADI"
-        GetPluginPanel().Visible = False
+        GetPluginGroup().Visible = False
         GetHalo1DataXPander().Visible = False
         GetHalo2DataXPander().Visible = False
     End Sub

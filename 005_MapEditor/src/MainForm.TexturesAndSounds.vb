@@ -132,7 +132,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub GenerateMipChunks(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveBitmapLod.Click
-        Dim Permutation As Integer = GetChunkTrackBar().Value
+        Dim Permutation As Integer = GetBitmapLodTrackBar().Value
         Dim SoundIndex As Integer
         Dim Width As Integer
         Dim Height As Integer
@@ -370,13 +370,13 @@ Partial Public Class MainForm
             ' A full refresh goes back to the first chunk, so the offset and length boxes show
             ' chunk 0.
             SelectedChunk = 0
-            GetSoundLocationBox().Text = Map.Tags(SelectedTagIndex).Filename
-            GetChannelCountBox().Text = "Channels: " & CurrentTagInfo.Part.ChannelCount
+            GetSoundNameLabel().Text = Map.Tags(SelectedTagIndex).Filename
+            GetSoundChannelsLabel().Text = "Channels: " & CurrentTagInfo.Part.ChannelCount
             GetCombinedSizeLabel().Text = "Total Size: " & CurrentTagInfo.Part.PartSize.ToString
-            GetFormatBox().Text = "Format: " & CurrentTagInfo.Part.Name
+            GetSoundFormatLabel().Text = "Format: " & CurrentTagInfo.Part.Name
             GetSoundMapLabel().Text = "Map: " & CurrentTagInfo.Part.Material
-            GetSoundOffsetBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
-            GetSoundLengthBox().Text = CurrentTagInfo.Part.Lengths(SelectedChunk)
+            GetSoundOffsetTextBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
+            GetSoundSizeTextBox().Text = CurrentTagInfo.Part.Lengths(SelectedChunk)
             Dim BoxCounter As Short
             Dim SoundBox As TreeNode
 
@@ -391,8 +391,8 @@ Partial Public Class MainForm
             Next
 
         Else
-            GetSoundOffsetBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
-            GetSoundLengthBox().Text = CurrentTagInfo.Part.Lengths(SelectedChunk)
+            GetSoundOffsetTextBox().Text = Hex(CurrentTagInfo.Part.Offsets(SelectedChunk))
+            GetSoundSizeTextBox().Text = CurrentTagInfo.Part.Lengths(SelectedChunk)
 
         End If
 

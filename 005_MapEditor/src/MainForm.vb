@@ -239,12 +239,12 @@ Partial Public Class MainForm
         ' not exist before that call.
         Dim renderer As TD.Eyefinder.Office2003Renderer
         ' CType throws InvalidCastException if the renderer is not an Office2003Renderer.
-        renderer = CType(GetNavigationBar().Renderer, TD.Eyefinder.Office2003Renderer)
+        renderer = CType(GetRightNavigationBar().Renderer, TD.Eyefinder.Office2003Renderer)
         renderer.ColorScheme = TD.Eyefinder.Office2003Renderer.Office2003ColorScheme.Silver
-        GetNavigationBar().Invalidate(True)
+        GetRightNavigationBar().Invalidate(True)
         ' This is read only after ColorScheme is assigned, so it takes its value under the scheme
         ' set above.
-        GetNavigationBar().BackColor = renderer.PaneBackgroundColor1
+        GetRightNavigationBar().BackColor = renderer.PaneBackgroundColor1
 
         Dim images As New ImageList()
 
